@@ -1,0 +1,10 @@
+using System;
+using System.Windows.Forms;
+
+namespace TelneRel.Controls
+{
+    /// <summary>
+    /// Delegate for InteractiveToolTip event.
+    /// </summary>
+    public delegate void InteractiveToolTipEventHandler(object sender, InteractiveToolTipEventArgs e);
+}

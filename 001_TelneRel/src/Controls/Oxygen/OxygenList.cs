@@ -1,0 +1,7 @@
+using System.Windows.Forms;
+using System.ComponentModel.Design;
+using System.Design;
+
+namespace TelneRel.Controls.Oxygen
+{
+}

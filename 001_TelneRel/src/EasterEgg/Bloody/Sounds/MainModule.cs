@@ -1,0 +1,3 @@
+namespace TelneRel.EasterEgg.Bloody.Sounds
+{
+}

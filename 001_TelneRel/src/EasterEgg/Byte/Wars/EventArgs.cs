@@ -1,0 +1,5 @@
+using System;
+
+namespace TelneRel.EasterEgg.Byte.Wars
+{
+}

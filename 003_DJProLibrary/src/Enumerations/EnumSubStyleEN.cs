@@ -1,0 +1,10 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// Sub-style choices.
+/// </summary>
+public enum EnumSubStyleEN
+{
+	Ugly,
+	Normal
+}

@@ -1,0 +1,11 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// How tables are matched.
+/// </summary>
+public enum EnumTableMatch
+{
+	ByName,
+	ByID,
+	Automatic
+}

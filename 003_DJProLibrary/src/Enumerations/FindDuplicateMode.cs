@@ -1,0 +1,11 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// How found duplicates are reported.
+/// </summary>
+public enum FindDuplicateMode
+{
+	Disable,
+	Log,
+	LogAndMessage
+}

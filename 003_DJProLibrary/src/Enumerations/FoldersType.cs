@@ -1,0 +1,11 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// Folder layout choices.
+/// </summary>
+public enum FoldersType
+{
+	OldDJProStructure,
+	NewDJProStructure,
+	STStructure
+}

@@ -1,0 +1,10 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// Order used to pick items.
+/// </summary>
+public enum LookupMode
+{
+	Sequential,
+	Random
+}

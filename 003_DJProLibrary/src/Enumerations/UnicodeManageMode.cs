@@ -1,0 +1,11 @@
+namespace DJProLibrary.Enumerations;
+
+/// <summary>
+/// How Unicode text is stored.
+/// </summary>
+public enum UnicodeManageMode
+{
+	None,
+	Zero3,
+	Base64
+}

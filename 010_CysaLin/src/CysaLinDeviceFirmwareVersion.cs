@@ -1,0 +1,7 @@
+namespace CysaLin
+{
+    public class CysaLinDeviceFirmwareVersion : UpdaterLibrary.DeviceFirmwareVersion
+    {
+        public CysaLinDeviceFirmwareVersion() { }
+    }
+}

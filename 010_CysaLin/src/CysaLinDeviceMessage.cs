@@ -1,0 +1,7 @@
+namespace CysaLin
+{
+    public class CysaLinDeviceMessage : UpdaterLibrary.DeviceMessage
+    {
+        public CysaLinDeviceMessage() { }
+    }
+}

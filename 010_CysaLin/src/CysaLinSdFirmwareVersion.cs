@@ -1,0 +1,7 @@
+namespace CysaLin
+{
+    public class CysaLinSdFirmwareVersion : UpdaterLibrary.DeviceFirmwareVersion
+    {
+        public CysaLinSdFirmwareVersion() { }
+    }
+}

@@ -1,0 +1,7 @@
+namespace CysaLin
+{
+    public class CysaLinSdMessage : UpdaterLibrary.DeviceMessage
+    {
+        public CysaLinSdMessage() { }
+    }
+}
