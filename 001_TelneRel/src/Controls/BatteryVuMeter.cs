@@ -26,7 +26,7 @@ namespace TelneRel.Controls
         private double current = 100;
         private double low = 10;
 
-        private ENUM_ORIENTATION direction = ENUM_ORIENTATION.VERTICAL;
+        private ENUM_ORIENTATION direction = ENUM_ORIENTATION.Vertical;
 
         public Color BorderColor
         {
@@ -285,7 +285,7 @@ namespace TelneRel.Controls
 
                 // The border is 1/25 of the side chosen by Direction. For example, a height of 250
                 // gives 10. A tiny control falls back to 1.
-                float thick = direction == ENUM_ORIENTATION.VERTICAL ? clip.Height / 25 : clip.Width / 25;
+                float thick = direction == ENUM_ORIENTATION.Vertical ? clip.Height / 25 : clip.Width / 25;
                 
                 if(thick <= 0)
                     thick = 1;
@@ -305,7 +305,7 @@ namespace TelneRel.Controls
                     // Segment size along the advance axis. It is the free length after one gap per
                     // tick, divided by the tick count. For example, width 122, thick 2 and 10
                     // ticks give (122 - 2 - 20) / 10 = 10.
-                    float linearSize = direction == ENUM_ORIENTATION.VERTICAL ? (clip.Width - 2 - (thick*ticks))/ticks : (clip.Height -2 - (thick * ticks)) / ticks;
+                    float linearSize = direction == ENUM_ORIENTATION.Vertical ? (clip.Width - 2 - (thick*ticks))/ticks : (clip.Height -2 - (thick * ticks)) / ticks;
 
                     // Truncates to whole segments. For example, range 0-100, Value 45 and 10 ticks
                     // give 4 segments. A partial segment is never drawn.
@@ -319,7 +319,7 @@ namespace TelneRel.Controls
 
                     for(int i = 0; i < level; i++)
                     {
-                        if(direction == ENUM_ORIENTATION.VERTICAL)
+                        if(direction == ENUM_ORIENTATION.Vertical)
                         {
                             fills.Add(new RectangleF(position, thick * 2, linearSize, clip.Height - 1 - (thick * 4)));
                         }

@@ -8,7 +8,6 @@ namespace TelneRel.Controls
     /// Raised when the highlighted dropdown item changes, and once with index -1 when the dropdown
     /// closes.
     /// </summary>
-    public delegate void DropdownItemSelectedEventHandler(object sender, DropdownItemSelectedEventArgs e);
     public class DropdownItemSelectedEventArgs : EventArgs
     {
 

@@ -138,7 +138,7 @@ namespace TelneRel.Forms
             this.sliDistance.MinimumSize = new System.Drawing.Size(16, 16);
             this.sliDistance.Name = "sliDistance";
             this.sliDistance.OnMovingValueChanges = true;
-            this.sliDistance.Orientation = TelneRel.ENUM_ORIENTATION.HORIZONTAL;
+            this.sliDistance.Orientation = TelneRel.ENUM_ORIENTATION.Horizontal;
             this.sliDistance.Size = new System.Drawing.Size(141, 20);
             this.sliDistance.SmallChange = 1;
             this.sliDistance.TabIndex = 1;

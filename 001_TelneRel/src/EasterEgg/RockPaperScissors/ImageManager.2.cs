@@ -8,7 +8,6 @@ namespace TelneRel.EasterEgg.RockPaperScissors
     {
         #region Static Members
 
-        private static Dictionary<string, string> images = null;
 
         /// <summary>
         /// The lookup is filled on first use. An unknown hand, or a table that could not be built,
