@@ -58,7 +58,7 @@ namespace DJProLibrary
             }
             catch (Exception ex)
             {
-                LogFunctions.LogToOutputAndFile("CreateShortcut - Error = " + ex.Message, TelneRel.Logger.ENUM_LogType.LOGERROR);
+                LogFunctions.LogToOutputAndFile("CreateShortcut - Error = " + ex.Message, TelneRel.Logger.ENUM_LogType.ERROR);
             }
             return false;
         }

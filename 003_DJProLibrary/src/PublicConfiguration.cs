@@ -1,4 +1,3 @@
-using TelneRel.Classes;
 using TelneRel.Extensions;
 using TelneRel.Functions.File;
 using TelneRel.INI;

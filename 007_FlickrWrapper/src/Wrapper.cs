@@ -2,7 +2,6 @@ using System.Windows.Forms;
 using System;
 using TelneRel.Functions.SystemInfo;
 using FlickrNet;
-using TelneRel.Math;
 using System.Collections.Generic;
 
 namespace FlickrWrapper

@@ -89,14 +89,14 @@ namespace RESTfulAPITool
             // without showing any window.
             if (args == null || args.Length == 0)
             {
-                TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "No valid arguments found.");
+                TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "No valid arguments found.");
             }
             else
             {
                 CommandLine = String.Join(" ", args);
                 if (String.IsNullOrEmpty(CommandLine))
                 {
-                    TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "The arguments command is invalid.");
+                    TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "The arguments command is invalid.");
                 }
                 else
                 {
@@ -106,7 +106,7 @@ namespace RESTfulAPITool
                     // loop below always runs.
                     if (strArrSplitted == null)
                     {
-                        TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "The command syntax is invalid.");
+                        TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "The command syntax is invalid.");
                     }
                     else
                     {
@@ -128,15 +128,15 @@ namespace RESTfulAPITool
                         // missing one is logged.
                         if (String.IsNullOrEmpty(typeArg))
                         {
-                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "Failed to parse the REST interface type argument.");
+                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "Failed to parse the REST interface type argument.");
                         }
                         else if (String.IsNullOrEmpty(urlArg))
                         {
-                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "Failed to parse the URL argument.");
+                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "Failed to parse the URL argument.");
                         }
                         else if (String.IsNullOrEmpty(AppNameCaller))
                         {
-                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "Failed to parse the caller application name.");
+                            TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "Failed to parse the caller application name.");
                         }
                         else
                         {
@@ -144,7 +144,7 @@ namespace RESTfulAPITool
                             Type interfType = Program.FindType(typeArg);
                             if (interfType == null)
                             {
-                                TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.LOG_ERROR, "Failed to find the REST interface type (" + typeArg + ").");
+                                TelneRel.Logger.LoggerFactory.Instance.AddLog(TelneRel.Logger.ENUM_LogType.ERROR, "Failed to find the REST interface type (" + typeArg + ").");
                             }
                             else
                             {

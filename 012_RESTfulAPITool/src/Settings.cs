@@ -19,7 +19,7 @@ namespace RESTfulAPITool
     {
         private string sFileSettings = String.Empty;
         private string sFileHistory = String.Empty;
-        private HttpFormat _defaultHttpFormat = HttpFormat.XML;
+        private HttpFormat _defaultHttpFormat = HttpFormat.Xml;
         public HttpFormat DefaultHttpFormat
         {
             get { return _defaultHttpFormat; }
@@ -64,7 +64,7 @@ namespace RESTfulAPITool
             // History is named after the caller, for example AppNameCaller "Foo" gives "Foo.xml"
             // in AppFolder. Program must have set the caller name before this runs.
             sFileHistory = Path.Combine(Program.AppFolder, Program.AppNameCaller + ".xml");
-            _defaultHttpFormat = HttpFormat.XML;
+            _defaultHttpFormat = HttpFormat.Xml;
         }
 
         public bool Exists()
@@ -193,7 +193,7 @@ namespace RESTfulAPITool
                 }
                 catch (Exception e)
                 {
-                    LoggerFactory.Instance.AddLog(ENUM_LogType.LOG_ERROR, "Failed to load settings  (" + sFileSettings + "): " + e.Message);
+                    LoggerFactory.Instance.AddLog(ENUM_LogType.ERROR, "Failed to load settings  (" + sFileSettings + "): " + e.Message);
                 }
                 finally
                 {
@@ -248,7 +248,7 @@ namespace RESTfulAPITool
             }
             catch (Exception e)
             {
-                LoggerFactory.Instance.AddLog(ENUM_LogType.LOG_ERROR, "Failed to save settings  (" + sFileSettings + "): " + e.Message);
+                LoggerFactory.Instance.AddLog(ENUM_LogType.ERROR, "Failed to save settings  (" + sFileSettings + "): " + e.Message);
             }
             finally
             {
@@ -370,7 +370,7 @@ namespace RESTfulAPITool
             }
             catch (Exception e)
             {
-                LoggerFactory.Instance.AddLog(ENUM_LogType.LOG_ERROR, "Failed to save history  (" + sFileHistory + "): " + e.Message);
+                LoggerFactory.Instance.AddLog(ENUM_LogType.ERROR, "Failed to save history  (" + sFileHistory + "): " + e.Message);
             }
             finally
             {
@@ -510,7 +510,7 @@ namespace RESTfulAPITool
             }
             catch (Exception e)
             {
-                LoggerFactory.Instance.AddLog(ENUM_LogType.LOG_ERROR, "Failed to load history  (" + sFileHistory + "): " + e.Message);
+                LoggerFactory.Instance.AddLog(ENUM_LogType.ERROR, "Failed to load history  (" + sFileHistory + "): " + e.Message);
             }
             finally
             {

@@ -396,7 +396,7 @@ namespace SHCustomWebSite
 
             // Test has already written the outcome to lblResult. Only failures are logged.
             if (!this.Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.WARN, 
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.WARNING, 
                     this.Name + " test connection failed."));
 
             #endregion cmdTest_Click

@@ -416,7 +416,7 @@ namespace SHDJPro
 
                 step = 3;
 
-                mCommon.DataBaseManager.Action = TelneRel.Data.DbManager.DbAction.ADD;
+                mCommon.DataBaseManager.Action = TelneRel.Data.DbManager.DbAction.Insert;
                 mCommon.DataBaseManager.NewRow();
                 AudioTAGsDJPro audioTAGsDJPro = new AudioTAGsDJPro();
 

@@ -289,7 +289,7 @@ namespace SHDJPro
         {
             // Only failures are logged; the reason stays in lblResult.
             if(!Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.Error, this.Name + " test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
 
         private void chkMsgMedia_CheckedChanged(object sender, EventArgs e)

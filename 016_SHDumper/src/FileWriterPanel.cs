@@ -209,7 +209,7 @@ namespace SHDumper
         {
             // Name here is the control's own Name, not the target name typed in txtName.
             if(!Test())
-                TelneRel.Logger.LoggerFactory.Instance.AddLog(new TelneRel.Logger.STRUCT_Log(DateTime.Now,TelneRel.Logger.ENUM_LogType.LOG_ERROR,Name+" test connection failed."));
+                TelneRel.Logger.LoggerFactory.Instance.AddLog(new TelneRel.Logger.STRUCT_Log(DateTime.Now,TelneRel.Logger.ENUM_LogType.ERROR,Name+" test connection failed."));
         }
         #endregion
     }

@@ -11,7 +11,6 @@ using System.Xml.Linq;
 using SocialHubLibrary;
 
 using TelneRel;
-using TelneRel.Functions.Sorting;
 using TelneRel.Functions.Date;
 
 namespace SHDumperFolder {

@@ -232,7 +232,7 @@ namespace SHEmail {
             // Any false result is logged as a failed connection, including a test stopped by an
             // empty required field.
             if (!Test()) {
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.LOGTYPE_ERROR, this.Name + " test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
 			}
 		}
     }

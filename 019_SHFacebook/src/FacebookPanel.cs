@@ -334,7 +334,7 @@ namespace SHFacebook
             // Test already shows the reason in the panel. Here only a failure is logged, without
             // the reason.
             if (!Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.Error, this.Name +" test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name +" test connection failed."));
         }
 
         #endregion Private Methods

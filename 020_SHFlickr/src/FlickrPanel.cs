@@ -208,7 +208,7 @@ namespace SHFlickr
         private void cmdTest_Click(object sender, EventArgs e)
         {
             // Only failures are logged. Test has already shown the reason in lblResult.
-            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.Error, this.Name + " test connection failed."));
+            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
 
     }

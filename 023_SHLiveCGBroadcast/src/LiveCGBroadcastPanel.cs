@@ -178,7 +178,7 @@ namespace SHLiveCGBroadcast
         {
             // Validation failures are logged too, not just network failures.
             if(!Test())
-            LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.LT_ERROR,this.Name+ " test connection failed."));;
+            LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR,this.Name+ " test connection failed."));;
         }
         #endregion
 

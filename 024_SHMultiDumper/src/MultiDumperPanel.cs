@@ -243,7 +243,7 @@ namespace SHMultiDumper
         private void cmdTest_Click(object sender, EventArgs e)
         {
             bool flag = Test();
-            if (!flag) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.LT_Error, this.Name + " test connection failed."));
+            if (!flag) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
         #endregion
     }

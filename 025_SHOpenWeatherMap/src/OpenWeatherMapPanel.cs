@@ -254,7 +254,7 @@ namespace SHOpenWeatherMap
             // The failure is logged as a warning under this control's Name.
             if (!Test()) // test
                 LoggerFactory.Instance.AddLog(
-                    new STRUCT_Log(System.DateTime.Now, ENUM_LogType.LOG_WARNING, Name + " test connection failed."));
+                    new STRUCT_Log(System.DateTime.Now, ENUM_LogType.WARNING, Name + " test connection failed."));
         }
         private void cmdAddFields_Click(object sender, EventArgs e)
         {

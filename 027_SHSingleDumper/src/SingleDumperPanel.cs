@@ -358,7 +358,7 @@ namespace SHSingleDumper
         {
             // check the folder and permission on it
             if (!Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.LOG_ERR, this.Name + " test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
 
         #endregion

@@ -338,7 +338,7 @@ namespace SHSkype
         {
             // Only failures are logged. The entry uses the control's Name, not the source name.
             if (!Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.LT_ERROR, Name + " test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, Name + " test connection failed."));
         }
 
         #endregion        

@@ -346,7 +346,7 @@ namespace SHSms
         private void CheckSignal()
         {
             if (!this.Test())
-                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.Error, this.Name + " test connection failed."));
+                LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
 
         private void ResetSignal()

@@ -189,7 +189,7 @@ namespace SHTigerShark
         private void cmdTest_Click(object sender, EventArgs e)
         {
             // Failures are logged only when the test comes from the button.
-            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ENUM_LOGTYPE__ERROR, this.Name + " test connection failed."));
+            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
         #endregion
     }

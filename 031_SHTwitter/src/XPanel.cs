@@ -2,8 +2,6 @@ using System;
 using System.Windows.Forms;
 using TwitterWrapper;
 using TelneRel;
-using TelneRel.Dialog;
-using TelneRel.Enums;
 using TelneRel.Functions;
 using TelneRel.Logger;
 using TelneRel.Forms;
@@ -276,7 +274,7 @@ namespace SHTwitter
         {
             // A failed test is written to the log as an Exception entry, tagged with this
             // control's Name.
-            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(System.DateTime.Now, ENUM_LogType.Exception, this.Name + " test connection failed."));
+            if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(System.DateTime.Now, ENUM_LogType.EXCEPTION, this.Name + " test connection failed."));
         }
 
         private void TranslateDisplayName(string text)

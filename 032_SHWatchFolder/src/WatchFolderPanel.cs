@@ -351,7 +351,7 @@ namespace SHWatchFolder
 		private void cmdTest_Click(object sender, EventArgs e)
 		{
 			// Only failures are logged. Test itself writes the message shown to the user.
-			if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.Warning, this.Name + " test connection failed."));
+			if (!Test()) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.WARNING, this.Name + " test connection failed."));
 		}
 
 		/// <summary>

@@ -228,7 +228,7 @@ namespace SHWhatsApp
         void cmdTest_Click(object sender, EventArgs e)
         {
             // Only failures are logged. The reason is already shown in lblResult.
-            if(Test() != true) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ltError, this.Name + " test connection failed."));
+            if(Test() != true) LoggerFactory.Instance.AddLog(new STRUCT_Log(DateTime.Now, ENUM_LogType.ERROR, this.Name + " test connection failed."));
         }
 
         #endregion

@@ -9,7 +9,6 @@ using System.IO;
 
 using TelneRel;
 using TelneRel.Logger;
-using TelneRel.Functions.ForReflection;
 using TelneRel.Functions.File;
 using TelneRel.Functions.SystemInfo;
 
@@ -396,7 +395,7 @@ namespace SocialHubLibrary
             }
             catch (Exception ex)
             {
-                LoggerFactory.Instance.AddLog(ENUM_LogType.ELL_FATAL, string.Format("Attachments files can't be deleted: {0}", ex.Message)); 
+                LoggerFactory.Instance.AddLog(ENUM_LogType.EXCEPTION, string.Format("Attachments files can't be deleted: {0}", ex.Message)); 
             }
         }
         #endregion Public Methods

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 
 using TelneRel;
-using TelneRelExtended;
 
 namespace SocialHubLibrary
 {

@@ -5,7 +5,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading.Tasks;
 
-using TelneRel.Functions.Assembly;
+using TelneRel.Reflection;
 using TelneRel.Functions.File;
 
 namespace SocialHubLibrary
@@ -68,7 +68,7 @@ namespace SocialHubLibrary
                         continue;
                     // Native DLLs in the same folders are filtered out before Assembly.LoadFrom,
                     // which would throw on them.
-                    if (!LibAssembly.IsDotNetAssembly(sAssembly)) 
+                    if (!AssemblyHelper.IsDotNetAssembly(sAssembly)) 
                         continue;
                     // Excluded libraries are never loaded into the process.
                     if (IsNotReflected(sAssembly))
@@ -163,7 +163,7 @@ namespace SocialHubLibrary
                 {
                     if (!File.Exists(sAssembly))
                         continue;
-                    if (!LibAssembly.IsDotNetAssembly(sAssembly))
+                    if (!AssemblyHelper.IsDotNetAssembly(sAssembly))
                         continue;
                     if (IsNotReflected(sAssembly))
                         continue;

@@ -4,9 +4,6 @@ using System.Linq;
 using System.Text;
 
 #region "using libraries"
-using TelneRel.Element;
-using TelneRel.Network.Mail;
-using TelneRel.Tools;
 #endregion
 
 namespace SocialHubLibrary

@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO.Ports;
-using TelneRel.Files;
 using TelneRel.Functions;
-using TelneRel.Functions.Classes;
 using TelneRel.Functions.SystemInfo;
 using TelneRel.Logger;
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO.Ports;
-using TelneRel.Files;
 using TelneRel.Functions;
 using TelneRel.Functions.IO.Socket;
 using TelneRel.Functions.SystemInfo;

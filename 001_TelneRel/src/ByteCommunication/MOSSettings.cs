@@ -1,7 +1,6 @@
 using System;
 using TelneRel.Logger;
 using TelneRel.Functions;
-using TelneRel.Functions.Classes;
 namespace TelneRel.ByteCommunication
 {
     /// <summary>

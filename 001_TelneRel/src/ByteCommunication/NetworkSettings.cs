@@ -2,7 +2,6 @@ using System;
 using System.Net.Sockets;
 using TelneRel.Logger;
 using TelneRel.Functions;
-using TelneRel.Functions.Classes;
 namespace TelneRel.ByteCommunication
 {
     public class NetworkSettings : IChannelSettings, ICloneable

@@ -3,7 +3,6 @@ using Syst = System;
 using System.Drawing;
 using System.Windows.Forms;
 using Koolkit = ComponentFactory.Krypton.Toolkit;
-using TelneRel.Drawing;
 using TelneRel.Functions.Drawing;
 
 namespace TelneRel.Controls

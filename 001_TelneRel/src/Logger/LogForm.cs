@@ -6,7 +6,6 @@ using System.Collections.Generic;
 using ComponentFactory.Krypton.Toolkit;
 
 using TelneRel.Forms;
-using TelneRel.Translate;
 
 namespace TelneRel.Logger
 {

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 
 using ComponentFactory.Krypton.Toolkit;
 
-using TelneRel.IO;
 using TelneRel.Forms;
 
 namespace TelneRel.Logger

@@ -10,10 +10,8 @@ using System.Windows.Forms;
 using TelneRel.Data;
 using TelneRel.Extensions;
 using TelneRel.Functions;
-using TelneRel.Graphics;
 using TelneRel.INI;
 using TelneRel.Logger;
-using TelneRel.TAG;
 using DJProLibrary.Classes;
 using DJProLibrary.Data.Inherited;
 
@@ -120,7 +118,7 @@ namespace DJProLibrary.Data
             InitParams();
             DatabasePath = Config.DataBaseFolder;
 
-            LoggerFactory.Instance.AddLog(ENUM_LogType.Trace, "DatabasePath = " + DatabasePath);
+            LoggerFactory.Instance.AddLog(ENUM_LogType.DEBUG, "DatabasePath = " + DatabasePath);
 
             // Any failure while opening or loading is swallowed. InitCommon still goes on to
             // logging, so Categories, Tables and MusicSources can stay null after it returns.
@@ -131,7 +129,7 @@ namespace DJProLibrary.Data
                 // when it appears after the first character of the path.
                 if (DatabasePath.IndexOf("SQL SERVER", 0, StringComparison.InvariantCultureIgnoreCase) > 0)
                 {
-                    LoggerFactory.Instance.AddLog(ENUM_LogType.Trace, "SQL Server detected");
+                    LoggerFactory.Instance.AddLog(ENUM_LogType.DEBUG, "SQL Server detected");
                     DataBaseManager.SetDbEngineType(DbManagerDJPro.DataBaseEngineType.SQLServer);
                 }
 
@@ -245,7 +243,7 @@ namespace DJProLibrary.Data
             db = DataBaseManager.Clone();
             db.DataTable = DataBaseManager.LoadTableToDataTable("CANFONTI");
             System.Collections.Generic.Dictionary<string, string> fields = new System.Collections.Generic.Dictionary<string, string>();
-            db.Action = TelneRel.Data.DbManager.DbAction.SelectWithFilter;
+            db.Action = TelneRel.Data.DbManager.DbAction.Read;
             db.FillDataUID(ref fields);
             // newCode must be at least 10 characters long. The first 7 are the disc code and the
             // next 3 are the track, otherwise Substring throws.
@@ -560,7 +558,7 @@ namespace DJProLibrary.Data
         /// <param name="message"></param>
         public void LogToFile(string message)
         {
-            LogToFile(ENUM_LogType.Info, message);
+            LogToFile(ENUM_LogType.INFO, message);
         }
 
         /// <summary>
@@ -588,7 +586,7 @@ namespace DJProLibrary.Data
 
         private void DataBaseManager_OnError(Exception ex)
         {
-            LogToFile(ENUM_LogType.Errors, "DataBaseManager_OnError: " + ex.Message);
+            LogToFile(ENUM_LogType.ERROR, "DataBaseManager_OnError: " + ex.Message);
             // Errors are always logged. A dialog is shown only when mRaiseErrors is set.
             if (!mRaiseErrors) return;
             MessageBox.Show(ex.Message, AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Warning);

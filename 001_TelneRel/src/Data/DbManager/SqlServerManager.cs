@@ -8,7 +8,6 @@ using System.Data.SqlClient;
 using System.Linq;
 using System.Text;
 using TelneRel.Extensions;
-using TelneRel.General;
 
 namespace TelneRel.Data.DbManager
 {

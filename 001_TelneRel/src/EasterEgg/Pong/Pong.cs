@@ -4,7 +4,6 @@ namespace TelneRel.EasterEgg.Pong {
     using System.Windows.Forms;
     using System.Drawing;
     using TelneRel;
-    using TelneRel.Collections;
     using TelneRel.ScreenCapture;                  // ScreenCapture
 
     /// <summary>

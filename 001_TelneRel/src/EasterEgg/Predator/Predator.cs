@@ -6,7 +6,6 @@ namespace TelneRel.EasterEgg.Predator {
     using System.Text;
     using System.Windows.Forms;
     using TelneRel;                                // ImageHelper
-    using TelneRel.Collections;
     using TelneRel.ScreenCapture;                  // ScreenCapture
 
     /// <summary>

@@ -1,5 +1,3 @@
-using TelneRel.Drawing;
-using TelneRel.Graphics;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

@@ -63,7 +63,7 @@ namespace DJProLibrary.Databases.Inherited
         {
             switch(Odbm.Action)
             {
-                case DbManager.DbAction.doNew:
+                case TelneRel.Data.DbManager.DbAction.Insert:
                     string code = "";
                     code = AssignNewCode(Odbm.Table);
                     // Add throws if the caller already put CODICE into the dictionary for a new
@@ -72,8 +72,8 @@ namespace DJProLibrary.Databases.Inherited
                     Odbm.SetValue("CODICE", code);
                     code = null;
                     break;
-                case DbManager.DbAction.doUpdate:
-                case DbManager.DbAction.doDelete:
+                case TelneRel.Data.DbManager.DbAction.Modify:
+                case TelneRel.Data.DbManager.DbAction.Delete:
                     if(!dictionary.ContainsKey("CODICE"))
                         dictionary.Add("CODICE", Odbm.GetValue("CODICE"));
                     break;

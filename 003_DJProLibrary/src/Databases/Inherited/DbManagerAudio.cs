@@ -62,15 +62,15 @@ namespace DJProLibrary.Databases.Inherited
         {
             switch(Odbm.Action)
             {
-                case DbManager.DbAction.doNew:
+                case TelneRel.Data.DbManager.DbAction.Insert:
                     string code = "";
                     code = AssignNewCode(Odbm.Table);
                     dictionary.Add("CODICE", code);
                     Odbm.SetValue("CODICE", code);
                     code = null;
                     break;
-                case DbManager.DbAction.doUpdate:
-                case DbManager.DbAction.doDelete:
+                case TelneRel.Data.DbManager.DbAction.Modify:
+                case TelneRel.Data.DbManager.DbAction.Delete:
                     if(!dictionary.ContainsKey("CODICE"))
                         dictionary.Add("CODICE", Odbm.GetValue("CODICE"));
                     break;

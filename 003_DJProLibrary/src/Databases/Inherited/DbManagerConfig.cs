@@ -61,7 +61,7 @@ namespace DJProLibrary.Databases.Inherited
         {
             switch(Odbm.Action)
             {
-                case DbManager.DbAction.doNew:
+                case TelneRel.Data.DbManager.DbAction.Insert:
                     if(dictionary.ContainsKey("FONTE"))
                         return;
                     string code = "";
@@ -70,8 +70,8 @@ namespace DJProLibrary.Databases.Inherited
                     Odbm.SetValue("FONTE", code);
                     code = null;
                     break;
-                case DbManager.DbAction.doUpdate:
-                case DbManager.DbAction.doDelete:
+                case TelneRel.Data.DbManager.DbAction.Modify:
+                case TelneRel.Data.DbManager.DbAction.Delete:
                     if(!dictionary.ContainsKey("FONTE"))
                         dictionary.Add("FONTE", Odbm.GetValue("FONTE"));
                     break;

@@ -70,7 +70,7 @@ namespace DJProLibrary.Databases.Inherited {
                     }
                     sCode = null;
                     break;
-                case TelneRel.Data.DbManager.DbAction.Update:
+                case TelneRel.Data.DbManager.DbAction.Modify:
                 case TelneRel.Data.DbManager.DbAction.Delete:
                     // Update and Delete need the full GIORNO, ORA, CODICE key for GetSQLAndCode;
                     // missing parts are taken from the current record.

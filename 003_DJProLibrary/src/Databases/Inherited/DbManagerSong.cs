@@ -47,7 +47,7 @@ namespace DJProLibrary.Databases.Inherited
         {
             switch (Odbm.Action)
             {
-                case DbAction.EditAdding:
+                case DbAction.Insert:
                     string uid = "";
                     // A new record gets a fresh disc code and always track 1. The pair is written
                     // both to the dictionary and to the edit buffer, so the WHERE clause and the
@@ -62,8 +62,8 @@ namespace DJProLibrary.Databases.Inherited
                     uid = null;
                     break;
 
-                case DbAction.EditRemoving:
-                case DbAction.EditModifying:
+                case DbAction.Delete:
+                case DbAction.Modify:
                     // For edits and removals, values the caller already supplied take precedence
                     // over the ones in the current record.
                     if (!dictionary.ContainsKey("CODICEDISC"))
@@ -109,7 +109,7 @@ namespace DJProLibrary.Databases.Inherited
             Odbm.SetValue("ORARIO", ampObj.orario);
             Odbm.SetValue("FILEGRAFIC", ampObj.filegrafic);
             // The insertion date is set only when adding, so edits keep the original date.
-            if (Odbm.Action == DbAction.EditAdding)
+            if (Odbm.Action == DbAction.Insert)
                 Odbm.SetValue("DATAINS", DateTime.Now.ToString());
             // LASTCHANGE is stored as an OLE Automation date number, while DATAINS is stored as
             // date text.
