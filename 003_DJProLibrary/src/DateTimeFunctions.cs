@@ -237,7 +237,7 @@ namespace DJProLibrary
         /// <returns></returns>
         public static string FormatHHMMSSNoSep(string text)
         {
-            text = StringFunctions.GetOnlyNumbers(text);
+            text = text.ExtractNumbers();
             text = text.PadLeft(6, '0');
             return text;
        }

@@ -2304,16 +2304,16 @@ namespace TelneRel.Controls
 
 			Cursor c = null;
 
-			c = LoadCursor(Resources.EditorCursors.CropLeft);
+			c = LoadCursor(EditorCursors.CropLeft);
 			if(c != null) crops.Add(c);
 
-			c = LoadCursor(Resources.EditorCursors.CropUp);
+			c = LoadCursor(EditorCursors.CropUp);
 			if(c != null) crops.Add(c);
 
-			c = LoadCursor(Resources.EditorCursors.CropRight);
+			c = LoadCursor(EditorCursors.CropRight);
 			if(c != null) crops.Add(c);
 
-			c = LoadCursor(Resources.EditorCursors.CropDown);
+			c = LoadCursor(EditorCursors.CropDown);
 			if(c != null) crops.Add(c);
 
 			c = null;
