@@ -380,7 +380,7 @@ namespace SHWatchFolder
                         String.Format(Translator.Instance.T("{0} watch folder request error. Exception: {1}."), this.Name, exMessage),
                         "WATCHFOLDER CHECKING FAILED",
                         DateTime.Now,
-                        Logger.ENUM_LogType.ERROR));
+                        ENUM_LogType.ERROR));
                 }
                 else
                 {
@@ -450,7 +450,7 @@ namespace SHWatchFolder
             }
             catch(Exception ex)
             {
-                base.LaunchPluginStatusChanged(new Status(ex.Message, "WATCH FOLDER CHECKING FAILED", DateTime.Now, Logger.ENUM_LogType.ERROR));
+                base.LaunchPluginStatusChanged(new Status(ex.Message, "WATCH FOLDER CHECKING FAILED", DateTime.Now, ENUM_LogType.ERROR));
             }
             finally
             {
@@ -553,7 +553,7 @@ namespace SHWatchFolder
             }
             catch(Exception ex)
             {
-                base.LaunchPluginStatusChanged(new Status(this.Name + " - " + ex.Message, "WATCH FOLDER SENDING FAILED", DateTime.Now, Logger.ENUM_LogType.ERROR));
+                base.LaunchPluginStatusChanged(new Status(this.Name + " - " + ex.Message, "WATCH FOLDER SENDING FAILED", DateTime.Now, ENUM_LogType.ERROR));
             }
         }
 

@@ -304,7 +304,7 @@ namespace SocialHubLibrary
 
             SetUnread();
 
-            SystemInfo.LibSystem.ShortWaitMsec(1);
+            TelneRel.Functions.SystemInfo.LibSystem.ShortWaitMsec(1);
         }
 
         protected void LaunchStarted()

@@ -86,7 +86,7 @@ namespace SocialHubLibrary {
 
 			xNode = xmlElem.GetElementsByTagName("IsAutomatic").Item(0);
 			if (xNode != null)
-				if (VBLikeFunction.VBLikeFunction.IsNumeric(xNode.InnerText))
+				if (TelneRel.VBLikeFunction.VBLikeFunction.IsNumeric(xNode.InnerText))
 					_cross.IsAutomatic = Convert.ToBoolean(Convert.ToInt32(xNode.InnerText));
 
 			xNode = xmlElem.GetElementsByTagName("CrossSource").Item(0);

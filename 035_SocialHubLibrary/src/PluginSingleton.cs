@@ -217,7 +217,7 @@ namespace SocialHubLibrary
             string sPath = string.Empty;
 
             // Visit Windows release like Windows 8, Windows 7 and Windows Vista
-            if (Environment.OSVersion.Version.Major >= 6)
+            if (Environment.OSVersion.Platform == PlatformID.Win32NT && Environment.OSVersion.Version.Major >= 6)
             {
                 IntPtr pPath;
                 // The returned string is allocated by the shell and must be freed with CoTaskMem,
@@ -232,9 +232,8 @@ namespace SocialHubLibrary
             // Retro-Compatibility
             if (string.IsNullOrEmpty(sPath))
             {
-                // Fallback: the parent of the Documents folder, usually the user profile, plus
-                // "Downloads".
-                sPath = Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.Personal));
+                // Fallback: the user profile (the home folder off Windows), plus "Downloads".
+                sPath = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile);
                 sPath = Path.Combine(sPath, "Downloads");
                 // Create it, for precaution
                 try
