@@ -210,10 +210,15 @@ namespace SHWatchFolder
             {
                 //Launches.
                 if (callback == null) callback = new WatchFolderCallback(WatchFolderAsyncResult);
-                // If the check cannot be queued, the flag drops back to false and the next tick
-                // retries.
-                bIsRunning = GetFilesAsync(new TimeSpan(0, 1, 0), callback);
-                this.IsDownloading = bIsRunning;
+                // Both flags are set before the check is queued, because a quick check can end,
+                // and clear them, before GetFilesAsync returns. If the check cannot be queued, the
+                // flags drop back to false and the next tick retries.
+                this.IsDownloading = true;
+                if (!GetFilesAsync(new TimeSpan(0, 1, 0), callback))
+                {
+                    bIsRunning = false;
+                    this.IsDownloading = false;
+                }
             }
             catch
             {
