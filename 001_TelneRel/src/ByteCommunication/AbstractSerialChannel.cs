@@ -63,6 +63,10 @@ namespace TelneRel.ByteCommunication
                 serialPort.Open();
                 serialPort.DiscardInBuffer();
                 serialPort.DiscardOutBuffer();
+                // Mono's SerialPort never raises DataReceived: there a thread watches the port
+                // and hands arriving bytes to the same handler.
+                if (Type.GetType("Mono.Runtime") != null)
+                    new System.Threading.Thread(WatchPort) { IsBackground = true }.Start(serialPort);
             }
             catch (Exception e)
             {
@@ -207,6 +211,23 @@ namespace TelneRel.ByteCommunication
         private void serialPort_DataReceived(object sender, SerialDataReceivedEventArgs e)
         {
             AnalyzeSerialPortData();
+        }
+
+        private void WatchPort(object port)
+        {
+            SerialPort watched = (SerialPort)port;
+            try
+            {
+                while (watched == serialPort && watched.IsOpen)
+                {
+                    if (watched.BytesToRead > 0) AnalyzeSerialPortData();
+                    System.Threading.Thread.Sleep(10);
+                }
+            }
+            catch (Exception)
+            {
+                // The port was closed while it was being read.
+            }
         }
 
         /// <summary>

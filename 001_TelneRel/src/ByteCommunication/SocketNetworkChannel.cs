@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO.Ports;
 using TelneRel.Functions;
-using TelneRel.Functions.IO.Socket;
 using TelneRel.Functions.SystemInfo;
 using TelneRel.Logger;
 using TelneRel.Network;
