@@ -160,6 +160,8 @@ namespace RESTfulAPITool
                                 string logFolder = Path.Combine(AppFolder, "Logs");
                                 if (!Directory.Exists(logFolder))
                                     Directory.CreateDirectory(logFolder);
+                                TelneRel.Logger.LoggerFactory.Instance.RootFolder = logFolder;
+                                TelneRel.Logger.LoggerFactory.Instance.FileRootName = AppName;
 
                                 // The settings file is shared by all callers, while history goes
                                 // to a separate file named after the caller.

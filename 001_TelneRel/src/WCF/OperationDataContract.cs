@@ -149,7 +149,7 @@ namespace TelneRel.WCF
             int methodstart = -1;
             if (pos < 0)
             {
-                methodstart = OriginalUriPath.LastIndexOf(System.IO.Path.AltDirectorySeparatorChar);
+                methodstart = OriginalUriPath.LastIndexOf('/');
                 if (methodstart < 0)
                     Operation = OriginalUriPath;
                 else
@@ -157,7 +157,7 @@ namespace TelneRel.WCF
             }
             else
             {
-                methodstart = OriginalUriPath.LastIndexOf(System.IO.Path.AltDirectorySeparatorChar, pos);
+                methodstart = OriginalUriPath.LastIndexOf('/', pos);
                 // The operation is the segment between the last '/' before '?' and the '?' itself.
                 // For "api/users/get?id={id}" it is "get". With no '/', methodstart is -1, so the
                 // segment starts at index 0.
