@@ -7,6 +7,7 @@ using Xunit;
 
 namespace BackEnd.Tests.TelneRel
 {
+    [Collection("LoggerFactory")]
     public class LoggerTests
     {
         [Fact]

@@ -5,7 +5,7 @@ using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using System.Diagnostics.CodeAnalysis;
 
-using TelneRel.UserAuthentication;
+using UserAuthentication;
 
 #endregion
 

@@ -1,0 +1,61 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Windows.Forms;
+using ComponentFactory.Krypton.Toolkit;
+using TelneRel.Logger;
+using UserAuthentication;
+
+namespace TelneRel.Example
+{
+    /// <summary>
+    /// A program using TelneRel: it logs into a Logs folder beside itself, shows its log, and adds
+    /// and signs in the users of its local user store.
+    /// </summary>
+    internal static class Program
+    {
+        [STAThread]
+        private static void Main()
+        {
+            Application.EnableVisualStyles();
+            AbstractLogger logger = LoggerFactory.Instance;
+            logger.RootFolder = Path.Combine(Application.StartupPath, "Logs");
+            logger.FileRootName = "Example";
+            logger.Application = "Example";
+            logger.EnumToLog = 0x1FF - AbstractLogger.DefaultEnumType;
+            Directory.CreateDirectory(logger.RootFolder);
+
+            KryptonForm form = new KryptonForm { Text = "TelneRel example", ClientSize = new Size(240, 10) };
+            FlowLayoutPanel buttons = new FlowLayoutPanel { Dock = DockStyle.Fill, FlowDirection = FlowDirection.TopDown };
+            form.Controls.Add(buttons);
+            Action<string, Action> add = (text, click) =>
+            {
+                KryptonButton button = new KryptonButton { Text = text, Width = 220 };
+                button.Click += (s, e) => click();
+                buttons.Controls.Add(button);
+                form.ClientSize = new Size(240, buttons.Controls.Count * 31 + 8);
+            };
+
+            add("Log some lines", () =>
+            {
+                logger.AddLog(ENUM_LogType.INFO, "Program started");
+                logger.AddLog(ENUM_LogType.WARNING, "Disk almost full");
+                logger.AddLog(ENUM_LogType.ERROR, "Device not found");
+                logger.AddLog(ENUM_LogType.DEBUG, "Tick", "Scheduler");
+            });
+            add("Log viewer", () => logger.ShowInfoForm("Example log", false));
+            add("Add user", () =>
+            {
+                using (frmAddUser dlg = new frmAddUser { AuthEntries = AuthenticationManager.Instance.Configuration.AuthEntries })
+                    if (dlg.ShowDialog(form) == DialogResult.OK) AuthenticationManager.Instance.AddLocalUser(dlg.User, dlg.Pass);
+            });
+            add("Login", () =>
+            {
+                using (frmLogin dlg = new frmLogin())
+                    if (dlg.ShowDialog(form) == DialogResult.OK)
+                        logger.AddLog(ENUM_LogType.INFO, "Signed in: " + AuthenticationManager.Instance.LoggedUser.Username);
+            });
+            Application.Run(form);
+        }
+    }
+}
