@@ -6,6 +6,8 @@ using ComponentFactory.Krypton.Toolkit;
 using TelneRel.Logger;
 using UserAuthentication;
 
+[assembly: TelneRel.AssemblyFirstReleaseDate("2024")]
+
 namespace TelneRel.Example
 {
     /// <summary>
@@ -55,6 +57,30 @@ namespace TelneRel.Example
                     if (dlg.ShowDialog(form) == DialogResult.OK)
                         logger.AddLog(ENUM_LogType.INFO, "Signed in: " + AuthenticationManager.Instance.LoggedUser.Username);
             });
+            add("About box", () => TelneRel.Forms.About.Show("About", "TelneRel example", "2024", "1.0", "\nExample notes.", null));
+            add("Splash", () =>
+            {
+                TelneRel.Forms.SplashForm splash = new TelneRel.Forms.SplashForm { Caption = "TelneRel example" };
+                splash.AsyncShow();
+                for (int i = 0; i <= 100; i += 25)
+                {
+                    splash.AsyncShowProgress("Loading " + i + "%", i);
+                    TelneRel.Functions.SystemInfo.LibSystem.ShortWaitMsec(400);
+                }
+                splash.AsyncClose();
+            });
+            add("Font dialog", () =>
+            {
+                using (TelneRel.Forms.FontDialog dlg = new TelneRel.Forms.FontDialog())
+                    if (dlg.ShowDialog(form) == DialogResult.OK) logger.AddLog(ENUM_LogType.INFO, "Font: " + dlg.Font);
+            });
+            foreach (Control combo in new Control[] { new TelneRel.Controls.ComboAngle(), new TelneRel.Controls.ComboShadow(),
+                new TelneRel.Controls.ComboNumericSlider(), new TelneRel.Controls.ComboContentAlignments() })
+            {
+                combo.Width = 220;
+                buttons.Controls.Add(combo);
+                form.ClientSize = new Size(240, form.ClientSize.Height + 28);
+            }
             Application.Run(form);
         }
     }

@@ -50,7 +50,6 @@ namespace ComponentFactory.Krypton.Toolkit
             View.Image = _image;
             View.Visible = _visible;
             View.Enabled = _enabled != ButtonEnabled.False;
-            View.Parent?.PerformLayout();
         }
     }
 
@@ -59,41 +58,25 @@ namespace ComponentFactory.Krypton.Toolkit
     public class ButtonSpecHeaderGroup : ButtonSpec { }
 
     /// <summary>
-    /// The button specs of one control: adding a spec puts its button on the control's right. A header group hosts
-    /// the buttons in its heading bar; a text or combo box gets them laid over its right end, in its parent.
+    /// The button specs of one control: adding a spec puts its button on the control's right end
+    /// (a header group's, in its heading bar).
     /// </summary>
     public class ButtonSpecCollection<T> : Collection<T> where T : ButtonSpec
     {
         private readonly Control _owner;
         private readonly Func<Rectangle> _strip;
 
-        /// <param name="strip">Where the buttons go, in the owner's client area; null lays them over the owner itself.</param>
+        /// <param name="strip">Where the buttons go in the owner's client area; null for all of it.</param>
         public ButtonSpecCollection(Control owner, Func<Rectangle> strip = null)
         {
             _owner = owner;
-            _strip = strip;
+            _strip = strip ?? (() => Rectangle.Inflate(owner.ClientRectangle, -1, -1));
             owner.Resize += (s, e) => Layout();
-            if (strip != null) return;
-            owner.LocationChanged += (s, e) => Layout();
-            owner.VisibleChanged += (s, e) => Layout();
-            owner.ParentChanged += (s, e) =>
-            {
-                foreach (T spec in this)
-                    if (spec.View != null) Host(spec.View);
-                Layout();
-            };
         }
 
         public void AddRange(T[] specs)
         {
             foreach (T spec in specs) Add(spec);
-        }
-
-        private void Host(SpecView view)
-        {
-            Control host = _strip != null ? _owner : _owner.Parent;
-            view.Parent?.Controls.Remove(view);
-            host?.Controls.Add(view);
         }
 
         protected override void InsertItem(int index, T item)
@@ -102,14 +85,14 @@ namespace ComponentFactory.Krypton.Toolkit
             item.View = new SpecView();
             item.View.Click += (s, e) => item.PerformClick();
             item.Update();
-            Host(item.View);
+            _owner.Controls.Add(item.View);
             Layout();
         }
 
         protected override void RemoveItem(int index)
         {
             T item = this[index];
-            item.View?.Parent?.Controls.Remove(item.View);
+            if (item.View != null) _owner.Controls.Remove(item.View);
             item.View = null;
             base.RemoveItem(index);
         }
@@ -117,14 +100,12 @@ namespace ComponentFactory.Krypton.Toolkit
         /// <summary>Lines the buttons up from the right end of their strip.</summary>
         internal void Layout()
         {
-            Rectangle strip = _strip != null ? _strip() : Rectangle.Inflate(_owner.Bounds, -2, -2);
-            int right = strip.Right - 1;
+            Rectangle strip = _strip();
+            int right = strip.Right;
             for (int i = Count - 1; i >= 0; i--)
             {
                 SpecView view = this[i].View;
-                if (view == null) continue;
-                if (_strip == null) view.Visible = _owner.Visible && this[i].Visible;
-                if (!view.Visible) continue;
+                if (view == null || !view.Visible) continue;
                 int size = Math.Max(12, strip.Height);
                 int width = Math.Max(size, TextRenderer.MeasureText(view.Text, view.Font).Width + 6);
                 view.Bounds = new Rectangle(right - width, strip.Y + (strip.Height - size) / 2, width, size);

@@ -21,6 +21,15 @@ namespace ComponentFactory.Krypton.Toolkit
         public PaletteContent StateNormal { get; } = new PaletteContent();
 
         protected virtual void OnPaletteChanged(EventArgs e) { Invalidate(); }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            // The short text is drawn in the font and colour set on StateCommon, when there are.
+            PaletteContentText text = StateCommon.ShortText;
+            if (text.Font != null && !text.Font.Equals(Font)) Font = text.Font;
+            if (!text.Color1.IsEmpty && text.Color1 != ForeColor) ForeColor = text.Color1;
+            base.OnPaint(e);
+        }
     }
 
     public class KryptonLinkLabel : KryptonLabel

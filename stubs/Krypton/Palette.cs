@@ -23,6 +23,7 @@ namespace ComponentFactory.Krypton.Toolkit
     public class KryptonColorTable : ProfessionalColorTable
     {
         public virtual Color MenuItemText { get { return SystemColors.MenuText; } }
+        public override Color ButtonCheckedGradientMiddle { get { return SystemColors.Highlight; } }
     }
 
     public class PaletteBack

@@ -27,7 +27,7 @@ namespace TelneRel.API
         public struct RECT { public int left, top, right, bottom; }
 
         [StructLayout(LayoutKind.Sequential)]
-        public struct POINT { public int x, y; }
+        public struct POINT { public int X, Y; }
 
         [StructLayout(LayoutKind.Sequential)]
         public struct NMHDR { public IntPtr hwndFrom; public IntPtr idFrom; public int code; }

@@ -40,6 +40,18 @@ namespace TelneRel.Controls
     private Color _gradientMiddleColor;
     private Color _textColor;
 
+    public FontSkinListBox()
+    {
+      // The rows are drawn and measured by the handlers below, in the global palette's colors.
+      _palette = KryptonManager.CurrentGlobalPalette;
+      _paletteRedirect = new PaletteRedirect();
+      InitColors();
+      ListBox.DrawMode = DrawMode.OwnerDrawVariable;
+      ListBox.MeasureItem += OnMeasureItem;
+      ListBox.DrawItem += OnDrawItem;
+      AddItems();
+    }
+
 		public string ExampleText
 		{
 			  get
