@@ -74,6 +74,7 @@ namespace TelneRel.Example
                 using (TelneRel.Forms.FontDialog dlg = new TelneRel.Forms.FontDialog())
                     if (dlg.ShowDialog(form) == DialogResult.OK) logger.AddLog(ENUM_LogType.INFO, "Font: " + dlg.Font);
             });
+            add("Toolbox controls", () => new ControlsForm().Show(form));
             foreach (Control combo in new Control[] { new TelneRel.Controls.ComboAngle(), new TelneRel.Controls.ComboShadow(),
                 new TelneRel.Controls.ComboNumericSlider(), new TelneRel.Controls.ComboContentAlignments() })
             {

@@ -74,7 +74,20 @@ namespace ComponentFactory.Krypton.Toolkit
         public event EventHandler<ColorEventArgs> TrackingColor;
 #pragma warning restore 67
 
-        public ColorScheme ColorScheme { get; set; }
+        /// <summary>Setting a scheme offers its colours: a row of standard colours, or the theme's base colours.</summary>
+        public ColorScheme ColorScheme
+        {
+            get { return _scheme; }
+            set
+            {
+                _scheme = value;
+                if (value == ColorScheme.OfficeStandard)
+                    _colors = new[] { new[] { Color.DarkRed, Color.Red, Color.Orange, Color.Yellow, Color.LightGreen, Color.Green, Color.LightBlue, Color.Blue, Color.DarkBlue, Color.Purple } };
+                else if (value == ColorScheme.OfficeThemes)
+                    _colors = new[] { new[] { Color.White, Color.Black, Color.Tan, Color.SteelBlue, Color.CornflowerBlue, Color.IndianRed, Color.OliveDrab, Color.MediumPurple, Color.CadetBlue, Color.SandyBrown } };
+            }
+        }
+        private ColorScheme _scheme;
 
         public Color SelectedColor
         {
@@ -126,10 +139,14 @@ namespace ComponentFactory.Krypton.Toolkit
             foreach (KryptonContextMenuItemBase i in Items)
                 if (i.Visible)
                     foreach (ToolStripItem t in i.CreateItems()) strip.Items.Add(t);
+            // Closed is raised after the clicked item has done its work, which the strip may
+            // report only after it has closed.
+            Control owner = caller as Control;
             strip.Closed += (s, e) =>
             {
-                Closed?.Invoke(this, e);
-                strip.Dispose();
+                MethodInvoker closed = () => { Closed?.Invoke(this, e); strip.Dispose(); };
+                if (owner != null && owner.IsHandleCreated) owner.BeginInvoke(closed);
+                else closed();
             };
             Point at = vert == KryptonContextMenuPositionV.Above ? new Point(screenRect.Left, screenRect.Top - strip.GetPreferredSize(Size.Empty).Height)
                      : new Point(horz == KryptonContextMenuPositionH.Before || horz == KryptonContextMenuPositionH.Left ? screenRect.Left : screenRect.Right, screenRect.Bottom);

@@ -247,6 +247,53 @@ namespace TelneRel.Controls
             return showing;
         }
 
+        public BorderComboBox()
+        {
+            // The list holds the border widths, each drawn as a line of that width; the button at
+            // the right end opens the colour menu: theme and standard colours, the recent ones,
+            // no colour and more colours.
+            _recentColors = new List<Color>();
+            VisibleThemes = VisibleStandard = VisibleRecent = VisibleNoColor = VisibleMoreColors = true;
+            SchemeThemes = ColorScheme.OfficeThemes;
+            SchemeStandard = ColorScheme.OfficeStandard;
+            _palette = KryptonManager.CurrentGlobalPalette;
+            _paletteRedirect = new PaletteRedirect();
+            InitColors();
+
+            _separatorTheme = new KryptonContextMenuSeparator();
+            _headingTheme = new KryptonContextMenuHeading();
+            _colorsTheme = new KryptonContextMenuColorColumns();
+            _separatorStandard = new KryptonContextMenuSeparator();
+            _headingStandard = new KryptonContextMenuHeading();
+            _colorsStandard = new KryptonContextMenuColorColumns();
+            _separatorRecent = new KryptonContextMenuSeparator();
+            _headingRecent = new KryptonContextMenuHeading();
+            _colorsRecent = new KryptonContextMenuColorColumns();
+            _separatorNoColor = new KryptonContextMenuSeparator();
+            _itemNoColor = new KryptonContextMenuItem();
+            _itemNoColor.Click += OnClickNoColor;
+            _itemsNoColor = new KryptonContextMenuItems();
+            _itemsNoColor.Items.Add(_itemNoColor);
+            _separatorMoreColors = new KryptonContextMenuSeparator();
+            _itemMoreColors = new KryptonContextMenuItem();
+            _itemMoreColors.Click += OnClickMoreColors;
+            _itemsMoreColors = new KryptonContextMenuItems();
+            _itemsMoreColors.Items.Add(_itemMoreColors);
+            _kryptonContextMenu = new KryptonContextMenu();
+            foreach (KryptonContextMenuItemBase item in new KryptonContextMenuItemBase[] {
+                _separatorTheme, _headingTheme, _colorsTheme, _separatorStandard, _headingStandard, _colorsStandard,
+                _separatorRecent, _headingRecent, _colorsRecent, _separatorNoColor, _itemsNoColor, _separatorMoreColors, _itemsMoreColors })
+                _kryptonContextMenu.Items.Add(item);
+
+            cmdColor = new ButtonSpecAny();
+            cmdColor.Click += cmdColor_Click;
+            ButtonSpecs.Add(cmdColor);
+            DrawMode = DrawMode.OwnerDrawFixed;
+            DrawItem += OnDrawItem;
+            FillItems();
+            FillImage();
+        }
+
         private void HookContextMenuEvents(KryptonContextMenuCollection collection, bool hook)
         {
             foreach (KryptonContextMenuItemBase i in collection)
@@ -386,6 +433,11 @@ namespace TelneRel.Controls
             ContextMenuClosed();
 
             HookContextMenuEvents(_kryptonContextMenu.Items, false);
+        }
+
+        private void ContextMenuClosed()
+        {
+            OnDropDownClosed(EventArgs.Empty);
         }
 
         private void DecideOnVisible(KryptonContextMenuItemBase visible,

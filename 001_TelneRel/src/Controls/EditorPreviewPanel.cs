@@ -170,7 +170,7 @@ namespace TelneRel.Controls
 			get { return _internalSafeAreaPercentage; }
 			set
 			{
-				if(_internalSafeAreaPercentage < 0) value = 0;
+				if(value < 0) value = 0;
 				_internalSafeAreaPercentage = value;
 				ResizeControls();
 			}
@@ -180,7 +180,7 @@ namespace TelneRel.Controls
 			get { return _externalSafeAreaPercentage; }
 			set
 			{
-				if(_externalSafeAreaPercentage < 0) value = 0;
+				if(value < 0) value = 0;
 				_externalSafeAreaPercentage = value;
 				ResizeControls();
 			}

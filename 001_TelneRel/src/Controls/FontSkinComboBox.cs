@@ -78,6 +78,20 @@ namespace TelneRel.Controls
 
         }
 
+        public FontSkinComboBox()
+        {
+            // The system fonts are listed, each row measured and drawn in its own font by the
+            // handlers below, in the global palette's colours.
+            _palette = KryptonManager.CurrentGlobalPalette;
+            _paletteRedirect = new PaletteRedirect();
+            InitColors();
+            DrawMode = DrawMode.OwnerDrawVariable;
+            MeasureItem += OnMeasureItem;
+            DrawItem += OnDrawItem;
+            DropDown += OnDropDown;
+            AddItems();
+        }
+
         private void InitColors()
         {
 

@@ -7,4 +7,9 @@ namespace TelneRel.Controls
     /// Delegate for InteractiveToolTip event.
     /// </summary>
     public delegate void InteractiveToolTipEventHandler(object sender, InteractiveToolTipEventArgs e);
+
+    /// <summary>Data of an InteractiveToolTip event; the event carries none.</summary>
+    public class InteractiveToolTipEventArgs : EventArgs
+    {
+    }
 }

@@ -105,7 +105,7 @@ namespace TelneRel.Controls
             return Controls.Contains((Control)extendee);
         }
 
-        [Category("Border"), Description("Gets or sets the border blend colors."), Editor(typeof(BlendTypeEditor), typeof(System.Drawing.Design.UITypeEditor))]
+        [Category("Border"), Description("Gets or sets the border blend colors."), Editor(typeof(Properties.BlendTypeEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public Properties.ColorBlendItemsProperty GetBorderColor(Control extendee)
         {
             return EnsureBorderExists(extendee).Color;

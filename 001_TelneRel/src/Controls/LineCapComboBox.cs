@@ -57,6 +57,17 @@ namespace TelneRel.Controls
 
         #region Graphics
 
+        public LineCapComboBox()
+        {
+            // Each line cap is listed and drawn by OnDrawItem, in the global palette's colours.
+            _palette = KryptonManager.CurrentGlobalPalette;
+            _paletteRedirect = new PaletteRedirect();
+            InitColors();
+            DrawMode = DrawMode.OwnerDrawFixed;
+            DrawItem += OnDrawItem;
+            FillItems();
+        }
+
         private void InitColors()
         {
             if (_palette != null)

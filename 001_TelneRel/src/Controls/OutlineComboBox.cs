@@ -70,6 +70,21 @@ namespace TelneRel.Controls
             }
         }
 
+        public OutlineComboBox()
+        {
+            // The outline widths 1 to 19 are listed and drawn by OnDrawItem, in the global
+            // palette's colours.
+            _minimum = 1;
+            _maximum = 20;
+            _step = 1;
+            _palette = KryptonManager.CurrentGlobalPalette;
+            _paletteRedirect = new PaletteRedirect();
+            InitColors();
+            DrawMode = DrawMode.OwnerDrawFixed;
+            DrawItem += OnDrawItem;
+            FillItems();
+        }
+
         private void InitColors()
         {
             if (_palette != null)
