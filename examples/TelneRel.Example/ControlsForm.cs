@@ -28,7 +28,7 @@ namespace TelneRel.Example
                 new CGCheckButton { Text = "CG check", Size = new Size(100, 40) },
                 new MixerCheckButton { Text = "Mixer", Size = new Size(100, 40) },
                 new KryptonGlowTab { Text = "Glow tab", Size = new Size(100, 30) },
-                Tell(new KryptonToggleButton { Width = 60, Height = 26 }, "Toggle"),
+                Toggle(),
                 new TaltavioKryptonLinkLabel { Text = "Link label" },
                 new BaseButton(new ButtonNode()) { Text = "Base button", Size = new Size(100, 30) });
 
@@ -40,7 +40,7 @@ namespace TelneRel.Example
             poly.SetButtonText(PWEnums.VerticalPosition.Up, 0, "Play");
 
             TelneRel.Controls.AnalogMeter analog = new TelneRel.Controls.AnalogMeter { Size = new Size(180, 140), LevelMin = -40, LevelMax = 6, Level = -12, MeterUnit = "dB" };
-            BatteryVuMeter battery = new BatteryVuMeter { Size = new Size(40, 140), Minimum = 0, Maximum = 100, Value = 65 };
+            BatteryVuMeter battery = new BatteryVuMeter { Size = new Size(40, 140), Minimum = 0, Maximum = 100, Low = 20, Value = 65, BorderColor = Color.DimGray, FullColor = Color.LimeGreen, EmptyColor = Color.Red, Ticks = 5 };
             CorrelationMeter correlation = new CorrelationMeter { Size = new Size(200, 40), Minimum = -100, Maximum = 100, Value = 40 };
             Oxygen.VuMeter vu = new Oxygen.VuMeter { Size = new Size(30, 140), Minimum = 0, Maximum = 100, Value = 70 };
             Oxygen.Fader fader = new Oxygen.Fader { Size = new Size(60, 200), Label = "Ch 1" };
@@ -94,10 +94,11 @@ namespace TelneRel.Example
                 new Oxygen.DigitalDateTimeClock { Size = new Size(220, 90), Datetime = DateTime.Now }, oxygenPanel, tip, border, kborder);
         }
 
-        private T Tell<T>(T control, string name) where T : Control
+        private KryptonToggleButton Toggle()
         {
-            control.Click += (s, e) => status.Text = name + " clicked";
-            return control;
+            KryptonToggleButton toggle = new KryptonToggleButton { Text = "Toggle" };
+            toggle.CheckedChanged += (s, e) => status.Text = "Toggle " + (toggle.Toggled ? "on" : "off");
+            return toggle;
         }
 
         private void Page(string title, params Control[] controls)

@@ -121,6 +121,8 @@ namespace ComponentFactory.Krypton.Toolkit
                     return SystemColors.ControlDark;
                 case PaletteBackStyle.ControlToolTip:
                     return SystemColors.Info;
+                case PaletteBackStyle.PanelAlternate:
+                    return SystemColors.ControlDarkDark;
             }
             if (state == PaletteState.Tracking || state == PaletteState.CheckedTracking) return SystemColors.ControlLight;
             if (state == PaletteState.Pressed || state == PaletteState.CheckedNormal) return SystemColors.ControlDark;

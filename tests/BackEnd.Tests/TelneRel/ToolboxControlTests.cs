@@ -1,0 +1,63 @@
+using System.Drawing;
+using System.Linq;
+using TelneRel.Controls;
+using Xunit;
+
+namespace BackEnd.Tests.TelneRel
+{
+    public class ToolboxControlTests
+    {
+        [Fact]
+        public void TheRoutingMatrixReadsWritesAndTogglesConnections()
+        {
+            KryptonAudioChannelsPanel panel = new KryptonAudioChannelsPanel { Size = new Size(300, 420) };
+            KryptonAudioChannelsCheckButton[] buttons = panel.Controls.OfType<KryptonAudioChannelsCheckButton>().ToArray();
+            KryptonAudioChannelsCheckButton[] inputs = buttons.Where(b => b.Mode == ButtonAudioChannelsMode.In).ToArray();
+            KryptonAudioChannelsCheckButton[] outputs = buttons.Where(b => b.Mode == ButtonAudioChannelsMode.Out).ToArray();
+            Assert.Equal("0,1,2,3,4,5,6,7,8,9,10,11,12,13,14,15", panel.AudioChannels);
+
+            // Empty entries are dropped, -1 leaves an output unconnected, trailing ones are not written.
+            panel.AudioChannels = "0+2,,-1,5";
+            Assert.Equal("0+2,-1,5", panel.AudioChannels);
+            Assert.Equal(new[] { 0 }, inputs[2].Channels);
+
+            // An input then an output connects them; an output then an input already connected parts them.
+            inputs[3].Checked = true;
+            outputs[1].Checked = true;
+            Assert.Equal("0+2,3,5", panel.AudioChannels);
+            outputs[0].Checked = true;
+            inputs[2].Checked = true;
+            Assert.Equal("0,3,5", panel.AudioChannels);
+            Assert.Empty(inputs[2].Channels);
+            Assert.False(inputs[2].Checked || outputs[0].Checked);
+
+            // A piece that is not a number is skipped; a negative one clears its output.
+            panel.AudioChannels = "x+4,1+-1+2,7";
+            Assert.Equal("4,-1,7", panel.AudioChannels);
+        }
+
+        [Fact]
+        public void TheEditorSnapsItemsToTheSafeAreasStepByStep()
+        {
+            EditorPreviewPanel editor = new EditorPreviewPanel { Size = new Size(800, 450), InternalSafeAreaPercentage = 10, ExternalSafeAreaPercentage = 5 };
+            EditorPictureBox item = new EditorPictureBox { Location = new Point(300, 200), Size = new Size(100, 50) };
+            editor.Controls.Add(item);
+            editor.SelectControl(item, true);
+
+            int[] lefts = Enumerable.Range(0, 3).Select(i => { editor.SetToSafeArea(ContentAlignment.MiddleLeft); return item.Left; }).ToArray();
+            Assert.Equal(new[] { 80, 40, 0 }, lefts);
+            editor.SetToSafeArea(ContentAlignment.MiddleRight);
+            Assert.Equal(800 - 80 - 100, item.Left);
+            editor.SetToSafeArea(ContentAlignment.TopLeft);
+            Assert.Equal(45, item.Top);
+            editor.SetToSafeArea(ContentAlignment.BottomCenter);
+            Assert.Equal(new Point(350, 45), item.Location);
+
+            // A negative percentage counts as none: the safe area is then the whole panel.
+            editor.InternalSafeAreaPercentage = -10;
+            editor.ExternalSafeAreaPercentage = -10;
+            editor.SetToSafeArea(ContentAlignment.MiddleLeft);
+            Assert.Equal(0, item.Left);
+        }
+    }
+}
