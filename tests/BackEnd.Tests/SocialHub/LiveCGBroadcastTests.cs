@@ -26,7 +26,7 @@ namespace BackEnd.Tests.SocialHub
                 if (one.Length == 0) break;
                 frame.WriteByte(one[0]);
             } while (one[0] != 0xFF);
-            cg.Send(new byte[] { 0xFE, (byte)'O', (byte)'K', 0xFF });
+            if (frame.Length > 0) cg.Send(new byte[] { 0xFE, (byte)'O', (byte)'K', 0xFF });
             return Encoding.UTF8.GetString(frame.ToArray());
         }
 
@@ -47,7 +47,8 @@ namespace BackEnd.Tests.SocialHub
             new Bitmap(4, 4).Save(png, ImageFormat.Png);
             Message message = new Message { Id = "7", Sender = "ann", Body = "on air", Picture = Image.FromStream(new MemoryStream(png.ToArray())) };
 
-            Task<string> frame = Task.Run(() => { using (Socket cg = cgProgram.AcceptSocket()) return ReadFrame(cg); });
+            Socket first = null;
+            Task<string> frame = Task.Run(() => { first = cgProgram.AcceptSocket(); return ReadFrame(first); });
             Assert.Equal(1, hub.Send(source, message));
             string sent = frame.Result;
             Assert.StartsWith("\uFFFDWATCHFOLDER(ID=7\uFFFDSENDER=ann\uFFFDIMAGE=", sent);
@@ -57,9 +58,17 @@ namespace BackEnd.Tests.SocialHub
             Assert.Equal(4, Image.FromStream(new MemoryStream(Convert.FromBase64String(image))).Width);
             Assert.Equal(1, target.Sent.Count);
 
-            Task<string> withdraw = Task.Run(() => { using (Socket cg = cgProgram.AcceptSocket()) return ReadFrame(cg); });
+            // The target sends on its connection while that is open; once it has dropped it on the
+            // answer, it connects again.
+            Task<string> withdraw = Task.Run(() =>
+            {
+                string again = ReadFrame(first);
+                if (again.Length > 0) return again;
+                using (Socket cg = cgProgram.AcceptSocket()) return ReadFrame(cg);
+            });
             Assert.True(target.WithdrawsMessage());
             Assert.Equal("\uFFFDSOCIAL(REMOVEALL=WATCHFOLDER)\uFFFD", withdraw.Result);
+            first.Close();
             cgProgram.Stop();
         }
     }

@@ -3,6 +3,10 @@ using System.Linq;
 using TelneRel.Controls;
 using Xunit;
 
+// Tests run one at a time: several build Windows Forms controls, which Mono's Windows Forms does not
+// expect from many threads at once.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace BackEnd.Tests.TelneRel
 {
     public class ToolboxControlTests
