@@ -1,5 +1,6 @@
 using System.Drawing;
 using System.Linq;
+using System.Windows.Forms;
 using TelneRel.Controls;
 using Xunit;
 
@@ -11,6 +12,18 @@ namespace BackEnd.Tests.TelneRel
 {
     public class ToolboxControlTests
     {
+        /// <summary>An editor panel that a test points at and drags across with the left button.</summary>
+        private class PointedEditor : EditorPreviewPanel
+        {
+            public void Drag(Point from, Point to)
+            {
+                OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, from.X, from.Y, 0));
+                OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, from.X, from.Y, 0));
+                OnMouseMove(new MouseEventArgs(MouseButtons.Left, 0, to.X, to.Y, 0));
+                OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, to.X, to.Y, 0));
+            }
+        }
+
         [Fact]
         public void TheRoutingMatrixReadsWritesAndTogglesConnections()
         {
@@ -62,6 +75,24 @@ namespace BackEnd.Tests.TelneRel
             editor.ExternalSafeAreaPercentage = -10;
             editor.SetToSafeArea(ContentAlignment.MiddleLeft);
             Assert.Equal(0, item.Left);
+        }
+
+        [Fact]
+        public void DraggingACropEdgeCropsTheItemNoFurtherThanItsLimit()
+        {
+            PointedEditor editor = new PointedEditor { Size = new Size(800, 450), Type = TypePreviewPanel.Crop };
+            EditorPictureBox item = new EditorPictureBox { Location = new Point(100, 100), Size = new Size(200, 100) };
+            editor.Controls.Add(item);
+            RectangleF cropped = RectangleF.Empty;
+            editor.OnControlCropChanged += items => cropped = items[0].Crop;
+
+            editor.Drag(new Point(298, 120), new Point(250, 120));
+            Assert.Equal(new RectangleF(100, 100, 150, 100), item.Crop);
+
+            // At most 90 percent may be cropped away: 20 of the 200 pixels stay.
+            editor.Drag(new Point(248, 120), new Point(110, 120));
+            Assert.Equal(new RectangleF(100, 100, 150, 100), item.Crop);
+            Assert.Equal(item.Crop, cropped);
         }
     }
 }
