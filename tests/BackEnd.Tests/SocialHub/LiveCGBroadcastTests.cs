@@ -51,6 +51,9 @@ namespace BackEnd.Tests.SocialHub
             Task<string> frame = Task.Run(() => { first = cgProgram.AcceptSocket(); return ReadFrame(first); });
             Assert.Equal(1, hub.Send(source, message));
             string sent = frame.Result;
+            // The target drops its connection when the answer reaches it, unless that comes while
+            // it is still sending: wait for that before the withdraw.
+            first.Poll(1000000, SelectMode.SelectRead);
             Assert.StartsWith("\uFFFDWATCHFOLDER(ID=7\uFFFDSENDER=ann\uFFFDIMAGE=", sent);
             Assert.EndsWith("\uFFFDMESSAGE=on air\uFFFD)\uFFFD", sent);
             string image = sent.Substring(sent.IndexOf("IMAGE=") + 6);
