@@ -61,7 +61,6 @@ namespace ComponentFactory.Krypton.Toolkit
         public KryptonGroupPanel Panel { get; }
         public HeaderValues Values { get; }
         public PaletteTriple StateCommon { get; } = new PaletteTriple();
-        public bool CaptionVisible { get; set; } = true;
 
         public void BeginInit() { }
         public void EndInit() { }
@@ -112,7 +111,7 @@ namespace ComponentFactory.Krypton.Toolkit
 
     public class KryptonHeaderGroup : Control, ISupportInitialize
     {
-        private bool _secondaryVisible = true, _primaryVisible = true;
+        private bool _secondaryVisible = true;
 
         public KryptonHeaderGroup()
         {
@@ -121,7 +120,7 @@ namespace ComponentFactory.Krypton.Toolkit
             SetStyle(ControlStyles.ResizeRedraw | ControlStyles.OptimizedDoubleBuffer | ControlStyles.AllPaintingInWmPaint, true);
             Panel = new KryptonGroupPanel { Dock = DockStyle.Fill };
             Controls.Add(Panel);
-            ButtonSpecs = new ButtonSpecCollection<ButtonSpecHeaderGroup>(this, () => new Rectangle(0, 2, Width - 2, _primaryVisible ? Bar - 4 : 0));
+            ButtonSpecs = new ButtonSpecCollection<ButtonSpecHeaderGroup>(this, () => new Rectangle(0, 2, Width - 2, Bar - 4));
         }
 
         public KryptonGroupPanel Panel { get; }
@@ -129,16 +128,9 @@ namespace ComponentFactory.Krypton.Toolkit
         public HeaderValues ValuesSecondary { get; }
         public ButtonSpecCollection<ButtonSpecHeaderGroup> ButtonSpecs { get; }
         public HeaderStyle HeaderStylePrimary { get; set; } = HeaderStyle.Primary;
-        public HeaderStyle HeaderStyleSecondary { get; set; } = HeaderStyle.Secondary;
         public bool AllowButtonSpecToolTips { get; set; }
         public bool AutoCollapseArrow { get; set; } = true;
         public PaletteTriple StateCommon { get; } = new PaletteTriple();
-
-        public bool HeaderVisiblePrimary
-        {
-            get { return _primaryVisible; }
-            set { _primaryVisible = value; PerformLayout(); Invalidate(); }
-        }
 
         public bool HeaderVisibleSecondary
         {
@@ -156,15 +148,14 @@ namespace ComponentFactory.Krypton.Toolkit
         {
             get
             {
-                int top = _primaryVisible ? Bar : 1, bottom = _secondaryVisible ? Bar : 1;
+                int top = Bar, bottom = _secondaryVisible ? Bar : 1;
                 return new Rectangle(1, top, Math.Max(0, Width - 2), Math.Max(0, Height - top - bottom));
             }
         }
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            if (_primaryVisible)
-                HeadingPainter.Paint(e.Graphics, new Rectangle(0, 0, Width, Bar), ValuesPrimary, Font, HeaderStylePrimary == HeaderStyle.Secondary);
+            HeadingPainter.Paint(e.Graphics, new Rectangle(0, 0, Width, Bar), ValuesPrimary, Font, HeaderStylePrimary == HeaderStyle.Secondary);
             if (_secondaryVisible)
                 HeadingPainter.Paint(e.Graphics, new Rectangle(0, Height - Bar, Width, Bar), ValuesSecondary, Font, true);
             ControlPaint.DrawBorder(e.Graphics, ClientRectangle, SystemColors.ControlDark, ButtonBorderStyle.Solid);

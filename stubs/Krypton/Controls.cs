@@ -79,7 +79,6 @@ namespace ComponentFactory.Krypton.Toolkit
         public PaletteTriple StateNormal { get; } = new PaletteTriple();
         public PaletteTriple StateDisabled { get; } = new PaletteTriple();
         public PaletteTriple StateTracking { get; } = new PaletteTriple();
-        public PaletteTriple StatePressed { get; } = new PaletteTriple();
         public PaletteTriple OverrideDefault { get; } = new PaletteTriple();
         public PaletteTriple OverrideFocus { get; } = new PaletteTriple();
         public IPalette Palette { get; set; }

@@ -87,7 +87,6 @@ namespace ComponentFactory.Krypton.Toolkit
     {
         public PaletteGridCell HeaderColumn { get; } = new PaletteGridCell();
         public PaletteGridCell HeaderRow { get; } = new PaletteGridCell();
-        public PaletteGridCell DataCell { get; } = new PaletteGridCell();
     }
 
     public class KryptonDataGridView : DataGridView
@@ -115,6 +114,5 @@ namespace ComponentFactory.Krypton.Toolkit
     public class KryptonMonthCalendar : MonthCalendar
     {
         public PaletteMonthCalendarDay OverrideBolded { get; } = new PaletteMonthCalendarDay();
-        public PaletteMonthCalendarDay OverrideToday { get; } = new PaletteMonthCalendarDay();
     }
 }

@@ -7,8 +7,7 @@ namespace TelneRel.Forms.Controls
 {
     /// <summary>
     /// A text box that takes only a number: digits, a leading minus and, with AllowDecimal, one
-    /// decimal separator. Value is the number typed, 0 while the text is no number; the up and
-    /// down keys change it by Increment.
+    /// decimal separator. Value is the number typed, 0 while the text is no number.
     /// </summary>
     public class NumericTextBox : KryptonTextBox
     {
@@ -31,14 +30,6 @@ namespace TelneRel.Forms.Controls
         public int GetValue()
         {
             return (int)Math.Round(Value);
-        }
-
-        protected override void OnKeyDown(KeyEventArgs e)
-        {
-            base.OnKeyDown(e);
-            if (e.KeyCode != Keys.Up && e.KeyCode != Keys.Down) return;
-            Value += (double)(e.KeyCode == Keys.Up ? Increment : -Increment);
-            e.Handled = true;
         }
 
         protected override void OnKeyPress(KeyPressEventArgs e)
