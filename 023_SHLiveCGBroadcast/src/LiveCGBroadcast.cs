@@ -187,7 +187,7 @@ namespace SHLiveCGBroadcast
             }
             catch { bConnect = false; }
 
-            bConnect = true;
+            bConnect = client.IsConnected;
             return bConnect;
         }
         private void DisconnectSocket()

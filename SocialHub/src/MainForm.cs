@@ -132,6 +132,8 @@ namespace SocialHub
             lstCrosses.Items.AddRange(hub.Crosses.Cast<object>().ToArray());
             if (source != null && lstSources.Items.Contains(source)) lstSources.SelectedItem = source;
             if (target != null && lstTargets.Items.Contains(target)) lstTargets.SelectedItem = target;
+            gridIncoming.DataSource = Selected<ISource>(lstSources)?.Incoming;
+            gridSent.DataSource = Selected<ITarget>(lstTargets)?.Sent;
         }
 
         protected override void OnLoad(EventArgs e)

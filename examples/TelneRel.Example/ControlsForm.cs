@@ -25,7 +25,7 @@ namespace TelneRel.Example
 
             Page("Buttons and tabs",
                 new AdvancedButton { Text = "Advanced", Size = new Size(100, 40) },
-                new CGCheckButton { Text = "CG check", Size = new Size(100, 40) },
+                new CGCheckButton { Text = "CG check", Size = new Size(100, 40), Active = true },
                 new MixerCheckButton { Text = "Mixer", Size = new Size(100, 40) },
                 new KryptonGlowTab { Text = "Glow tab", Size = new Size(100, 30) },
                 Toggle(),
@@ -37,7 +37,7 @@ namespace TelneRel.Example
             navigator.OnTabChanged += (s, i) => status.Text = "Navigator tab " + i;
             PolyWidget poly = new PolyWidget { Size = new Size(300, 260), HeaderText = "PolyWidget", UpperText = "Upper", LowerText = "Lower", UpperButtons = 3, LowerButtons = 2 };
             Page("Navigator and PolyWidget", navigator, poly);
-            poly.SetButtonText(PWEnums.VerticalPosition.Up, 0, "Play");
+            poly.SetButtonText(PWEnums.VerticalPosition.Up, 1, "Play");
 
             TelneRel.Controls.AnalogMeter analog = new TelneRel.Controls.AnalogMeter { Size = new Size(180, 140), LevelMin = -40, LevelMax = 6, Level = -12, MeterUnit = "dB" };
             BatteryVuMeter battery = new BatteryVuMeter { Size = new Size(40, 140), Minimum = 0, Maximum = 100, Low = 20, Value = 65, BorderColor = Color.DimGray, FullColor = Color.LimeGreen, EmptyColor = Color.Red, Ticks = 5 };

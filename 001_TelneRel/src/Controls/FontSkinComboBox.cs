@@ -153,9 +153,6 @@ namespace TelneRel.Controls
 
         private void OnMeasureItem(object sender, MeasureItemEventArgs e)
         {
-            // With no Image assigned, measuring is skipped entirely, so maxwid stays at its last
-            // value and items keep the default height.
-            if (ttimg == null) return;
             if (e.Index > -1)
             {
                 Int32 itemWidth = 0;
@@ -182,7 +179,7 @@ namespace TelneRel.Controls
 
                 // The image is counted twice because the name is drawn at an offset of twice the
                 // image width.
-                if (imgVisible) itemWidth += ttimg.Width * 2;
+                if (imgVisible && ttimg != null) itemWidth += ttimg.Width * 2;
 
                 // maxwid only grows, so it holds the widest item measured so far and drives
                 // DropDownWidth.

@@ -74,5 +74,24 @@ namespace BackEnd.Tests.SocialHub
             first.Close();
             cgProgram.Stop();
         }
+
+        [Fact]
+        public void WithNoCGProgramListeningTheSendFails()
+        {
+            TcpListener probe = ByteChannelTests.Listen();
+            int port = ByteChannelTests.PortOf(probe);
+            probe.Stop();
+            Hub hub = new Hub();
+            WatchFolder source = new WatchFolder();
+            LiveCGBroadcast target = new LiveCGBroadcast { IpAddress = "127.0.0.1", Port = port };
+            hub.AddSource(source);
+            hub.AddTarget(target);
+            Cross cross = new Cross { Source = source };
+            cross.Targets.Add(target);
+            hub.AddCross(cross);
+
+            Assert.Equal(0, hub.Send(source, new Message { Id = "8", Sender = "bob", Body = "nobody there" }));
+            Assert.Empty(target.Sent);
+        }
     }
 }
