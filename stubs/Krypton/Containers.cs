@@ -15,6 +15,16 @@ namespace ComponentFactory.Krypton.Toolkit
         public PaletteBack StateNormal { get; } = new PaletteBack();
         public PaletteBack StateDisabled { get; } = new PaletteBack();
 
+        public KryptonPanel() { KryptonManager.GlobalPaletteChanged += GlobalPaletteChanged; }
+
+        private void GlobalPaletteChanged(object sender, EventArgs e) { OnBackColorChanged(EventArgs.Empty); }
+
+        protected override void Dispose(bool disposing)
+        {
+            KryptonManager.GlobalPaletteChanged -= GlobalPaletteChanged;
+            base.Dispose(disposing);
+        }
+
         public PaletteBackStyle PanelBackStyle
         {
             get { return _backStyle; }
@@ -23,6 +33,13 @@ namespace ComponentFactory.Krypton.Toolkit
 
         public void BeginInit() { }
         public void EndInit() { }
+
+        /// <summary>The global palette's colour for the panel's style, where it sets one.</summary>
+        public override Color BackColor
+        {
+            get { Color style = KryptonPalette.GlobalStyleBack(_backStyle); return style.IsEmpty ? base.BackColor : style; }
+            set { base.BackColor = value; }
+        }
 
         protected virtual void OnPaletteChanged(EventArgs e) { Invalidate(); }
 

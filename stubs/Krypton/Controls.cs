@@ -85,6 +85,17 @@ namespace ComponentFactory.Krypton.Toolkit
         public PaletteMode PaletteMode { get; set; } = PaletteMode.Global;
         public VisualOrientation Orientation { get; set; } = VisualOrientation.Top;
 
+        /// <summary>The global palette's colour for the button's style, where it sets one.</summary>
+        public override Color BackColor
+        {
+            get
+            {
+                Color style = KryptonPalette.GlobalStyleBack(ButtonStyle == ButtonStyle.Alternate ? PaletteBackStyle.ButtonAlternate : PaletteBackStyle.ButtonStandalone);
+                return style.IsEmpty ? base.BackColor : style;
+            }
+            set { base.BackColor = value; }
+        }
+
         protected virtual void OnGlobalPaletteChanged(object sender, EventArgs e) { Invalidate(); }
         protected virtual void OnPaletteChanged(EventArgs e) { Invalidate(); }
     }

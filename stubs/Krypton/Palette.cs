@@ -1,5 +1,6 @@
 // Stands in for the Krypton toolkit: palettes and the state holders that carry colours, fonts and borders.
-// One fixed palette built on the system colours; nothing is themed.
+// One palette built on the system colours; a palette set as the global one gives panels and buttons
+// the back colours its panel, button and header styles set.
 using System;
 using System.ComponentModel;
 using System.Drawing;
@@ -103,9 +104,31 @@ namespace ComponentFactory.Krypton.Toolkit
         public event EventHandler<PaletteLayoutEventArgs> PalettePaint;
 #pragma warning restore 67
 
+        /// <summary>The back colour this palette's own styles give the style; empty where they give none.</summary>
+        internal Color StyleBack(PaletteBackStyle style)
+        {
+            switch (style)
+            {
+                case PaletteBackStyle.PanelClient: return PanelStyles.PanelClient.StateCommon.Color1;
+                case PaletteBackStyle.PanelAlternate: return PanelStyles.PanelAlternate.StateCommon.Color1;
+                case PaletteBackStyle.ButtonStandalone: return ButtonStyles.ButtonStandalone.StateCommon.Back.Color1;
+                case PaletteBackStyle.ButtonAlternate: return ButtonStyles.ButtonAlternate.StateCommon.Back.Color1;
+                case PaletteBackStyle.HeaderSecondary: return HeaderStyles.HeaderSecondary.StateCommon.Back.Color1;
+            }
+            return Color.Empty;
+        }
+
+        /// <summary>The global palette's own colour for the style, or empty.</summary>
+        internal static Color GlobalStyleBack(PaletteBackStyle style)
+        {
+            KryptonPalette palette = KryptonManager.CurrentGlobalPalette as KryptonPalette;
+            return palette == null ? Color.Empty : palette.StyleBack(style);
+        }
+
         public virtual Color GetBackColor1(PaletteBackStyle style, PaletteState state)
         {
             if (state == PaletteState.Disabled) return SystemColors.Control;
+            if (!StyleBack(style).IsEmpty) return StyleBack(style);
             switch (style)
             {
                 case PaletteBackStyle.InputControlStandalone:
@@ -184,7 +207,7 @@ namespace ComponentFactory.Krypton.Toolkit
         public IPalette Target { get; set; }
     }
 
-    /// <summary>Holds the global palette. It never changes here, so GlobalPaletteChanged is never raised.</summary>
+    /// <summary>Holds the global palette; setting it raises GlobalPaletteChanged and repaints the open forms.</summary>
     public class KryptonManager : Component
     {
         private static readonly KryptonPalette _system = new KryptonPalette();
@@ -192,15 +215,22 @@ namespace ComponentFactory.Krypton.Toolkit
 
         public KryptonManager() { }
 
-#pragma warning disable 67
         public static event EventHandler GlobalPaletteChanged;
-#pragma warning restore 67
 
         public static IPalette CurrentGlobalPalette { get { return _global ?? _system; } }
 
         public static IPalette GetPaletteForMode(PaletteMode mode) { return _system; }
 
-        public IPalette GlobalPalette { get { return _global; } set { _global = value; } }
+        public IPalette GlobalPalette
+        {
+            get { return _global; }
+            set
+            {
+                _global = value;
+                GlobalPaletteChanged?.Invoke(this, EventArgs.Empty);
+                foreach (Form form in Application.OpenForms) form.Refresh();
+            }
+        }
 
         public PaletteModeManager GlobalPaletteMode { get; set; } = PaletteModeManager.ProfessionalSystem;
     }

@@ -27,6 +27,8 @@ namespace TelneRel.Forms
 
             Shown += new EventHandler(AboutForm_Shown);
             FormClosed += new FormClosedEventHandler(AboutForm_FormClosed);
+            KeyPreview = true;
+            KeyDown += new KeyEventHandler(AboutForm_KeyDown);
         }
 
         private void InitializeLanguage()
@@ -69,6 +71,15 @@ namespace TelneRel.Forms
         {
             // The egg gets the form only once it is shown, so its handle and controls exist.
             InitEasterEgg();
+        }
+
+        private void AboutForm_KeyDown(object sender, KeyEventArgs e)
+        {
+            // Ctrl+Alt and an egg's three-digit code start that egg in this box.
+            IEasterEgg before = EasterEggSingleton.Instance.CurrentEgg;
+            EasterEggSingleton.Instance.KeyDown(e);
+            if (EasterEggSingleton.Instance.CurrentEgg != null && EasterEggSingleton.Instance.CurrentEgg != before)
+                InitEasterEgg();
         }
 
         private void InitEasterEgg()

@@ -1,3 +1,4 @@
+using System;
 using System.Drawing;
 using System.Windows.Forms;
 using TelneRel.ScreenCapture;
@@ -8,7 +9,7 @@ namespace TelneRel.EasterEgg.GuitarHero
     /// Hides the window's own child controls and covers them with a rhythm-game picture box whose
     /// backdrop is a capture of that window; the game starts on the first click.
     /// </summary>
-    public class GuitarHero
+    public class GuitarHero : IEasterEgg, IDisposable
     {
         #region PROPERTIES
 

@@ -1,0 +1,57 @@
+namespace TelneRel.EasterEgg.Wordle
+{
+	/// <summary>
+	/// The words the game picks from and accepts as guesses: five letters, upper case. The easy
+	/// level uses the common words, the hard level both lists.
+	/// </summary>
+	internal static class Words
+	{
+		public static readonly string[] wordsCommon = new string[]
+		{
+			"ABOUT", "ABOVE", "ACTOR", "ADMIT", "ADOPT", "ADULT", "AFTER", "AGAIN", "AGENT", "AGREE", "AHEAD", "ALARM", "ALBUM", "ALERT",
+			"ALIKE", "ALIVE", "ALLOW", "ALONE", "ALONG", "ALTER", "AMONG", "ANGER", "ANGLE", "ANGRY", "APART", "APPLE", "APPLY", "ARENA",
+			"ARGUE", "ARISE", "ARRAY", "ASIDE", "ASSET", "AUDIO", "AVOID", "AWARD", "AWARE", "BADLY", "BAKER", "BASIC", "BEACH", "BEGIN",
+			"BEING", "BELOW", "BENCH", "BIRTH", "BLACK", "BLAME", "BLIND", "BLOCK", "BLOOD", "BOARD", "BOOST", "BRAIN", "BRAND", "BREAD",
+			"BREAK", "BRIEF", "BRING", "BROAD", "BROWN", "BUILD", "BUYER", "CABLE", "CARRY", "CATCH", "CAUSE", "CHAIN", "CHAIR", "CHART",
+			"CHASE", "CHEAP", "CHECK", "CHEST", "CHIEF", "CHILD", "CLAIM", "CLASS", "CLEAN", "CLEAR", "CLIMB", "CLOCK", "CLOSE", "COACH",
+			"COAST", "COUNT", "COURT", "COVER", "CRAFT", "CRASH", "CREAM", "CRIME", "CROSS", "CROWD", "CROWN", "CURVE", "CYCLE", "DAILY",
+			"DANCE", "DEATH", "DELAY", "DEPTH", "DOUBT", "DOZEN", "DRAFT", "DRAMA", "DREAM", "DRESS", "DRINK", "DRIVE", "EARLY", "EARTH",
+			"EIGHT", "ELITE", "EMPTY", "ENEMY", "ENJOY", "ENTER", "ENTRY", "EQUAL", "ERROR", "EVENT", "EVERY", "EXACT", "EXIST", "EXTRA",
+			"FAITH", "FALSE", "FAULT", "FIELD", "FIFTH", "FIFTY", "FIGHT", "FINAL", "FIRST", "FLOOR", "FOCUS", "FORCE", "FRAME", "FRESH",
+			"FRONT", "FRUIT", "FUNNY", "GIANT", "GIVEN", "GLASS", "GRACE", "GRADE", "GRAND", "GRANT", "GRASS", "GREAT", "GREEN", "GROUP",
+			"GUARD", "GUESS", "GUEST", "GUIDE", "HAPPY", "HEART", "HEAVY", "HORSE", "HOTEL", "HOUSE", "HUMAN", "IDEAL", "IMAGE", "INDEX",
+			"INNER", "INPUT", "ISSUE", "JOINT", "JUDGE", "KNIFE", "LARGE", "LASER", "LATER", "LAUGH", "LAYER", "LEARN", "LEAST", "LEAVE",
+			"LEGAL", "LEVEL", "LIGHT", "LIMIT", "LOCAL", "LOGIC", "LOOSE", "LUCKY", "LUNCH", "MAGIC", "MAJOR", "MAKER", "MARCH", "MATCH",
+			"MAYOR", "MEDIA", "METAL", "MIGHT", "MINOR", "MODEL", "MONEY", "MONTH", "MORAL", "MOTOR", "MOUNT", "MOUSE", "MOUTH", "MOVIE",
+			"MUSIC", "NEVER", "NIGHT", "NOISE", "NORTH", "NOVEL", "NURSE", "OCEAN", "OFFER", "OFTEN", "ORDER", "OTHER", "OUTER", "OWNER",
+			"PAINT", "PANEL", "PAPER", "PARTY", "PEACE", "PHASE", "PHONE", "PHOTO", "PIANO", "PIECE", "PILOT", "PITCH", "PLACE", "PLAIN",
+			"PLANE", "PLANT", "PLATE", "POINT", "POUND", "POWER", "PRESS", "PRICE", "PRIDE", "PRIME", "PRINT", "PRIOR", "PRIZE", "PROOF",
+			"PROUD", "PROVE", "QUEEN", "QUICK", "QUIET", "QUITE", "RADIO", "RAISE", "RANGE", "RAPID", "RATIO", "REACH", "READY", "REFER",
+			"RELAX", "REPLY", "RIGHT", "RIVER", "ROUGH", "ROUND", "ROUTE", "ROYAL", "RURAL", "SCALE", "SCENE", "SCOPE", "SCORE", "SENSE",
+			"SERVE", "SEVEN", "SHADE", "SHAKE", "SHAPE", "SHARE", "SHARP", "SHEEP", "SHEET", "SHELF", "SHELL", "SHIFT", "SHIRT", "SHOCK",
+			"SHOOT", "SHORT", "SIGHT", "SKILL", "SLEEP", "SLIDE", "SMALL", "SMART", "SMILE", "SMOKE", "SOLID", "SOLVE", "SOUND", "SOUTH",
+			"SPACE", "SPARE", "SPEAK", "SPEED", "SPEND", "SPORT", "STAFF", "STAGE", "STAND", "START", "STATE", "STEAM", "STEEL", "STICK",
+			"STILL", "STOCK", "STONE", "STORE", "STORM", "STORY", "STRIP", "STUDY", "STUFF", "STYLE", "SUGAR", "SUITE", "SUPER", "SWEET",
+			"TABLE", "TASTE", "TEACH", "THANK", "THEME", "THERE", "THICK", "THING", "THINK", "THIRD", "THREE", "THROW", "TIGHT", "TIRED",
+			"TITLE", "TODAY", "TOOTH", "TOPIC", "TOTAL", "TOUCH", "TOUGH", "TOWER", "TRACK", "TRADE", "TRAIN", "TREAT", "TREND", "TRIAL",
+			"TRUCK", "TRULY", "TRUST", "TRUTH", "TWICE", "UNDER", "UNION", "UNITY", "UNTIL", "UPPER", "URBAN", "USUAL", "VALUE", "VIDEO",
+			"VISIT", "VITAL", "VOICE", "WASTE", "WATCH", "WATER", "WHEEL", "WHERE", "WHILE", "WHITE", "WHOLE", "WOMAN", "WORLD", "WORRY",
+			"WORTH", "WOULD", "WOUND", "WRITE", "WRONG", "YOUNG", "YOUTH"
+		};
+
+		public static readonly string[] wordsRare = new string[]
+		{
+			"ABBEY", "ADAGE", "ALOOF", "AMBER", "ANVIL", "AORTA", "ARDOR", "ASKEW", "AZURE", "BALMY", "BAYOU", "BEVEL", "BIGOT", "BLURT",
+			"BRINY", "BUXOM", "CABAL", "CAMEO", "CHIDE", "CIVIC", "CLEFT", "CORAL", "COVEN", "CRAVE", "CRYPT", "DALLY", "DEBUT", "DECRY",
+			"DITTO", "DOWDY", "DROLL", "DWELL", "EBONY", "EDICT", "ELOPE", "EPOCH", "EQUIP", "ERODE", "ETHIC", "EXALT", "FABLE", "FEIGN",
+			"FERAL", "FJORD", "FLAIR", "FLOUT", "FOLLY", "FROND", "GAUDY", "GAUZE", "GLEAN", "GNOME", "GOUGE", "GRIME", "GUILD", "GUISE",
+			"HAVEN", "HEIST", "HELIX", "HERON", "HOVEL", "HUMID", "IGLOO", "INEPT", "INERT", "IRONY", "IVORY", "JAUNT", "JOUST", "KAYAK",
+			"KNACK", "KNAVE", "LATHE", "LEDGE", "LIBEL", "LILAC", "LUCID", "LURID", "MANOR", "MAXIM", "MIRTH", "MOGUL", "MOTIF", "MURKY",
+			"NADIR", "NICHE", "NOBLE", "NYMPH", "OCTET", "OPINE", "ORBIT", "OZONE", "PALSY", "PECAN", "PERIL", "PIQUE", "PLAID", "PLUMB",
+			"POLKA", "PRONE", "PROXY", "QUAFF", "QUALM", "QUASH", "QUILL", "RAVEN", "REALM", "REVEL", "RHYME", "ROGUE", "RUDDY", "SABLE",
+			"SAVVY", "SCALD", "SCORN", "SHREW", "SIEGE", "SINEW", "SKIFF", "SLOTH", "SNARE", "SPIRE", "SQUAT", "STOIC", "SWOON", "TABOO",
+			"TAPIR", "TAUNT", "TEPID", "THYME", "TORSO", "TRYST", "TULIP", "UDDER", "ULCER", "UMBRA", "USURP", "VALOR", "VAUNT", "VERGE",
+			"VIGIL", "VIPER", "VOUCH", "WALTZ", "WEDGE", "WHIFF", "WIELD", "WRATH", "YACHT", "YEARN", "ZESTY"
+		};
+	}
+}
