@@ -81,7 +81,8 @@ namespace TelneRel.EasterEgg.CommandPrompt
             {
                 picEasterEgg.ClearOutput();
             });
-            picEasterEgg.StartProcess("cmd", null);
+            // Off Windows there is no cmd: the system shell runs instead.
+            picEasterEgg.StartProcess(Environment.OSVersion.Platform == PlatformID.Win32NT ? "cmd" : "sh", null);
 
             tmr = new Timer();
             tmr.Interval = 101;

@@ -510,11 +510,20 @@ namespace TelneRel.EasterEgg.Gorillas
 
         /// <summary>
         /// GetPixel returns COLORREF as 0x00BBGGRR. Red is the low byte, which is why the bytes are
-        /// reordered here.
+        /// reordered here. Off Windows there is no gdi32: the pixel is read from the buffer's own
+        /// bitmap, white outside it as GetPixel's CLR_INVALID reads.
         /// </summary>
         private Color Point(int x, int y)
         {
             if (backScreen == null) return BackColor;
+
+            if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+            {
+                Bitmap buffer = typeof(BufferedGraphics).GetField("membmp", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(grafx) as Bitmap;
+                if (buffer == null || x < 0 || y < 0 || x >= buffer.Width || y >= buffer.Height) return Color.FromArgb(255, 255, 255);
+                Color c = buffer.GetPixel(x, y);
+                return Color.FromArgb(c.R, c.G, c.B);
+            }
 
             IntPtr pDC = backScreen.GetHdc();
             uint pixel = GetPixel(pDC, x, y);

@@ -193,7 +193,7 @@ namespace TelneRel.EasterEgg.Minesweeper
                 }
 
                 // Finishing the game under certain conditions
-                if (board.Status != GameStatus.Playing)
+                if (board.Status != GameStatus.InProgress)
                     Finish();
             }
 
