@@ -380,6 +380,10 @@ namespace TelneRel.FTPVersionChecker
             {
                 return true;
             }
+            else if (newIntVer < curIntVer)
+            {
+                return false;
+            }
             else
             {
                 curIntVer = Convert.ToInt32(vCurrentVer[1]);
@@ -387,6 +391,10 @@ namespace TelneRel.FTPVersionChecker
                 if (newIntVer > curIntVer)
                 {
                     return true;
+                }
+                else if (newIntVer < curIntVer)
+                {
+                    return false;
                 }
                 else
                 {

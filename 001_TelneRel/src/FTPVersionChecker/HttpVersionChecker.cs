@@ -408,6 +408,10 @@ namespace TelneRel.FTPVersionChecker
             {
                 return true;
             }
+            else if (newIntVer < curIntVer)
+            {
+                return false;
+            }
             else
             {
                 curIntVer = Convert.ToInt32(vCurrentVer[1]);
@@ -415,6 +419,10 @@ namespace TelneRel.FTPVersionChecker
                 if (newIntVer > curIntVer)
                 {
                     return true;
+                }
+                else if (newIntVer < curIntVer)
+                {
+                    return false;
                 }
                 else
                 {
