@@ -15,12 +15,16 @@ namespace TelneRel.Data.DataSource
     {
         private MySqlManager _msManager;
         private string[] saTables;
-        
+
+        /// <summary>The server's port, 3306 unless set.</summary>
+        public int iPort { get; set; }
+
         public InputMySql()
             : base()
         {
             _ds = new DataSet();
             _dt = new DataTable();
+            iPort = 3306;
         }
 
         protected override void connectToDb()
@@ -28,9 +32,9 @@ namespace TelneRel.Data.DataSource
             try
             {
                 _msManager = new MySqlManager();
-                // The port is fixed at 3306. A connection failure is only reported through the
-                // event, and readTables then fails on an unopened manager.
-                _msManager.OpenConnection(_sHost, 3306, _sDbName, _sUname, _sPword);
+                // A connection failure is only reported through the event, and readTables then
+                // fails on an unopened manager.
+                _msManager.OpenConnection(_sHost, iPort, _sDbName, _sUname, _sPword);
             }
             catch (Exception eExcp)
             {
