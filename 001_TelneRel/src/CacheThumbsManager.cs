@@ -108,6 +108,7 @@ namespace TelneRel {
 			ThumbsFolder = string.Empty;
 			ThumbsExtension = "jpg";
 			ThumbsCacheMaxCount = 10000;
+			queue = new Queue<CacheThumb>();
 		}
 
 		/// <summary>
@@ -327,6 +328,7 @@ namespace TelneRel {
 				// Cloned so the queue owns its copy while the caller keeps and disposes its own
 				// image.
 				queue.Enqueue(new CacheThumb(file, (Image)img.Clone()));
+				CreateThumb();
 			}
 			catch (Exception e) {
 				Console.WriteLine("Enqueue() Exception: " + e.Message);

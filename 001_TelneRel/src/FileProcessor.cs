@@ -269,8 +269,10 @@ namespace TelneRel
                         }
 
                         // Responding can throw, for example once the process has exited. The
-                        // exception is swallowed and the check is retried after 50 ms.
-                        if  (_process.Responding)
+                        // exception is swallowed and the check is retried after 50 ms. Off
+                        // Windows there is no window to ask (Mono always answers false): a
+                        // process that is running counts as responding.
+                        if  (Environment.OSVersion.Platform != PlatformID.Win32NT ? !_process.HasExited : _process.Responding)
                         {
                             break;
                             

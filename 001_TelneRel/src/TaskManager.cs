@@ -408,9 +408,21 @@ namespace TelneRel
 
         #region private methods
 
-        [DllImportAttribute("kernel32.dll", SetLastError = true)]
-        static extern bool GetSystemTimes(out FILETIME lpIdleTime,
+        [DllImportAttribute("kernel32.dll", EntryPoint = "GetSystemTimes", SetLastError = true)]
+        static extern bool NativeGetSystemTimes(out FILETIME lpIdleTime,
             out FILETIME lpKernelTime, out FILETIME lpUserTime);
+
+        /// <summary>
+        /// The kernel32, user32 and psapi calls below answer "failed" off Windows, where there is
+        /// no such library, so the callers return their own failure values.
+        /// </summary>
+        private static bool IsWindows { get { return Environment.OSVersion.Platform == PlatformID.Win32NT; } }
+
+        static bool GetSystemTimes(out FILETIME lpIdleTime, out FILETIME lpKernelTime, out FILETIME lpUserTime)
+        {
+            lpIdleTime = lpKernelTime = lpUserTime = new FILETIME();
+            return IsWindows && NativeGetSystemTimes(out lpIdleTime, out lpKernelTime, out lpUserTime);
+        }
 
         /// <summary>
         /// Gets GDI resource count (i.e., handle)
@@ -418,8 +430,13 @@ namespace TelneRel
         /// <param name="hProcess"></param>
         /// <param name="uiFlags"></param>
         /// <returns></returns>
-        [DllImport("User32")]
-        public static extern int GetGuiResources(
+        public static int GetGuiResources(IntPtr hProcess, int uiFlags)
+        {
+            return IsWindows ? NativeGetGuiResources(hProcess, uiFlags) : -1;
+        }
+
+        [DllImport("User32", EntryPoint = "GetGuiResources")]
+        private static extern int NativeGetGuiResources(
         IntPtr hProcess,  // handle of the process 
         int uiFlags       // The fuction returns GDI Objects when uiFlag=0
                           // or returns USER Objects when uiFlag=1           
@@ -444,11 +461,17 @@ namespace TelneRel
             public uint PeakPagefileUsage;
         }
 
-        [DllImport("psapi.dll", SetLastError = true)]
-        private static extern bool GetProcessMemoryInfo(
+        [DllImport("psapi.dll", EntryPoint = "GetProcessMemoryInfo", SetLastError = true)]
+        private static extern bool NativeGetProcessMemoryInfo(
             IntPtr hProcess,
             out PROCESS_MEMORY_COUNTERS counters,
             uint size);
+
+        private static bool GetProcessMemoryInfo(IntPtr hProcess, out PROCESS_MEMORY_COUNTERS counters, uint size)
+        {
+            counters = new PROCESS_MEMORY_COUNTERS { cb = size };
+            return IsWindows && NativeGetProcessMemoryInfo(hProcess, out counters, size);
+        }
 
         private ulong SubtractTimes(FILETIME a, FILETIME b)
         {

@@ -71,13 +71,18 @@ namespace TelneRel.GeoLocation
     public class GeoLocalizer
     {
         /// <summary>
+        /// The lookup service's address, {0} standing for the IP address asked; a run points it at
+        /// a local server.
+        /// </summary>
+        public string ServiceUrl { get; set; } = "http://ip-api.com/xml/{0}";
+
+        /// <summary>
         /// Returns null when the response has no query element, and Timezone always keeps its
         /// defaults. A failed HTTP request surfaces as a WebException from GetResponse.
         /// </summary>
         public LocationInfo HostIpToLocation(String ip)
         {
-            string url = "http://ip-api.com/xml/{0}";
-            url = String.Format(url, ip);
+            string url = String.Format(ServiceUrl, ip);
             HttpWebRequest webrequest = (HttpWebRequest)WebRequest.Create(url);
             LocationInfo info;
             using (HttpWebResponse response = (HttpWebResponse)webrequest.GetResponse())

@@ -692,9 +692,9 @@ namespace TelneRel.Scheduler
 			return iRet;
 		}
 		/// <summary>
-		/// Rounds up to the next slot. Start 10:00, interval 15, now 10:31 gives 31/15 = 2.07,
-		/// ceiling 3, so the next start is 10:45 and the end moves by the same 45 minutes. An
-		/// interval of 0 leaves both at their stored values.
+		/// Rounds up to the next slot, and never before the start. Start 10:00, interval 15, now
+		/// 10:31 gives 31/15 = 2.07, ceiling 3, so the next start is 10:45 and the end moves by the
+		/// same 45 minutes. An interval of 0 leaves both at their stored values.
 		/// </summary>
 		private void GetRealMinutes(DateTime dUtcNow)
 		{
@@ -708,7 +708,7 @@ namespace TelneRel.Scheduler
 				Int32 iMult = 0;
 				Double d = dUtcNow.Subtract(_StartTime.ToUniversalTime()).TotalMinutes;
 				if (_MultipleMinute != 0)
-					iMult = (int)Math.Ceiling(d/_MultipleMinute);
+					iMult = (int)Math.Ceiling(Math.Max(0, d) / _MultipleMinute);
 
 				_NextStart = _StartTime.ToUniversalTime().AddMinutes(iMult * _MultipleMinute);
 				_NextEnd = _EndTime.ToUniversalTime().AddMinutes(iMult * _MultipleMinute);
@@ -761,7 +761,7 @@ namespace TelneRel.Scheduler
 
 				Double d = dUtcNow.Subtract(_StartTime.ToUniversalTime()).TotalHours;
 				if (_MultipleHours != 0)
-					iMult = (int)Math.Ceiling(d/_MultipleHours);
+					iMult = (int)Math.Ceiling(Math.Max(0, d) / _MultipleHours);
 
 				_NextStart = _StartTime.ToUniversalTime().AddHours(iMult * _MultipleHours);
 				_NextEnd = _EndTime.ToUniversalTime().AddHours(iMult * _MultipleHours);
@@ -815,7 +815,7 @@ namespace TelneRel.Scheduler
 				Int32 iMult = 0;
 				Double d = dUtcNow.Subtract(_StartTime.ToUniversalTime()).TotalDays;
 				if (_MultipleDay != 0)
-					iMult = (int)Math.Ceiling(d/_MultipleDay);
+					iMult = (int)Math.Ceiling(Math.Max(0, d) / _MultipleDay);
 
 				_NextStart = _StartTime.ToUniversalTime().AddDays(iMult * _MultipleDay);
 				_NextEnd = _EndTime.ToUniversalTime().AddDays(iMult * _MultipleDay);

@@ -54,7 +54,7 @@ namespace TelneRel.WCF
 
             try
             {
-                string sPath = "http://" + "localhost" + ":" + "8090" + "/Test";
+                string sPath = "http://" + "localhost" + ":" + this.Port + "/Test";
                 
                 Uri BaseAddress = new Uri(sPath);
                                 
@@ -168,7 +168,7 @@ namespace TelneRel.WCF
             else
             {
                 WebHttpBehavior httpBehavior = new WebHttpBehavior();
-                
+                endPoint.Behaviors.Add(httpBehavior);
             }
             behavior = null;
 

@@ -91,7 +91,8 @@ namespace TelneRel.Data.DataSource
                 return;
             
             int i = sField.IndexOf(">");
-            int l = sField.LastIndexOf("<");
+            int l = sField.IndexOf("</td");
+            if (l < 0) l = sField.LastIndexOf("<");
             
             if (l <= i)
                 return;
@@ -205,19 +206,23 @@ namespace TelneRel.Data.DataSource
             
             string[] sTmpCell = new string[1];
             sTmpCell[0] = "<td";
+            // Rows and cells are numbered from 0, as Matrix counts them.
+            int iRow = 0;
             for (int iLst = 0; iLst < _lsRows.Count; iLst++)
             {
                 if (!_lsRows[iLst].Contains(sTmpCell[0]))
                     continue;
                 
                 string[] sTemp = _lsRows[iLst].Split(sTmpCell, StringSplitOptions.RemoveEmptyEntries);
+                int iColumn = 0;
                 for (int iCell = 0; iCell < sTemp.Length; iCell++)
                 {
                     if (!sTemp[iCell].Contains(sTmpCell[0].Remove(0, 1) + ">"))
                         continue;
                     
-                    createCells(iLst, iCell, sTemp[iCell]);
+                    createCells(iRow, iColumn++, sTemp[iCell]);
                 }
+                iRow++;
             }
             //Da qui iniziamo la procedura di conversione.
             mMatrix = new Matrix();
