@@ -13,7 +13,8 @@ namespace MySQLDriverCS
     {
         public MySQLConnectionString(string server, string database, string user, string password, int port)
         {
-            AsString = new MySqlConnectionStringBuilder { Server = server, Port = (uint)port, Database = database ?? string.Empty, UserID = user, Password = password }.ConnectionString;
+            // The connection takes part in no ambient transaction, as the library it stands in for never did.
+            AsString = new MySqlConnectionStringBuilder { Server = server, Port = (uint)port, Database = database ?? string.Empty, UserID = user, Password = password, AutoEnlist = false }.ConnectionString;
         }
 
         public string AsString { get; private set; }
