@@ -92,6 +92,13 @@ namespace ComponentFactory.Krypton.Toolkit
             }
         }
 
+        /// <summary>A designer resumes layout without performing it: the Panel is laid out once shown.</summary>
+        protected override void OnCreateControl()
+        {
+            base.OnCreateControl();
+            PerformLayout();
+        }
+
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);

@@ -330,8 +330,8 @@ namespace DJProLibrary.Data
             string ffmpegFile = "ffmpeg.exe";
             string filePath = Path.Combine(CurPath, ffmpegFile);
             // The search order is the application folder, then the shared common program files
-            // folder, then Config.BinFolder. An empty string means ffmpeg.exe was not found in any
-            // of them.
+            // folder, then Config.BinFolder, then (off Windows) the path. An empty string means
+            // ffmpeg was not found in any of them.
             if (!File.Exists(filePath))
             {
                 filePath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFilesX86), @"Taltavio Technology\Utility\FFMpeg\" + ffmpegFile);
@@ -339,6 +339,12 @@ namespace DJProLibrary.Data
             if (!File.Exists(filePath))
             {
                 filePath = Path.Combine(Config.BinFolder, ffmpegFile);
+            }
+            // Off Windows the program is "ffmpeg", found on the path.
+            if (!File.Exists(filePath) && Environment.OSVersion.Platform != PlatformID.Win32NT)
+            {
+                foreach (string folder in (Environment.GetEnvironmentVariable("PATH") ?? "").Split(Path.PathSeparator))
+                    if (File.Exists(Path.Combine(folder, "ffmpeg"))) { filePath = Path.Combine(folder, "ffmpeg"); break; }
             }
             if (!File.Exists(filePath)) { filePath = ""; };
 
@@ -470,7 +476,8 @@ namespace DJProLibrary.Data
             if (onlyFromCategori && null != mCategoriesOFC && mCategoriesOFC.Count > 0) { return mCategoriesOFC; }
 
             List<Categori> categories = new List<Categori>();
-            for (int i = 0; i < Categories.Count; i++)
+            // Categories stays null when the radio database could not be opened: there are none.
+            for (int i = 0; Categories != null && i < Categories.Count; i++)
             {
                 Categori cat = null;
                 // Reuses already converted categories by position, which relies on Categories

@@ -1,7 +1,4 @@
-using TelneRel.API.FileSystem;
-using TelneRel.API.Media.AudioFile;
 using DJProLibrary.Constants;
-using DJProLibrary.Databases.Classes;
 using DJProLibrary.Databases.Structures;
 using System;
 using System.Collections.Generic;

@@ -5,8 +5,6 @@ using System.Data;
 using System.Drawing;
 using TelneRel.Extensions;
 using DJProLibrary.Databases.Abstracts;
-using DJProLibrary.Utility.Classes;
-using DJProLibrary.Utility;
 
 namespace DJProLibrary.Databases.Inherited {
     public class DbManagerDjjprg : DbManager {
