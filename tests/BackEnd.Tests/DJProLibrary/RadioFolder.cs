@@ -23,7 +23,7 @@ namespace BackEnd.Tests.DJProLibrary
             foreach (string file in Directory.GetFiles(Path.Combine(data, "CONFIG")))
                 File.Copy(file, Path.Combine(Root, "CONFIG", Path.GetFileName(file)));
             Directory.CreateDirectory(Path.Combine(Root, "DBPRO"));
-            using (SqliteConnection db = new SqliteConnection("Data Source=" + Path.Combine(Root, "DBPRO", "DJPro.db")))
+            using (SqliteConnection db = new SqliteConnection("Data Source=" + Path.Combine(Root, "DBPRO", "DJPro.db") + ";Enlist=N"))
             {
                 db.Open();
                 using (SqliteCommand create = db.CreateCommand())

@@ -73,7 +73,8 @@ namespace DJProLibrary.Databases.Engines
         public string OpenConnection(string databasePath)
         {
             string file = Path.Combine(databasePath ?? "", DatabaseFile);
-            connection = new SqliteConnection("Data Source=" + file);
+            // The radio's database takes part in no ambient transaction of the calling thread.
+            connection = new SqliteConnection("Data Source=" + file + ";Enlist=N");
             connection.Open();
             return connection.ConnectionString;
         }
