@@ -268,7 +268,7 @@ namespace SHTigerShark
                 int iLanguage = CultureInfo.CurrentUICulture.TextInfo.ANSICodePage;
                 // ilRetLen receives how many bytes of Req make up the request, and only that many
                 // are sent.
-                byte[] Req = SNMP.CreateSMNPRequest(SNMP_TYPE.snmpSet, _writeCommunity, sCommand, SNMP_TYPE.snmpOctetString, Encoding.GetEncoding(iLanguage).GetBytes(sMessage), ref ilRetLen);
+                byte[] Req = SNMP.CreateSMNPRequest(SNMP_TYPE.SetRequest, _writeCommunity, sCommand, SNMP_TYPE.OctetString, Encoding.GetEncoding(iLanguage).GetBytes(sMessage), ref ilRetLen);
                 // IPAddress.Parse throws on a malformed address, which the catch turns into false.
                 IPEndPoint iep2 = new IPEndPoint(System.Net.IPAddress.Parse(_ipAddress), _udpPort);
                 if (iep2 == null) return false;

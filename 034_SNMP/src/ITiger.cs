@@ -1,3 +1,5 @@
+using TIGER.SNMP;
+
 /// <summary>
 /// Every call takes host, port and timeout, so no connection or state is kept between calls.
 /// </summary>

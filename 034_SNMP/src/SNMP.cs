@@ -12,6 +12,8 @@ using TelneRel.SNMP.Security;
 using System.Threading;
 using System.Collections;
 using System.Reflection;
+using SnmpType = SNMP_TYPE;
+using GenericCode = TRAP_GENERIC_CODE;
 
 public abstract class SNMP
 {
@@ -533,7 +535,7 @@ public abstract class SNMP
 						if ( v.Id == null ) continue;
 						if ( v.Data == null ) continue;
 
-						sp.Variables.Add(new SNMP_VARIABLE(v.Id.ToString(), v.Id.GetBytes(), v.Id.TypeCode, v.Data.GetBytes()));
+						sp.Variables.Add(new SNMP_VARIABLE(v.Id.ToString(), v.Id.GetBytes(), v.Data.TypeCode, v.Data.GetBytes()));
 						v = null;
 					}
 				}
@@ -606,7 +608,7 @@ public abstract class SNMP
 						if ( v.Id == null ) continue;
 						if ( v.Data == null ) continue;
 
-						sp.Variables.Add(new SNMP_VARIABLE(v.Id.ToString(), v.Id.GetBytes(), v.Id.TypeCode, v.Data.GetBytes()));
+						sp.Variables.Add(new SNMP_VARIABLE(v.Id.ToString(), v.Id.GetBytes(), v.Data.TypeCode, v.Data.GetBytes()));
 						v = null;
 					}// for
 					pdu = null;
@@ -774,7 +776,7 @@ public abstract class SNMP
 				{
 					if ( v.Value == null ) continue;
 					if ( v.OID == null ) continue;
-					Variable var = new Variable(new ObjectIdentifier(v.CommandOID), DataFactory.CreateSnmpData(v.Value));
+					Variable var = new Variable(new ObjectIdentifier(v.CommandOID), SnmpDataFactory(v.Type, v.Value));
 					if ( var != null ) value.Add(var);
 				}
 			IPAddress server = IPAddress.Loopback;

@@ -1,5 +1,6 @@
 using System.Runtime.InteropServices;
 using System.Text;
+using TIGER.SNMP;
 
 /// <summary>
 /// No class interface is generated, so COM clients reach these members only through ITiger.

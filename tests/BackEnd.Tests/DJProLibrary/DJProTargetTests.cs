@@ -3,12 +3,9 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Text;
-using System.Threading;
-using System.Windows.Forms;
+using BackEnd.Tests.SocialHub;
 using DJProLibrary.Data;
 using SHDJPro;
-using SHWatchFolder;
-using SocialHubLibrary;
 using Xunit;
 
 namespace BackEnd.Tests.DJProLibrary
@@ -33,29 +30,14 @@ namespace BackEnd.Tests.DJProLibrary
             {
                 string inbox = Directory.CreateDirectory(Path.Combine(radio.Root, "inbox")).FullName;
                 string sms = Directory.CreateDirectory(Path.Combine(radio.Root, "sms")).FullName;
-                // As in the hub program, the hub hands the plugins' events to this (screen) thread.
-                SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
-                Hub hub = new Hub();
-                WatchFolder source = new WatchFolder { Name = "inbox", FolderPath = inbox, FolderPathSearchPattern = "*.txt|*.wav", Interval = 1 };
                 DJPro target = new DJPro { TargetDir = sms, RadioPath = radio.CommandLine, Table = "SOCIAL", MediaEnabled = true };
-                hub.AddSource(source);
-                hub.AddTarget(target);
-                Cross cross = new Cross { Source = source, IsAutomatic = true };
-                cross.Targets.Add(target);
-                hub.AddCross(cross);
-                source.Start();
-
-                File.WriteAllText(Path.Combine(inbox, "ann.txt"), "Play something blue");
-                File.WriteAllText(Path.Combine(inbox, "bob.txt"), "Greetings, from the lake");
-                WriteWav(Path.Combine(inbox, "call.wav"));
-                for (int i = 0; i < 200 && target.Sent.Count < 3; i++)
+                using (WatchFolderCross hub = new WatchFolderCross(inbox, "*.txt|*.wav", target))
                 {
-                    hub.SourceDispatcher.Timer(false);
-                    Application.DoEvents();
-                    Thread.Sleep(100);
+                    hub.Drop("ann.txt", f => File.WriteAllText(f, "Play something blue"));
+                    hub.Drop("bob.txt", f => File.WriteAllText(f, "Greetings, from the lake"));
+                    hub.Drop("call.wav", WriteWav);
+                    hub.RunUntil(() => target.Sent.Count >= 3);
                 }
-                source.Stop();
-                SynchronizationContext.SetSynchronizationContext(null);
                 Assert.Equal(3, target.Sent.Count);
 
                 string[] lines = File.ReadAllLines(Path.Combine(sms, string.Format("{0:dd-MM-yy}", DateTime.Now) + ".SMS"), Encoding.GetEncoding(1252));

@@ -37,10 +37,10 @@ namespace BackEnd.Tests.Servers
                 RedirectStandardOutput = true,
                 RedirectStandardError = true
             });
-            _process.OutputDataReceived += (s, e) => { };
-            _process.ErrorDataReceived += (s, e) => { };
-            _process.BeginOutputReadLine();
-            _process.BeginErrorReadLine();
+            // Drained on threads of their own: Mono's asynchronous reads each hold a pool thread,
+            // which the code under test needs.
+            foreach (StreamReader output in new[] { _process.StandardOutput, _process.StandardError })
+                new Thread(() => output.ReadToEnd()) { IsBackground = true }.Start();
             for (int i = 0; waitForTcp && i < 200; i++)
             {
                 try { using (new TcpClient("127.0.0.1", Port)) break; }

@@ -1,0 +1,113 @@
+using System.Collections.Generic;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
+using System.Threading;
+using BackEnd.Tests.Servers;
+using TelneRel.SNMP;
+using TIGER.SNMP;
+using Xunit;
+
+namespace BackEnd.Tests.SNMP
+{
+    public class SnmpTests
+    {
+        private static string WaitFor(Snmpd device, string oid, string value)
+        {
+            string got = null;
+            for (int i = 0; i < 30 && (got = device.Get(oid)) != value; i++) Thread.Sleep(100);
+            return got;
+        }
+
+        [Fact]
+        public void TigerWritesRadioTextDatasetAndSourceAndReadsTheDeviceBack()
+        {
+            using (Snmpd device = new Snmpd())
+            {
+                Tiger tiger = new Tiger();
+                Assert.True(tiger.SetRT("127.0.0.1", device.Port, 1000, "Blue Night - Ann Lee") > 0);
+                tiger.SetActiveDataset("127.0.0.1", device.Port, 1000, 3);
+                tiger.SetInputSource("127.0.0.1", device.Port, 1000, 2);
+                Assert.Equal("\"Blue Night - Ann Lee\"", WaitFor(device, Snmpd.RadioText, "\"Blue Night - Ann Lee\""));
+                Assert.Equal("3", WaitFor(device, Snmpd.ActiveDataset, "3"));
+
+                TigerResult source = tiger.GetInputSource("127.0.0.1", device.Port, 1000);
+                Assert.Equal(0, source.ErrorStatus);
+                Assert.Equal(new byte[] { 2 }, source.Value);
+                Assert.Equal(new byte[] { 3 }, tiger.GetActiveDataset("127.0.0.1", device.Port, 1000).Value);
+                Assert.Equal(new byte[] { 1 }, tiger.GetMPXStatus("127.0.0.1", device.Port, 1000).Value);
+                // 750 in the fewest bytes.
+                Assert.Equal(new byte[] { 0x02, 0xEE }, tiger.GetMPXDeviation("127.0.0.1", device.Port, 1000).Value);
+            }
+        }
+
+        [Fact]
+        public void GetSetAndGetBulkAnswerWithTheDevicesValuesAndErrors()
+        {
+            using (Snmpd device = new Snmpd())
+            {
+                SNMP_PACKET set = global::SNMP.set(SNMP_TYPE.SetRequest, "127.0.0.1", device.Port, "private", Snmpd.RadioText, SNMP_TYPE.OctetString, Encoding.ASCII.GetBytes("Morning show"));
+                Assert.Equal(0, set.ErrorStatus);
+                Assert.Equal("\"Morning show\"", device.Get(Snmpd.RadioText));
+
+                SNMP_PACKET get = global::SNMP.get(SNMP_TYPE.GetRequest, "127.0.0.1", device.Port, "public", Snmpd.RadioText);
+                Assert.Equal(SNMP_TYPE.ResponsePdu, get.Type);
+                Assert.Equal("public", get.Community);
+                SNMP_VARIABLE text = get.Variables.Single();
+                Assert.Equal(Snmpd.RadioText, text.CommandOID);
+                Assert.Equal("Morning show", global::SNMP.GetStringFromValue(text.Type, text.Value));
+
+                // A v1 agent answers noSuchName (2) for the first binding it can't write or find.
+                Assert.Equal(2, global::SNMP.set(SNMP_TYPE.SetRequest, "127.0.0.1", device.Port, "public", Snmpd.InputSource, SNMP_TYPE.Unsigned32, new byte[] { 5 }).ErrorStatus);
+                SNMP_PACKET missing = global::SNMP.get(SNMP_TYPE.GetRequest, "127.0.0.1", device.Port, "public", "1.3.6.1.4.1.27295.9.9.0");
+                Assert.Equal(2, missing.ErrorStatus);
+                Assert.Equal(1, missing.ErrorIndex);
+                // No agent: the empty packet.
+                Assert.Equal(-1, global::SNMP.get(SNMP_TYPE.GetRequest, "127.0.0.1", LocalServer.FreePort(), "public", Snmpd.RadioText, 300).ErrorStatus);
+
+                int length = 0;
+                byte[] bulk = global::SNMP.CreateV2SMNPRequest(SNMP_TYPE.GetBulkRequestPdu, 0, 5, "public", new List<string> { "1.3.6.1.4.1.27295.2.1" }, SNMP_TYPE.Null, null, ref length);
+                SNMP_PACKET next = global::SNMP.GetPacket(global::SNMP.Send("127.0.0.1", device.Port, bulk, length, 1000));
+                Assert.Equal((int)VersionCode.V2, next.Version);
+                Assert.Equal(new[] { Snmpd.InputSource, Snmpd.ActiveDataset, Snmpd.MPXStatus, Snmpd.MPXDeviation, Snmpd.RadioText }, next.Variables.Select(v => v.CommandOID));
+                Assert.Equal("750", global::SNMP.GetStringFromValue(next.Variables[3].Type, next.Variables[3].Value));
+            }
+        }
+
+        [Fact]
+        public void TrapsAreEncodedAndParsedBack()
+        {
+            using (UdpClient receiver = new UdpClient(new IPEndPoint(IPAddress.Loopback, 0)))
+            {
+                receiver.Client.ReceiveTimeout = 3000;
+                int port = ((IPEndPoint)receiver.Client.LocalEndPoint).Port;
+                List<SNMP_VARIABLE> vars = new List<SNMP_VARIABLE> { new SNMP_VARIABLE(Snmpd.RadioText, SNMP_TYPE.OctetString, Encoding.ASCII.GetBytes("off air")) };
+                IPEndPoint from = null;
+
+                Assert.True(global::SNMP.SendTrap("127.0.0.1", vars, VersionCode.V1, "1.3.6.1.4.1.27295.11", port, "traps", TRAP_GENERIC_CODE.EnterpriseSpecific, 4, 1234));
+                byte[] v1 = receiver.Receive(ref from);
+                Assert.True(global::SNMP.IsTrap(v1));
+                SNMP_PACKET trap = global::SNMP.GetTrap(v1);
+                Assert.Equal(SNMP_TYPE.TrapV1Pdu, trap.Type);
+                Assert.Equal("1.3.6.1.4.1.27295.11", trap.Trap.Enterprise);
+                Assert.Equal(TRAP_GENERIC_CODE.EnterpriseSpecific, trap.Trap.Generic);
+                Assert.Equal(4, trap.Trap.Specific);
+                Assert.Equal(1234u, trap.Trap.TimeStamp);
+                Assert.Equal("traps", trap.Trap.Community);
+                Assert.Equal("off air", global::SNMP.GetStringFromValue(trap.Trap.Variables[0].Type, trap.Trap.Variables[0].Value));
+
+                // v2: sysUpTime.0 and snmpTrapOID.0 come first.
+                Assert.True(global::SNMP.SendTrap("127.0.0.1", vars, VersionCode.V2, "1.3.6.1.4.1.27295.11", port, "traps", TRAP_GENERIC_CODE.EnterpriseSpecific, 4, 1234));
+                trap = global::SNMP.GetTrap(receiver.Receive(ref from));
+                Assert.Equal((int)VersionCode.V2, trap.Version);
+                Assert.Equal("1.3.6.1.4.1.27295.11", trap.Trap.Enterprise);
+                Assert.Equal(1234u, trap.Trap.TimeStamp);
+                Assert.Equal(new[] { "1.3.6.1.2.1.1.3.0", "1.3.6.1.6.3.1.1.4.1.0", Snmpd.RadioText }, trap.Trap.Variables.Select(v => v.CommandOID));
+
+                // An inform nobody answers fails.
+                Assert.False(global::SNMP.SendTrap("127.0.0.1", vars, VersionCode.V3, "1.3.6.1.4.1.27295.11", port, "traps", TRAP_GENERIC_CODE.EnterpriseSpecific, 4, 1234));
+            }
+        }
+    }
+}
