@@ -6,6 +6,7 @@ using System.Text;
 using BackEnd.Tests.SocialHub;
 using DJProLibrary.Data;
 using SHDJPro;
+using SHWatchFolder;
 using Xunit;
 
 namespace BackEnd.Tests.DJProLibrary
@@ -31,11 +32,11 @@ namespace BackEnd.Tests.DJProLibrary
                 string inbox = Directory.CreateDirectory(Path.Combine(radio.Root, "inbox")).FullName;
                 string sms = Directory.CreateDirectory(Path.Combine(radio.Root, "sms")).FullName;
                 DJPro target = new DJPro { TargetDir = sms, RadioPath = radio.CommandLine, Table = "SOCIAL", MediaEnabled = true };
-                using (WatchFolderCross hub = new WatchFolderCross(inbox, "*.txt|*.wav", target))
+                using (HubCross hub = new HubCross(new WatchFolder { Name = "inbox", FolderPath = inbox, FolderPathSearchPattern = "*.txt|*.wav", Interval = 1 }, target))
                 {
-                    hub.Drop("ann.txt", f => File.WriteAllText(f, "Play something blue"));
-                    hub.Drop("bob.txt", f => File.WriteAllText(f, "Greetings, from the lake"));
-                    hub.Drop("call.wav", WriteWav);
+                    HubCross.Drop(inbox, "ann.txt", f => File.WriteAllText(f, "Play something blue"));
+                    HubCross.Drop(inbox, "bob.txt", f => File.WriteAllText(f, "Greetings, from the lake"));
+                    HubCross.Drop(inbox, "call.wav", WriteWav);
                     hub.RunUntil(() => target.Sent.Count >= 3);
                 }
                 Assert.Equal(3, target.Sent.Count);

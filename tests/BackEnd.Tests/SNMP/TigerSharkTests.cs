@@ -3,6 +3,7 @@ using System.IO;
 using BackEnd.Tests.Servers;
 using BackEnd.Tests.SocialHub;
 using SHTigerShark;
+using SHWatchFolder;
 using Xunit;
 
 namespace BackEnd.Tests.SNMP
@@ -17,13 +18,13 @@ namespace BackEnd.Tests.SNMP
             {
                 TigerShark target = new TigerShark { IPAddress = "127.0.0.1", UdpPort = device.Port };
                 string text = null;
-                using (WatchFolderCross hub = new WatchFolderCross(inbox, "*.txt", target))
+                using (HubCross hub = new HubCross(new WatchFolder { Name = "inbox", FolderPath = inbox, Interval = 1 }, target))
                 {
-                    hub.Drop("ann.txt", f => File.WriteAllText(f, "Play something blue"));
+                    HubCross.Drop(inbox, "ann.txt", f => File.WriteAllText(f, "Play something blue"));
                     hub.RunUntil(() => (text = device.Get(Snmpd.RadioText)) == "\"RADIOTEXT, \\\"annPlay something blue\\\"\"");
                     Assert.Equal("\"RADIOTEXT, \\\"annPlay something blue\\\"\"", text);
 
-                    hub.Drop("bob.txt", f => File.WriteAllText(f, "Greetings from the lake, where the sun is shining all day long"));
+                    HubCross.Drop(inbox, "bob.txt", f => File.WriteAllText(f, "Greetings from the lake, where the sun is shining all day long"));
                     hub.RunUntil(() => (text = device.Get(Snmpd.RadioText)) != "\"RADIOTEXT, \\\"annPlay something blue\\\"\"");
                 }
                 // 63 characters and the closing quote.

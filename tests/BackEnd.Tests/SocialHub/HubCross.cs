@@ -2,42 +2,41 @@ using System;
 using System.IO;
 using System.Threading;
 using System.Windows.Forms;
-using SHWatchFolder;
 using SocialHubLibrary;
 
 namespace BackEnd.Tests.SocialHub
 {
     /// <summary>
-    /// A hub as the hub program runs it: a WatchFolder source on a folder, crossed automatically to
-    /// one target, with the plugins' events handed to this (screen) thread.
+    /// A hub as the hub program runs it: a source crossed automatically to one target, started,
+    /// with the plugins' events handed to this (screen) thread.
     /// </summary>
-    public sealed class WatchFolderCross : IDisposable
+    public sealed class HubCross : IDisposable
     {
         public readonly Hub Hub;
-        public readonly WatchFolder Source;
+        public readonly ISource Source;
 
-        public WatchFolderCross(string folder, string pattern, ITarget target)
+        public HubCross(ISource source, ITarget target)
         {
             SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
             Hub = new Hub();
-            Source = new WatchFolder { Name = "inbox", FolderPath = folder, FolderPathSearchPattern = pattern, Interval = 1 };
-            Hub.AddSource(Source);
+            Source = source;
+            Hub.AddSource(source);
             Hub.AddTarget(target);
-            Cross cross = new Cross { Source = Source, IsAutomatic = true };
+            Cross cross = new Cross { Source = source, IsAutomatic = true };
             cross.Targets.Add(target);
             Hub.AddCross(cross);
-            Source.Start();
+            source.Start();
         }
 
         /// <summary>
-        /// Writes a file beside the folder and moves it in whole: the source takes a text file it
-        /// finds still empty as done with.
+        /// Writes a file beside the folder and moves it in whole: a watch folder takes a text file
+        /// it finds still empty as done with.
         /// </summary>
-        public void Drop(string name, Action<string> write)
+        public static void Drop(string folder, string name, Action<string> write)
         {
-            string staged = Path.Combine(Path.GetDirectoryName(Source.FolderPath.TrimEnd(Path.DirectorySeparatorChar)), Guid.NewGuid().ToString("N") + name);
+            string staged = Path.Combine(Path.GetDirectoryName(folder.TrimEnd(Path.DirectorySeparatorChar)), Guid.NewGuid().ToString("N") + name);
             write(staged);
-            File.Move(staged, Path.Combine(Source.FolderPath, name));
+            File.Move(staged, Path.Combine(folder, name));
         }
 
         /// <summary>Runs the hub until done holds, for 20 seconds at most.</summary>
