@@ -44,7 +44,7 @@ namespace EmailWrapper
         /// Null input leaves every property at its constructor default; a new Guid is assigned on
         /// each call.
         /// </summary>
-        internal virtual void Set(Taltavio.Email.Attachment obj)
+        internal virtual void Set(Axel.Email.Attachment obj)
         {
             if (obj == null) return;
 
