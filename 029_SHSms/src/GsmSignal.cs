@@ -217,4 +217,12 @@ namespace SHSms
         }
     }
 
+    /// <summary>The side the shortest bar stands on, and the way the bars grow.</summary>
+    public enum SignalDirection
+    {
+        LeftRight,
+        TopBottom,
+        RightLeft,
+        BottomTop
+    }
 }

@@ -177,6 +177,16 @@ namespace ComponentFactory.Krypton.Toolkit
             }
         }
 
+        /// <summary>
+        /// The Panel takes its size at once, even while layout is suspended, so that the children
+        /// placed in it afterwards anchor to its real size.
+        /// </summary>
+        protected override void OnSizeChanged(EventArgs e)
+        {
+            base.OnSizeChanged(e);
+            Panel.Bounds = DisplayRectangle;
+        }
+
         protected override void OnPaint(PaintEventArgs e)
         {
             HeadingPainter.Paint(e.Graphics, new Rectangle(0, 0, Width, Bar), ValuesPrimary, Font, HeaderStylePrimary == HeaderStyle.Secondary);

@@ -29,6 +29,27 @@ namespace ComponentFactory.Krypton.Toolkit
             if (text.Font != null && !text.Font.Equals(Font)) Font = text.Font;
             if (!text.Color1.IsEmpty && text.Color1 != ForeColor) ForeColor = text.Color1;
             base.OnPaint(e);
+            if (Values.ExtraText.Length > 0)
+                TextRenderer.DrawText(e.Graphics, Values.ExtraText, Font, new Rectangle(ExtraTextLeft(), 0, Width, Height), ForeColor, TextFormatFlags.VerticalCenter);
+        }
+
+        private int ExtraTextLeft()
+        {
+            return Padding.Left + (Image == null ? 0 : Image.Width) + TextRenderer.MeasureText(Text, Font).Width + 2;
+        }
+
+        internal void ExtraTextChanged()
+        {
+            if (AutoSize) Size = GetPreferredSize(Size.Empty);
+            Invalidate();
+        }
+
+        public override Size GetPreferredSize(Size proposedSize)
+        {
+            Size size = base.GetPreferredSize(proposedSize);
+            if (Values != null && Values.ExtraText.Length > 0)
+                size.Width = ExtraTextLeft() + TextRenderer.MeasureText(Values.ExtraText, Font).Width;
+            return size;
         }
     }
 

@@ -15,7 +15,18 @@ namespace ComponentFactory.Krypton.Toolkit
 
         public string Text { get { return _owner.Text; } set { _owner.Text = value; } }
 
-        public string ExtraText { get; set; } = string.Empty;
+        private string _extraText = string.Empty;
+
+        /// <summary>A label draws it after its text.</summary>
+        public string ExtraText
+        {
+            get { return _extraText; }
+            set
+            {
+                _extraText = value ?? string.Empty;
+                if (_owner is KryptonLabel label) label.ExtraTextChanged();
+            }
+        }
 
         public Image Image
         {

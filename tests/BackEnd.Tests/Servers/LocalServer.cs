@@ -19,6 +19,9 @@ namespace BackEnd.Tests.Servers
 
         public LocalServer() { Directory.CreateDirectory(Folder); }
 
+        /// <summary>The program's standard input.</summary>
+        public StreamWriter Input { get { return _process.StandardInput; } }
+
         public static int FreePort()
         {
             TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
@@ -34,6 +37,7 @@ namespace BackEnd.Tests.Servers
             _process = Process.Start(new ProcessStartInfo(program, arguments.Replace("{port}", Port.ToString()).Replace("{folder}", Folder))
             {
                 UseShellExecute = false,
+                RedirectStandardInput = true,
                 RedirectStandardOutput = true,
                 RedirectStandardError = true
             });
