@@ -1,5 +1,6 @@
 using System.Windows.Forms;
 using System;
+using TelneRel;
 using TelneRel.Functions.SystemInfo;
 using FlickrNet;
 using System.Collections.Generic;

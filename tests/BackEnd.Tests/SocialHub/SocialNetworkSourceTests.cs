@@ -1,0 +1,65 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Linq;
+using BackEnd.Tests.Servers;
+using SHMultiDumper;
+using Xunit;
+
+namespace BackEnd.Tests.SocialHub
+{
+    /// <summary>The Flickr, Facebook and X sources against the stand-in of the three APIs (stubs/SocialApi).</summary>
+    public class SocialNetworkSourceTests
+    {
+        private const string Users = "\"users\": [{\"email\": \"ann@example.org\", \"password\": \"secret\"}]";
+
+        /// <summary>The stand-in, answering from the data in its folder, with a picture there.</summary>
+        private static LocalServer SocialApi(string data)
+        {
+            LocalServer api = new LocalServer();
+            using (Bitmap picture = new Bitmap(8, 6)) picture.Save(Path.Combine(api.Folder, "beach.png"), ImageFormat.Png);
+            File.WriteAllText(Path.Combine(api.Folder, "posts.json"), "{" + Users + ", " + data + "}");
+            return api.Start("/usr/bin/python3", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SocialApi", "server.py") + " --port {port} --data {folder}/posts.json");
+        }
+
+        private static void RunFor(HubCross hub, double seconds)
+        {
+            DateTime end = DateTime.Now.AddSeconds(seconds);
+            hub.RunUntil(() => DateTime.Now > end);
+        }
+
+        private static string Taken(double minutesAgo)
+        {
+            return DateTime.Now.AddMinutes(-minutesAgo).ToString("yyyy-MM-dd HH:mm:ss");
+        }
+
+        private static string FlickrPhoto(string id, string tags, double minutesAgo)
+        {
+            return "{\"id\": \"" + id + "\", \"owner\": \"owner" + id + "\", \"title\": \"Photo " + id + "\", \"tags\": [" + tags + "], \"taken\": \"" + Taken(minutesAgo) + "\", \"image\": \"beach.png\"}";
+        }
+
+        [Fact]
+        public void FlickrPhotosWithTheTagBecomeMessagesOnceAndAWrongPasswordFails()
+        {
+            string photos = FlickrPhoto("1", "\"sea\"", 60) + ", " + FlickrPhoto("2", "\"sun\", \"sea\"", 30) + ", " + FlickrPhoto("3", "\"city\"", 20);
+            using (LocalServer api = SocialApi("\"flickr\": [" + photos + "]"))
+            {
+                FlickrNet.Flickr.BaseAddress = "http://127.0.0.1:" + api.Port + "/";
+                Assert.False(new SHFlickr.Flickr { Email = "ann@example.org", Password = "wrong" }.Login(false));
+
+                MultiDumper target = new MultiDumper { TargetDir = api.Folder, CGFormat = true };
+                using (HubCross hub = new HubCross(new SHFlickr.Flickr { Email = "ann@example.org", Password = "secret", Tags = "#sea", Interval = 1 }, target))
+                {
+                    hub.RunUntil(() => target.Sent.Count >= 2);
+                    File.WriteAllText(Path.Combine(api.Folder, "posts.json"), "{" + Users + ", \"flickr\": [" + photos + ", " + FlickrPhoto("4", "\"sea\"", 0) + "]}");
+                    hub.RunUntil(() => target.Sent.Count >= 3);
+                    RunFor(hub, 2.5);
+                }
+                Assert.Equal(new[] { "Photo 1", "Photo 2", "Photo 4" }, target.Sent.Select(m => m.Body));
+                Assert.Equal("owner1", target.Sent[0].Sender);
+                Assert.Equal(new Size(8, 6), target.Sent[0].Picture.Size);
+            }
+        }
+    }
+}
