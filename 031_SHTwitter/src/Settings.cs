@@ -146,7 +146,7 @@ namespace SHTwitter
     /// </summary>
     public class TwitterXmlSettings 
     {
-        private Twitter _tweet;
+        private X _tweet;
 
         public object Value
         {
@@ -155,7 +155,7 @@ namespace SHTwitter
             {
                 // Anything that is not a Twitter leaves _tweet null, so Get returns an empty
                 // element and Set returns false.
-                _tweet = value as Twitter;
+                _tweet = value as X;
             }
         }
 

@@ -5,6 +5,7 @@ using TelneRel;
 using TelneRel.Functions;
 using TelneRel.Logger;
 using TelneRel.Forms;
+using OpenFileDialog = System.Windows.Forms.OpenFileDialog;
 using SocialHubLibrary;
 
 namespace SHTwitter

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 
+using TelneRel;
 using Twitterizer;
 using Twitterizer.Entities;
 

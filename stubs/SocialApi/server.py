@@ -2,7 +2,7 @@
 """Stand-in for the online Flickr, Facebook Graph and X (Twitter) APIs, which can't be had here.
 It answers on 127.0.0.1 from the posts in a data file, read again at every request (so a post
 added to the file arrives at the next search), filtered as each query asks: tags and taken date
-(Flickr), hashtag or mention and since id (X), feed, news feed or page and since time (Facebook).
+(Flickr), hashtag or mention, since id and date (X), feed, news feed or page and since time (Facebook).
 Pictures are the files beside the data file. Sign-in is a plain stand-in: POST /signin with
 service, email and password answers a token for a user of the data file, else 401.
 
@@ -105,7 +105,8 @@ class Handler(BaseHTTPRequestHandler):
             return self.answer(404, {"errors": [{"code": 34, "message": "Sorry, that page does not exist"}]})
         terms = [t.strip().lower() for t in query.get("q", "").split(",") if t.strip()]
         since_id = int(query.get("since_id", 0) or 0)
-        tweets = [t for t in load()["twitter"] if t["id"] > since_id
+        since = query.get("since", "")
+        tweets = [t for t in load()["twitter"] if t["id"] > since_id and t["created"][:10] >= since
                   and any(re.search(re.escape(term) + r"\b", t["text"].lower()) for term in terms)]
         tweets = sorted(tweets, key=lambda t: -t["id"])[:int(query.get("count", 15))]
         self.answer(200, {"statuses": [{

@@ -61,5 +61,36 @@ namespace BackEnd.Tests.SocialHub
                 Assert.Equal(new Size(8, 6), target.Sent[0].Picture.Size);
             }
         }
+
+        private static string Tweet(int id, string text, string user, double minutesAgo, bool photo = false)
+        {
+            return "{\"id\": " + id + ", \"created\": \"" + DateTime.UtcNow.AddMinutes(-minutesAgo).ToString("yyyy-MM-ddTHH:mm:ssZ") + "\", \"text\": \"" + text
+                + "\", \"user\": {\"id\": " + id + ", \"name\": \"" + user + "\", \"screen_name\": \"" + user.ToLowerInvariant() + "\"}" + (photo ? ", \"image\": \"beach.png\"" : "") + "}";
+        }
+
+        [Fact]
+        public void PostsWithTheHashtagOrMentionBecomeMessagesOnceWithoutTheTagsWhenAsked()
+        {
+            string tweets = Tweet(5001, "Great show tonight #radio", "Ann", 60, true) + ", " + Tweet(5002, "@djann play something blue", "Bob", 30) + ", " + Tweet(5003, "Nothing to see here", "Cy", 20);
+            using (LocalServer api = SocialApi("\"twitter\": [" + tweets + "]"))
+            {
+                Twitterizer.TwitterApi.BaseAddress = "http://127.0.0.1:" + api.Port + "/";
+                Assert.False(new SHTwitter.X { Email = "ann@example.org", Password = "wrong" }.Login(false));
+
+                MultiDumper target = new MultiDumper { TargetDir = api.Folder, CGFormat = true };
+                SHTwitter.X source = new SHTwitter.X { Email = "ann@example.org", Password = "secret", HashTag = "#radio", Mention = "@djann", Interval = 1,
+                    SenderName = TwitterWrapper.EnumTwitterUser.ScreenName, DeleteTag = true };
+                using (HubCross hub = new HubCross(source, target))
+                {
+                    hub.RunUntil(() => target.Sent.Count >= 2);
+                    File.WriteAllText(Path.Combine(api.Folder, "posts.json"), "{" + Users + ", \"twitter\": [" + tweets + ", " + Tweet(5004, "#radio news at nine", "Dee", 0) + "]}");
+                    hub.RunUntil(() => target.Sent.Count >= 3);
+                    RunFor(hub, 2.5);
+                }
+                Assert.Equal(new[] { "@ann", "@bob", "@dee" }, target.Sent.Select(m => m.Sender));
+                Assert.Equal(new[] { "Great show tonight", "play something blue", "news at nine" }, target.Sent.Select(m => m.Body));
+                Assert.Equal(new Size(8, 6), target.Sent[0].Picture.Size);
+            }
+        }
     }
 }
