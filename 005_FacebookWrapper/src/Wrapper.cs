@@ -1,3 +1,4 @@
+using TelneRel;
 using TelneRel.Functions.SystemInfo;
 using Facebook;
 using Facebook.Utility;

@@ -120,7 +120,7 @@ namespace SHFlickr
         private void Wrapper_OnErrorMessage(string sMessage)
         {
             IsDownloading = false;
-            if (!wrapper.IsInitialized)
+            if (wrapper != null && !wrapper.IsInitialized)
             {
                 AccessToken = string.Empty;
                 wrapper = null;

@@ -138,7 +138,7 @@ namespace SHTwitter
         private void Wrapper_OnErrorMessage(string sMessage)
         {
             IsDownloading = false;
-            if (!wrapper.IsInitialized)
+            if (wrapper != null && !wrapper.IsInitialized)
             {
                 AccessToken = string.Empty;
                 wrapper = null;

@@ -92,5 +92,40 @@ namespace BackEnd.Tests.SocialHub
                 Assert.Equal(new Size(8, 6), target.Sent[0].Picture.Size);
             }
         }
+
+        private static string Post(string id, string from, string message, double minutesAgo, bool photo = false)
+        {
+            return "{\"id\": \"" + id + "\", \"from\": {\"id\": \"" + from.Length + "\", \"name\": \"" + from + "\"}, \"created_time\": \"" + DateTime.UtcNow.AddMinutes(-minutesAgo).ToString("yyyy-MM-ddTHH:mm:ss") + "+0000\", \"message\": \""
+                + message + "\"" + (photo ? ", \"image\": \"beach.png\"" : "") + "}";
+        }
+
+        [Fact]
+        public void WallAndFanPagePostsOfTheLastDaysBecomeMessagesOnce()
+        {
+            string wall = Post("1_1", "Ann", "Hello from the beach", 60, true) + ", " + Post("1_2", "Bob", "Concert at eight", 30) + ", " + Post("1_3", "Cy", "Old news", 3 * 24 * 60);
+            string pages = "\"pages\": [{\"id\": \"900\", \"name\": \"Radio Page\", \"feed\": [" + Post("900_1", "Radio Page", "New schedule is out", 10) + "]}]";
+            using (LocalServer api = SocialApi("\"facebook\": {\"feed\": [" + wall + "], \"home\": [], " + pages + "}"))
+            {
+                global::Facebook.FacebookClient.BaseAddress = "http://127.0.0.1:" + api.Port + "/";
+                Assert.False(new SHFacebook.Facebook { Email = "ann@example.org", Password = "wrong" }.Login(false));
+
+                MultiDumper target = new MultiDumper { TargetDir = api.Folder, CGFormat = true };
+                using (HubCross hub = new HubCross(new SHFacebook.Facebook { Email = "ann@example.org", Password = "secret", Interval = 1 }, target))
+                {
+                    hub.RunUntil(() => target.Sent.Count >= 2);
+                    File.WriteAllText(Path.Combine(api.Folder, "posts.json"), "{" + Users + ", \"facebook\": {\"feed\": [" + wall + ", " + Post("1_4", "Dee", "Traffic news", 0) + "], \"home\": [], " + pages + "}}");
+                    hub.RunUntil(() => target.Sent.Count >= 3);
+                    RunFor(hub, 2.5);
+                }
+                Assert.Equal(new[] { "Hello from the beach", "Concert at eight", "Traffic news" }, target.Sent.Select(m => m.Body));
+                Assert.Equal("Ann", target.Sent[0].Sender);
+                Assert.Equal(new Size(8, 6), target.Sent[0].Picture.Size);
+
+                MultiDumper page = new MultiDumper { TargetDir = api.Folder, CGFormat = true };
+                using (HubCross hub = new HubCross(new SHFacebook.Facebook { Email = "ann@example.org", Password = "secret", Interval = 1, FanPageMode = true, FanPageName = "radio page" }, page))
+                    hub.RunUntil(() => page.Sent.Count >= 1);
+                Assert.Equal("New schedule is out", Assert.Single(page.Sent).Body);
+            }
+        }
     }
 }
