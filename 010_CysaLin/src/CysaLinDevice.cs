@@ -140,7 +140,7 @@ namespace CysaLin
 
             Version v = Version.Parse(this.LocalVersionInfo.Version);
             string jsonData;
-            PacketStart pkt = new PacketStart() { type = 1, versionMajor = v.Major, versionMinor = v.Minor, versionRevision = v.Revision, packets = chunks.Count, size = data.Length, crc = data.CRC8() };
+            PacketStart pkt = new PacketStart() { type = 1, versionMajor = v.Major, versionMinor = v.Minor, versionRevision = v.Build, packets = chunks.Count, size = data.Length, crc = data.CRC8() };
             jsonData = JSONUtility<PacketStart>.Serialize(pkt);
             _deviceMessage.MessageType = DeviceMessageType.Info;
             _deviceMessage.LogMessage = @"Sending starting packet...";

@@ -121,7 +121,7 @@ namespace CysaLin
                     return CheckVersionInfo(phases);
                 case DeviceUpdateOperationPhases.DownloadUpdates:
                     this._deviceMessage.Clear();
-                    return  DownloadFirmwareUpdate(new Uri($"{URIFirmwareTaltavio}{String.Join("/", this.Name, this.Name + FileExtension)}"));
+                    return  DownloadFirmwareUpdate(new Uri($"{URIFirmwareAxel}{String.Join("/", this.Name, this.Name + FileExtension)}"));
                 case DeviceUpdateOperationPhases.ExtractContent:
                     this._deviceMessage.Clear();
                     return ExtractZipContent(DownloadFilePath, ArchivePassword, UpdatesPath, String.Empty);
@@ -317,7 +317,7 @@ namespace CysaLin
                 DeviceActivityStatusChanged(this._deviceMessage);
                 try
                 {
-                    Uri uri = new Uri($"{URIFirmwareTaltavio}{String.Join("/", Name, Name + FileExtension)}");
+                    Uri uri = new Uri($"{URIFirmwareAxel}{String.Join("/", Name, Name + FileExtension)}");
                     long fileSize = 0;
                     // get file info of the firmware
                     HttpWebRequest req = (HttpWebRequest)WebRequest.Create(uri);
@@ -334,7 +334,7 @@ namespace CysaLin
                         return ret;
                     }
                     // get version string of firmware
-                    uri = new Uri(String.Join("/", URIFirmwareTaltavio, Name, "Ver-" + Name + ".txt"));
+                    uri = new Uri(String.Join("/", URIFirmwareAxel, Name, "Ver-" + Name + ".txt"));
                     req = (HttpWebRequest)WebRequest.Create(uri);
                     req.Method = "GET";
                     StringBuilder data = new StringBuilder();
