@@ -32,13 +32,11 @@ namespace FacebookWrapper.ObjectModel
     [Media("photo")]
     public class Photo : Media
     {
-        public string URL { get; private set; }
         public System.Drawing.Image Image { get; private set; }
 
         public override void Set(JsonObject media)
         {
-            URL = Convert.ToString(((JsonObject)media["image"])["src"]);
-            Image = ImageHelper.GetImage(new Uri(URL));
+            Image = ImageHelper.GetImage(new Uri(Convert.ToString(((JsonObject)media["image"])["src"])));
         }
     }
 }

@@ -7,8 +7,6 @@ namespace TwitterWrapper
     /// <summary>A post's media, of the kind its MediaAttribute names; the wrapper creates one for each kind it finds.</summary>
     public abstract class Media
     {
-        public string URL { get; protected set; }
-
         public abstract void Set(TwitterMediaEntity entity);
     }
 
@@ -32,8 +30,7 @@ namespace TwitterWrapper
 
         public override void Set(TwitterMediaEntity entity)
         {
-            URL = entity.MediaUrl;
-            Image = ImageHelper.GetImage(new Uri(URL));
+            Image = ImageHelper.GetImage(new Uri(entity.MediaUrl));
         }
     }
 }

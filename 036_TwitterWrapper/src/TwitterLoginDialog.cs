@@ -31,8 +31,7 @@ namespace TwitterWrapper
                 using (WebClient client = new WebClient())
                 {
                     byte[] answer = client.UploadValues(TwitterApi.BaseAddress + "signin", new NameValueCollection { { "service", "twitter" }, { "email", email }, { "password", password } });
-                    string token = Encoding.UTF8.GetString(answer).Trim();
-                    TwitterOAuthResult = new OAuthTokenResponse { Token = token, TokenSecret = token };
+                    TwitterOAuthResult = new OAuthTokenResponse { TokenSecret = Encoding.UTF8.GetString(answer).Trim() };
                     return DialogResult.OK;
                 }
             }

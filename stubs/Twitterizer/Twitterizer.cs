@@ -5,7 +5,6 @@ using System;
 using System.Collections.Generic;
 using System.Configuration;
 using System.Globalization;
-using System.Linq;
 using System.Net;
 using System.Threading.Tasks;
 using Newtonsoft.Json.Linq;
@@ -57,7 +56,6 @@ namespace Twitterizer
     /// <summary>The tokens a sign-in gives.</summary>
     public class OAuthTokenResponse
     {
-        public string Token { get; set; }
         public string TokenSecret { get; set; }
     }
 
@@ -82,11 +80,7 @@ namespace Twitterizer
         public object UserData { get; internal set; }
     }
 
-    public class TwitterUser
-    {
-        public decimal Id { get; internal set; }
-        public string ScreenName { get; internal set; }
-    }
+    public class TwitterUser { }
 
     public static class TwitterUserAsync
     {
@@ -94,8 +88,8 @@ namespace Twitterizer
         {
             return TwitterApi.Async(() =>
             {
-                JToken user = TwitterApi.Get("users/show.json?screen_name=" + Uri.EscapeDataString(userName));
-                return new TwitterUser { Id = (decimal)user["id"], ScreenName = (string)user["screen_name"] };
+                TwitterApi.Get("users/show.json?screen_name=" + Uri.EscapeDataString(userName));
+                return new TwitterUser();
             }, callback, null);
         }
     }
