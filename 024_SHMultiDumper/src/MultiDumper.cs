@@ -125,7 +125,7 @@ namespace SHMultiDumper
 						
 						if (File.Exists(filePath))
 						{							
-							sLine.AddRange(File.ReadAllLines(filePath));
+							sLine.AddRange(File.ReadAllLines(filePath, Encoding.GetEncoding(_codePageEncoding)));
 							lineCount = sLine.Count;
 						}
 

@@ -2074,11 +2074,11 @@ public abstract class SNMP
 		if ( e == SnmpType.OctetString )
 			ret = new OctetString(Convert.ToString(value)).GetBytes();
 		else if ( e == SnmpType.Counter32 )
-			ret = new Counter32((uint)value).GetBytes();
+			ret = new Counter32(Convert.ToUInt32(value)).GetBytes();
 		else if ( e == SnmpType.Counter64 )
-			ret = new Counter64((ulong)value).GetBytes();
+			ret = new Counter64(Convert.ToUInt64(value)).GetBytes();
 		else if ( e == SnmpType.Gauge32 )
-			ret = new Gauge32((uint)value).GetBytes();
+			ret = new Gauge32(Convert.ToUInt32(value)).GetBytes();
 		else if ( e == SnmpType.Opaque )
 			ret = new Opaque((byte[])value).GetBytes();
 		else if ( e == SnmpType.TimeTicks )

@@ -4,6 +4,7 @@
 using System;
 using System.Data;
 using System.Data.Common;
+using System.Linq;
 using MySqlConnector;
 
 namespace MySQLDriverCS
@@ -78,8 +79,19 @@ namespace MySQLDriverCS
         public CommandType CommandType { get { return command.CommandType; } set { command.CommandType = value; } }
         public MySQLParameterCollection Parameters { get; private set; }
 
-        public DbDataReader ExecuteReader() { return command.ExecuteReader(); }
+        public DbDataReader ExecuteReader() { FillByPosition(); return command.ExecuteReader(); }
         public int ExecuteNonQuery() { return command.ExecuteNonQuery(); }
         public void Dispose() { command.Dispose(); }
+
+        /// <summary>
+        /// A stored procedure's arguments are filled by the parameters' position, whatever their names
+        /// (MySqlConnector would match them by name): the procedure is called as CALL name(?a, ?b, ...).
+        /// </summary>
+        private void FillByPosition()
+        {
+            if (command.CommandType != CommandType.StoredProcedure) return;
+            command.CommandType = CommandType.Text;
+            command.CommandText = "CALL " + command.CommandText + "(" + string.Join(", ", command.Parameters.Cast<MySqlParameter>().Select(p => p.ParameterName)) + ")";
+        }
     }
 }

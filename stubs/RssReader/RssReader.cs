@@ -1,6 +1,6 @@
 // Stands in for the RssReader library, which no registry serves: the members RssReaderWrapper
 // calls. Feeds are read over HTTP and parsed by the served CodeHollow.FeedReader, which tells RSS
-// 2.0, RDF (RSS 1.0) and Atom apart by itself.
+// 2.0, RDF (RSS 1.0) and Atom apart by itself. An Atom entry with no <published> is dated by its <updated>.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -38,7 +38,7 @@ namespace RssReader
                     text = client.DownloadString(url);
                 Feed feed = FeedReader.ReadFromString(text);
                 List<RssItem> items = feed.Items.Take(RssFeedLimit)
-                    .Select(i => new RssItem(i.Title, i.Description ?? i.Content, i.PublishingDate ?? DateTime.MinValue, i.SpecificItem.Element))
+                    .Select(i => new RssItem(i.Title, i.Description ?? i.Content, i.PublishingDate ?? (i.SpecificItem as CodeHollow.FeedReader.Feeds.AtomFeedItem)?.UpdatedDate ?? DateTime.MinValue, i.SpecificItem.Element))
                     .Where(i => i.Date == DateTime.MinValue || i.Date >= SinceLimit)
                     .Take(RssItemLimit).ToList();
                 return new RssFeed(items);

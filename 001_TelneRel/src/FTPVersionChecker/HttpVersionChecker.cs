@@ -426,11 +426,15 @@ namespace TelneRel.FTPVersionChecker
                 }
                 else
                 {
-                    curIntVer = Convert.ToInt32(vCurrentVer[3]);
-                    newIntVer = Convert.ToInt32(vRemoteVer[3]);
+                    curIntVer = Convert.ToInt32(vCurrentVer[2]);
+                    newIntVer = Convert.ToInt32(vRemoteVer[2]);
                     if (newIntVer > curIntVer)
                     {
                         return true;
+                    }
+                    else if (newIntVer < curIntVer)
+                    {
+                        return false;
                     }
                     else
                     {

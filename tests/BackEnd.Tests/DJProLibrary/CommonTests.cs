@@ -1,4 +1,6 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Data;
 using System.Linq;
 using DJProLibrary;
@@ -70,6 +72,43 @@ namespace BackEnd.Tests.DJProLibrary
                 Assert.True(db.Execute());
                 Assert.Equal(new[] { "000A", "000B" }, db.LoadTableToListDataRow("JINGLE").Select(r => r["CODICE"].ToString()));
             }
+        }
+
+        [Fact]
+        public void ASongKeepsItsItalianMarkThroughAnEditAndALoad()
+        {
+            using (RadioFolder radio = new RadioFolder())
+            {
+                Common common = new Common();
+                common.InitCommon(null, "", radio.CommandLine);
+                DbManagerDJPro db = common.DataBaseManager;
+                db.Table = "CANFONTI";
+                db.DataTable = db.LoadTableToDataTable("CANFONTI");
+                db.CurrentRow = db.LoadTableToListDataRow("CANFONTI", "CODICEDISC = '0000003'").Single();
+                db.Action = DbAction.Modify;
+                Song song = (Song)db.GetAllData();
+                Assert.True(song.italiana);
+                song.canzone = "Mare blu";
+                db.SetMultipleValue(song);
+                Assert.True(db.Execute());
+
+                db.CurrentRow = db.LoadTableToListDataRow("CANFONTI", "CODICEDISC = '0000003'").Single();
+                song = (Song)db.GetAllData();
+                Assert.Equal("Mare blu", song.canzone);
+                Assert.True(song.italiana);
+            }
+        }
+
+        [Fact]
+        public void AFolderWithoutTheDatabaseIsReportedAndNoDatabaseIsMade()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "nodb" + Guid.NewGuid().ToString("N"))).FullName;
+            DbManagerDJPro db = new DbManagerDJPro();
+            Exception error = null;
+            db.OnError += ex => error = ex;
+            Assert.Equal("", db.OpenConnection(folder));
+            Assert.IsType<FileNotFoundException>(error);
+            Assert.False(File.Exists(Path.Combine(folder, "DJPro.db")));
         }
     }
 }

@@ -72,6 +72,10 @@ namespace BackEnd.Tests.SNMP
                 Assert.Equal((int)VersionCode.V2, next.Version);
                 Assert.Equal(new[] { Snmpd.InputSource, Snmpd.ActiveDataset, Snmpd.MPXStatus, Snmpd.MPXDeviation, Snmpd.RadioText }, next.Variables.Select(v => v.CommandOID));
                 Assert.Equal("750", global::SNMP.GetStringFromValue(next.Variables[3].Type, next.Variables[3].Value));
+
+                // Unsigned numbers given as text are written in their type and read back.
+                foreach (KeyValuePair<SNMP_TYPE, string> number in new Dictionary<SNMP_TYPE, string> { { SNMP_TYPE.Counter32, "4000000000" }, { SNMP_TYPE.Gauge32, "750" }, { SNMP_TYPE.Counter64, "5000000000" } })
+                    Assert.Equal(number.Value, global::SNMP.GetStringFromValue(number.Key, global::SNMP.GetValueFromString(number.Key, number.Value)));
             }
         }
 

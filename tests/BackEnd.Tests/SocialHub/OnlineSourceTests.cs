@@ -51,6 +51,22 @@ namespace BackEnd.Tests.SocialHub
         }
 
         [Fact]
+        public void AnAtomEntryWithOnlyAnUpdatedDateKeepsThatDate()
+        {
+            using (LocalServer web = new LocalServer())
+            {
+                File.WriteAllText(Path.Combine(web.Folder, "atom.xml"), "<?xml version=\"1.0\"?><feed xmlns=\"http://www.w3.org/2005/Atom\"><title>News</title><id>urn:news</id>"
+                    + "<updated>2026-12-15T10:00:00Z</updated><entry><title>Storm</title><id>urn:storm</id><updated>2026-12-14T08:30:00Z</updated><summary>About Storm</summary></entry></feed>");
+                web.Start("/usr/bin/python3", "-m http.server {port} --bind 127.0.0.1 --directory {folder}");
+                FileWriter target = new FileWriter { TargetDir = Directory.CreateDirectory(Path.Combine(web.Folder, "out")).FullName };
+                using (HubCross hub = new HubCross(new Rss { Url = "http://127.0.0.1:" + web.Port + "/atom.xml", Interval = 1 }, target))
+                    hub.RunUntil(() => target.Sent.Count >= 1);
+                Assert.Equal("About Storm", target.Sent[0].Body);
+                Assert.Equal(new DateTime(2026, 12, 14, 8, 30, 0), target.Sent[0].ReceivedDatetime);
+            }
+        }
+
+        [Fact]
         public void TheWeatherOfEachCityIsTheServicesAnswerInTheChosenFormatAndUnits()
         {
             using (LocalServer service = new LocalServer())

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.IO;
 using System.Linq;
+using System.Text;
 using System.Threading;
 using SortOrder = System.Windows.Forms.SortOrder;
 using Application = System.Windows.Forms.Application;
@@ -110,12 +111,14 @@ namespace BackEnd.Tests.SocialHub
         [Fact]
         public void MultiDumperKeepsTheLastLinesUpToItsLimitInItsOrder()
         {
-            IMessage[] three = { Msg("a", "one"), Msg("b", "two"), Msg("c", "three") };
+            // The file is read back in the code page it is written in (1252), so "città" stays as it is.
+            IMessage[] three = { Msg("a", "one"), Msg("b", "città"), Msg("c", "three") };
             MultiDumper ascending = Send(new MultiDumper { Name = "asc", TargetDir = Folder("asc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Ascending }, three);
             MultiDumper descending = Send(new MultiDumper { Name = "desc", TargetDir = Folder("desc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Descending }, three);
 
-            Assert.Equal(new[] { "<text>b<br>two</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(ascending.TargetDir, "asc.txt")));
-            Assert.Equal(new[] { "<text>c<br>three</text>", "<text>b<br>two</text>" }, File.ReadAllLines(Path.Combine(descending.TargetDir, "desc.txt")));
+            Encoding latin = Encoding.GetEncoding(1252);
+            Assert.Equal(new[] { "<text>b<br>città</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(ascending.TargetDir, "asc.txt"), latin));
+            Assert.Equal(new[] { "<text>c<br>three</text>", "<text>b<br>città</text>" }, File.ReadAllLines(Path.Combine(descending.TargetDir, "desc.txt"), latin));
         }
 
         [Fact]

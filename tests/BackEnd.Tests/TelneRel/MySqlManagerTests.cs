@@ -36,6 +36,13 @@ namespace BackEnd.Tests.TelneRel
                     Assert.True(reader.Read());
                     Assert.True(reader.IsDBNull(0));
                 }
+                // A stored procedure's arguments are filled in the order given, whatever their names.
+                Assert.True(manager.ExecuteNonQuery("CREATE PROCEDURE by_artist(s VARCHAR(80), c INT) SELECT title FROM songs WHERE artist = s AND code = c"));
+                using (DbDataReader reader = manager.ExecuteStoredProcedure("by_artist", new ArrayList { "Ann", 1 }))
+                {
+                    Assert.True(reader.Read());
+                    Assert.Equal("Blue", reader.GetString(0));
+                }
                 Assert.True(manager.CloseConnection());
 
                 InputMySql input = new InputMySql { sHost = "127.0.0.1", iPort = db.Port, sDbName = "telnerel", sUname = "tester", sPword = "secret" };

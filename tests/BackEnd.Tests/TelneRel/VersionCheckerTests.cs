@@ -47,6 +47,7 @@ namespace BackEnd.Tests.TelneRel
                 Assert.Equal(VersionLine, File.ReadAllText(Path.Combine(local, "version.txt")));
 
                 Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.0.0", new DateTime(2026, 12, 1, 10, 30, 0)));
+                Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.1.0", new DateTime(2026, 1, 1)));
 
                 checker.FileVersionName = "missing.txt";
                 Assert.Equal(ENUM_CheckResult.Failed, checker.CheckVersion("1.1.0.0", new DateTime(2026, 1, 1)));
@@ -92,6 +93,7 @@ namespace BackEnd.Tests.TelneRel
 
                 Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.0.0", new DateTime(2026, 12, 1, 10, 30, 0)));
                 Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("2.0.0.0", new DateTime(2026, 1, 1)));
+                Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.1.0", new DateTime(2026, 1, 1)));
                 Assert.False(File.Exists(Path.Combine(local, "Setup_1.2.0.0.exe")));
                 Assert.Equal(ENUM_CheckResult.Downloaded, checker.CheckVersion("1.1.9.0", new DateTime(2026, 1, 1)));
                 Assert.Equal("setup bytes", File.ReadAllText(Path.Combine(local, "Setup_1.2.0.0.exe")));

@@ -73,6 +73,8 @@ namespace DJProLibrary.Databases.Engines
         public string OpenConnection(string databasePath)
         {
             string file = Path.Combine(databasePath ?? "", DatabaseFile);
+            // A missing database is reported, not created empty.
+            if (!File.Exists(file)) throw new FileNotFoundException("The radio's database is missing.", file);
             // The radio's database takes part in no ambient transaction of the calling thread.
             connection = new SqliteConnection("Data Source=" + file + ";Enlist=N");
             connection.Open();
@@ -178,8 +180,23 @@ namespace DJProLibrary.Databases.Engines
             return "\"" + identifier.Replace("\"", "\"\"") + "\"";
         }
 
+        /// <summary>
+        /// The values with a BOOLEAN column's text ("True", "False") as 1 or 0: SQLite keeps that as a number,
+        /// which reads back as a bool, where the text would read back as false.
+        /// </summary>
+        private Dictionary<string, string> BoolsAsNumbers(string table, Dictionary<string, string> values)
+        {
+            HashSet<string> bools = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+            using (SqliteCommand cmd = Command("PRAGMA table_info(" + Name(table) + ")", null))
+            using (SqliteDataReader reader = cmd.ExecuteReader())
+                while (reader.Read())
+                    if (Convert.ToString(reader["type"]).ToUpperInvariant().Contains("BOOL")) bools.Add(Convert.ToString(reader["name"]));
+            return values.ToDictionary(v => v.Key, v => bools.Contains(v.Key) && v.Value != null ? (v.Value.ToBool() ? "1" : "0") : v.Value);
+        }
+
         public bool Insert(string currentTable, DbAction Action, Dictionary<string, string> updateValues)
         {
+            updateValues = BoolsAsNumbers(currentTable, updateValues);
             string fields = string.Join(", ", updateValues.Keys.Select(Name));
             string values = string.Join(", ", updateValues.Keys.Select((k, i) => "@p" + i));
             return Run("INSERT INTO " + Name(currentTable) + " (" + fields + ") VALUES (" + values + ")", updateValues);
@@ -187,6 +204,7 @@ namespace DJProLibrary.Databases.Engines
 
         public bool Modify(string currentTable, DbAction Action, Dictionary<string, string> updateValues, string sConditions)
         {
+            updateValues = BoolsAsNumbers(currentTable, updateValues);
             string set = string.Join(", ", updateValues.Keys.Select((k, i) => Name(k) + " = @p" + i));
             return Run("UPDATE " + Name(currentTable) + " SET " + set + " " + sConditions, updateValues);
         }
