@@ -95,6 +95,9 @@ namespace CysaLin.Example
             try
             {
                 done = device.Execute(phase);
+                // An address that answers, but not as a device does, gives no version to compare.
+                if (done && phase == DeviceUpdateOperationPhases.DeviceVersionInfo && device.DeviceVersionInfo.Version == null)
+                    throw new InvalidDataException("The device reported no version.");
             }
             catch (Exception ex)
             {

@@ -25,6 +25,7 @@ namespace TelneRel.ScreenCapture
             Image full = CaptureWindow(handle);
             if (full == null || scale <= 0f || scale == 1f) return full;
             Bitmap scaled = new Bitmap(Math.Max(1, (int)(full.Width * scale)), Math.Max(1, (int)(full.Height * scale)));
+            scaled.SetResolution(full.HorizontalResolution, full.VerticalResolution);
             using (Graphics g = Graphics.FromImage(scaled))
             {
                 g.InterpolationMode = InterpolationMode.HighQualityBicubic;
@@ -46,6 +47,8 @@ namespace TelneRel.ScreenCapture
         private static Bitmap Capture(Rectangle r)
         {
             Bitmap bmp = new Bitmap(Math.Max(1, r.Width), Math.Max(1, r.Height));
+            // A screen copy carries the screen's resolution (under Mono a new Bitmap reports 0 dpi).
+            using (Graphics screen = Graphics.FromHwnd(IntPtr.Zero)) bmp.SetResolution(screen.DpiX, screen.DpiY);
             using (Graphics g = Graphics.FromImage(bmp))
                 g.CopyFromScreen(r.Location, Point.Empty, bmp.Size);
             return bmp;

@@ -41,7 +41,13 @@ namespace BackEnd.Tests.TelneRel
                 Assert.IsType<global::TelneRel.EasterEgg.TorchLight.TorchLight>(EasterEggSingleton.Instance.CurrentEgg);
                 // The egg took over the box: the box's own controls are hidden under the egg's.
                 Assert.All(before, c => Assert.False(c.Visible));
-                Assert.Contains(main.Controls.Cast<Control>(), c => c.Visible && !before.Contains(c));
+                Control torch = Assert.Single(main.Controls.Cast<Control>(), c => c.Visible && !before.Contains(c));
+
+                // A click turns the wheel to zooming; the zoomed copy of the box is drawn.
+                MethodInfo mouse(string name) => typeof(Control).GetMethod(name, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(MouseEventArgs) }, null);
+                mouse("OnMouseClick").Invoke(torch, new object[] { new MouseEventArgs(MouseButtons.Left, 1, 20, 20, 0) });
+                mouse("OnMouseWheel").Invoke(torch, new object[] { new MouseEventArgs(MouseButtons.None, 0, 20, 20, 120) });
+                using (Bitmap shown = new Bitmap(torch.Width, torch.Height)) torch.DrawToBitmap(shown, new Rectangle(Point.Empty, shown.Size));
 
                 // Without Ctrl and Alt the digits are not a code; a code no egg has chooses none.
                 foreach (char digit in "222") about.Type(Keys.D0 + (digit - '0'));
