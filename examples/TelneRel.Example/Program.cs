@@ -1,6 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using ComponentFactory.Krypton.Toolkit;
 using TelneRel.Logger;
@@ -11,8 +13,8 @@ using UserAuthentication;
 namespace TelneRel.Example
 {
     /// <summary>
-    /// A program using TelneRel: it logs into a Logs folder beside itself, shows its log, and adds
-    /// and signs in the users of its local user store.
+    /// A program using TelneRel: it logs into a Logs folder beside itself, shows its log, adds
+    /// and signs in the users of its local user store, and imports the members of directory groups.
     /// </summary>
     internal static class Program
     {
@@ -56,6 +58,24 @@ namespace TelneRel.Example
                 using (frmLogin dlg = new frmLogin())
                     if (dlg.ShowDialog(form) == DialogResult.OK)
                         logger.AddLog(ENUM_LogType.INFO, "Signed in: " + AuthenticationManager.Instance.LoggedUser.Username);
+            });
+            add("Directory groups", () =>
+            {
+                using (frmLDAPGroups dlg = new frmLDAPGroups())
+                {
+                    // Centred on the screen: the dialog is wider than this form.
+                    Rectangle screen = Screen.PrimaryScreen.WorkingArea;
+                    List<string> users = dlg.ShowDialog(screen.Location, screen.Size, AuthenticationManager.Instance.Configuration);
+                    if (users != null) logger.AddLog(ENUM_LogType.INFO, "Directory users ticked: " + string.Join(", ", users));
+                }
+            });
+            add("Import directory group", () =>
+            {
+                TelneRel.Forms.InputBoxResult group = TelneRel.Forms.InputBox.Show("The directory group whose members become users", "Import directory group", "");
+                if (group.ReturnCode != DialogResult.OK) return;
+                AuthenticationManager.Instance.ImportUserGroups(new List<string> { group.Text });
+                AuthenticationManager.Instance.SaveSettings();
+                logger.AddLog(ENUM_LogType.INFO, "Users: " + string.Join(", ", AuthenticationManager.Instance.Configuration.AuthEntries.Select(a => a.Username + (a.LDAP ? " (directory)" : ""))));
             });
             add("About box", () => TelneRel.Forms.About.Show("About", "TelneRel example", "2024", "1.0", "\nExample notes.", null));
             add("Splash", () =>
