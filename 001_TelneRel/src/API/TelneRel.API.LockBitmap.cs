@@ -65,8 +65,10 @@ namespace TelneRel.API
                 Pixels = new byte[PixelCount * step];
                 Iptr = bitmapData.Scan0;
 
-                // Copy data from pointer to array
-                Marshal.Copy(Iptr, Pixels, 0, Pixels.Length);
+                // Copy data from pointer to array, one row at a time to skip stride padding
+                int rowBytes = Width * step;
+                for (int y = 0; y < Height; y++)
+                    Marshal.Copy(new IntPtr(Iptr.ToInt64() + (long)y * bitmapData.Stride), Pixels, y * rowBytes, rowBytes);
             }
             catch (Exception ex)
             {
@@ -81,8 +83,10 @@ namespace TelneRel.API
         {
             try
             {
-                // Copy data from byte array to pointer
-                Marshal.Copy(Pixels, 0, Iptr, Pixels.Length);
+                // Copy data from byte array to pointer, one row at a time to skip stride padding
+                int rowBytes = Width * (Depth / 8);
+                for (int y = 0; y < Height; y++)
+                    Marshal.Copy(Pixels, y * rowBytes, new IntPtr(Iptr.ToInt64() + (long)y * bitmapData.Stride), rowBytes);
 
                 // Unlock bitmap data
                 source.UnlockBits(bitmapData);
