@@ -82,6 +82,8 @@ namespace TelneRel.ActiveDirectory
 	                {
 	                	// set filter
                 		directorySearcher.Filter = "(&(objectCategory=person)(objectClass=user))";
+                		// page the search so all users are returned
+                		directorySearcher.PageSize = 1000;
 					   
 	                	// do search
 	                    using (SearchResultCollection foundUsers = directorySearcher.FindAll())
