@@ -388,8 +388,8 @@ namespace TelneRel
 
             if (FormType == MeterScale.Log10)
             {
-                calcValue = (int)(Math.Log10((double)CurrentLevel / (double)(Max / 10) + 1) * (Max));
-                if (ShowPeak) calcPeak = (int)(Math.Log10((double)_peakLevel / (double)(Max / 10) + 1) * (Max));
+                calcValue = (int)(Math.Log10((double)CurrentLevel / ((double)(Max - Min) / 10) + 1) * (Max - Min));
+                if (ShowPeak) calcPeak = (int)(Math.Log10((double)_peakLevel / ((double)(Max - Min) / 10) + 1) * (Max - Min));
             }
 
             if (calcPeak < calcValue) calcPeak = calcValue;
@@ -569,9 +569,9 @@ namespace TelneRel
             double peakVal = _StartLimit;
             if (FormType == MeterScale.Log10)
             {
-                calcValue = (int)(Math.Log10((double)CurrentLevel / (double)((Max - Min) / 10) + 1) * (Max - Min));
-                limitVal = (int)(Math.Log10((double)_StartPeak / (double)((Max - Min) / 10) + 1) * (Max - Min));
-                peakVal = (int)(Math.Log10((double)_StartLimit / (double)((Max - Min) / 10) + 1) * (Max - Min));
+                calcValue = (int)(Math.Log10((double)CurrentLevel / ((double)(Max - Min) / 10) + 1) * (Max - Min));
+                limitVal = (int)(Math.Log10((double)_StartPeak / ((double)(Max - Min) / 10) + 1) * (Max - Min));
+                peakVal = (int)(Math.Log10((double)_StartLimit / ((double)(Max - Min) / 10) + 1) * (Max - Min));
             }
 
             double nc = ((double)(limitVal - Min) / (Max - Min)) * 20;
