@@ -76,8 +76,8 @@ namespace TelneRel {
 
 				if (AltitudeMode) {
 					// Marker distance from the origin. With origin.X 52 and altitude 45, r = 52 *
-					// 45 / 100 = 23.4. Altitude 90 puts the marker on the origin.
-					float r = origin.X * (90f - altitude) / 100f;
+					// 45 / 90 = 26. Altitude 90 puts the marker on the origin.
+					float r = origin.X * (90f - altitude) / 90f;
 					PointF angLoc = DegreesToPointF(angle, r, origin);
 					Rectangle altLoc = new Rectangle((int)angLoc.X, (int)angLoc.Y, 1, 1);
 
