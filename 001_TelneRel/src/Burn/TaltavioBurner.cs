@@ -26,6 +26,7 @@ namespace TelneRel.Burn
 		/// </summary>
 		private long _totalDiscSize = 0;
 		private long _occupiedDiscSize = 0;
+		private long _mediaOccupiedDiscSize = 0;
 		private bool _isBurning = false;
 		private bool _isFormatting = false;
 		private bool _quickFormat = false;
@@ -274,7 +275,7 @@ namespace TelneRel.Burn
 		private int GetTypeValue(IMAPI_MEDIA_PHYSICAL_TYPE mediaType)
 		{
 			// The default of 2048 applies to every type not listed below, including the CD types.
-			// The DVD and HD DVD group gets 2048 / 1024 = 2.
+			// The DVD, HD DVD and Blu-ray groups also get 2048.
 			int nTypeValue = 2048;
 
 			if (mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_DVDROM ||
@@ -289,12 +290,12 @@ namespace TelneRel.Burn
 				mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_HDDVDROM ||
 				mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_HDDVDR ||
 				mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_HDDVDRAM)
-				nTypeValue = nTypeValue / 1024;
+				nTypeValue = 2048;
 			else if (mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_BDROM ||
 					 mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_BDR ||
 					 mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_BDRE ||
 					 mediaType == IMAPI_MEDIA_PHYSICAL_TYPE.IMAPI_MEDIA_TYPE_BDRE)
-				nTypeValue = (int)((nTypeValue / Math.Pow(1024, 2)));
+				nTypeValue = 2048;
 
 			return nTypeValue;
 		}
@@ -428,7 +429,7 @@ namespace TelneRel.Burn
 		{
 			// The result is 0 on success, -1 when the file system could not be built or the burn
 			// was cancelled before writing, and otherwise the COM error code.
-			int nResult = (int)e.Result;
+			int nResult = e.Error != null ? -1 : (int)e.Result;
 			_isBurning = false;
 			if (OnBurnFinished != null)
 				OnBurnFinished(nResult);
@@ -794,11 +795,12 @@ namespace TelneRel.Burn
 
 				// The result is the per-sector value from GetTypeValue times the sector count. For
 				// example, with the default of 2048 and 359,844 sectors the total is 736,960,512.
-				long nTotalDiscSize = nTypeValue * discFormatData.TotalSectorsOnMedia;
-				long occupiedDiscSize = nTypeValue * (discFormatData.TotalSectorsOnMedia - discFormatData.FreeSectorsOnMedia);
+				long nTotalDiscSize = (long)nTypeValue * discFormatData.TotalSectorsOnMedia;
+				long occupiedDiscSize = (long)nTypeValue * (discFormatData.TotalSectorsOnMedia - discFormatData.FreeSectorsOnMedia);
 
 				_totalDiscSize = nTotalDiscSize;
 				_occupiedDiscSize = occupiedDiscSize;
+				_mediaOccupiedDiscSize = occupiedDiscSize;
 			}
 			catch (COMException ex)
 			{
@@ -898,6 +900,7 @@ namespace TelneRel.Burn
 			if (_totalDiscSize == 0)
 				return;
 
+			_occupiedDiscSize = _mediaOccupiedDiscSize;
 			foreach (IMediaItem item in _mediaItems)
 			{
 				_occupiedDiscSize += item.SizeOnDisc;
