@@ -42,8 +42,9 @@ namespace TelneRel.ByteCommunication
             if (serialPort == null)
                 serialPort = new SerialPort();
 
-            // The handler is attached before the open check, so a rejected second start still adds
-            // a second subscription on the same port.
+            // The handler is attached before the open check; any earlier subscription is removed
+            // first so the port never holds more than one.
+            serialPort.DataReceived -= new SerialDataReceivedEventHandler(serialPort_DataReceived);
             serialPort.DataReceived += new SerialDataReceivedEventHandler(serialPort_DataReceived);
 
             if (serialPort.IsOpen)
