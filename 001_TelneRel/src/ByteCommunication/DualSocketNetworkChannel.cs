@@ -253,7 +253,12 @@ namespace TelneRel.ByteCommunication
         private bool DeInitRecvSocket()
         {
             if (sockReceiver == null)
+            {
+                if (sockSender != null)
+                    sockSender.Close();
+                sockSender = null;
                 return true;
+            }
 
             sockReceiver.DataReceived -= new ByteSocketServer.DataReceivedEventHandler(sockRecv_DataReceived);
             sockReceiver.SocketClientConnected -= new ByteSocketServer.SocketClientConnectedEventHandler(sockRecv_SocketClientConnected);
