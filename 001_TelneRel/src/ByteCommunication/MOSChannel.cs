@@ -201,7 +201,7 @@ namespace TelneRel.ByteCommunication
 
         private void sockRecv_SocketClientConnected(Socket client)
         {
-            if (sockSender != null)
+            if (sockSender != null && sockSender.IsConnected)
                 return;
             if (client == null)
                 return;
