@@ -621,8 +621,9 @@ namespace TelneRel {
 				return bmp;
 
 			try {
-				using (MemoryStream ms = new MemoryStream(thumb))
-					bmp = new Bitmap(ms);
+				// The stream stays open for the bitmap's lifetime, as GDI+ reads from it lazily.
+				MemoryStream ms = new MemoryStream(thumb);
+				bmp = new Bitmap(ms);
 			}
 			catch (Exception e) {
 				Console.WriteLine("GetBitmapFromPath() Exception: " + e.Message);
