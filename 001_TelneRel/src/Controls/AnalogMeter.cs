@@ -216,7 +216,7 @@ namespace TelneRel.Controls
                 dLastTick = DateTime.UtcNow.ToOADate();
                 // Step is a share of the range, in integer arithmetic: range 0..100 with Levelms
                 // 35 gives 100 * 35 / 350 = 10 per step.
-                int Step = System.Convert.ToInt32 ( ((vu.LevelMax - vu.LevelMin) * Levelms / 350));
+                int Step = Math.Max ( 1, System.Convert.ToInt32 ( ((vu.LevelMax - vu.LevelMin) * Levelms / 350)));
                 // A step that would pass the target lands on it exactly, so the needle never
                 // overshoots.
                 if ( _currentLevel > vu.Level )
