@@ -272,7 +272,7 @@ namespace TelneRel.Controls
                 // settings below do not outlive this paint.
                 old = e.Graphics.Save();
 
-                RectangleF clip = e.Graphics.VisibleClipBounds;
+                RectangleF clip = this.ClientRectangle;
 
                 e.Graphics.TextRenderingHint = TextRenderingHint.AntiAlias;
                 e.Graphics.SmoothingMode = SmoothingMode.AntiAlias;
