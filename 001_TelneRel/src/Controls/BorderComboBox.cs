@@ -132,16 +132,16 @@ namespace TelneRel.Controls
         {
             get
             {
-                // The width comes from the index, not from the item's text. With Minimum 1 and
-                // Factor 2, index 0 gives 0 even though the item reads 1.
-                return base.SelectedIndex * _factor;
+                // The width comes from the index offset by Minimum, not from the item's text. With
+                // Minimum 1 and Factor 2, index 0 reads 1 and gives 2.
+                return (base.SelectedIndex + _minimum) * _factor;
             }
             set
             {
                 // Integer division truncates toward zero, so with Factor 2 a width of 5 selects
-                // index 2. Out-of-range results are clamped to the first or last item; with no
+                // the item reading 2. Out-of-range results are clamped to the first or last item; with no
                 // items this still sets SelectedIndex to -1, which a ComboBox accepts.
-                int index = (value) / this.Factor;
+                int index = (value) / this.Factor - _minimum;
 
                 if (index < 0)
                     base.SelectedIndex = 0;
