@@ -133,8 +133,8 @@ namespace TelneRel.Controls
             // rectArea is still empty here, so this sets _radius to 0. ResizeControls later
             // assigns the real value.
             _radius = rectArea.Width / 4;
-            // This static event holds a reference to the control. It is removed only in the
-            // finalizer.
+            // This static event holds a reference to the control. It is removed in Dispose and
+            // in the finalizer.
             KryptonManager.GlobalPaletteChanged += new System.EventHandler(KryptonManager_GlobalPaletteChanged);
             InitColors();
         }
@@ -526,6 +526,7 @@ namespace TelneRel.Controls
         {
             if (disposing) 
             {
+                KryptonManager.GlobalPaletteChanged -= new EventHandler(KryptonManager_GlobalPaletteChanged);
                 DisposeMenuImages();
             }
             base.Dispose(disposing);
