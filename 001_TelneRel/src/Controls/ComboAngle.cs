@@ -83,9 +83,15 @@ namespace TelneRel.Controls
             }
             else
             {
-                // Convert.ToInt32 throws on numeric text that is not a whole int, such as a
-                // decimal or a value out of range.
-                this._angle = Convert.ToInt32(this.Text);
+                // Numeric text that is not a whole int, such as a decimal or a value out of
+                // range, reads as angle 0 and is not passed on to an open dial.
+                int parsed;
+                if (!Int32.TryParse(this.Text, out parsed))
+                {
+                    this._angle = 0;
+                    return;
+                }
+                this._angle = parsed;
                 FormAngle f = FormPropertySingleton.Instance as FormAngle;
                 if (f == null)
                     return;
