@@ -113,9 +113,9 @@ namespace TelneRel.Controls
             f.OnValueChange += new FormSlider.OnValueChangeEventHandler(Form_OnValueChange);
 
             // Bounds are scaled into slider units; with two decimal places and a maximum of 999999
-            // the product is 99999900, and at five places the int product overflows.
-            f.Minimun = _minimun * (Int32)Math.Pow(10, _decimalPlaces);
-            f.Maximun = _maximum * (Int32)Math.Pow(10, _decimalPlaces);
+            // the product is 99999900; products beyond the int range are held at its limits.
+            f.Minimun = (Int32)Math.Max((double)Int32.MinValue, Math.Min((double)Int32.MaxValue, (double)_minimun * Math.Pow(10, _decimalPlaces)));
+            f.Maximun = (Int32)Math.Max((double)Int32.MinValue, Math.Min((double)Int32.MaxValue, (double)_maximum * Math.Pow(10, _decimalPlaces)));
             // Increment 0.5 with one decimal place becomes a slider step of 5.
             f.Increment = (int)((double)this.Increment * Math.Pow(10, (double)_decimalPlaces));
             double v = this.Value;
