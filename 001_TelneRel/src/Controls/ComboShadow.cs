@@ -68,12 +68,11 @@ namespace TelneRel.Controls
         /// </summary>
         private void ComboShadow_KeyPress(object sender, KeyPressEventArgs e)
         {
-            // Only digits and the separator ';' get through the first test.
-            if ((!Char.IsNumber(e.KeyChar) || !Char.IsDigit(e.KeyChar)) && e.KeyChar != ';') e.Handled = true;
+            // Only digits, the sign, the decimal point, the separator ';' and control keys get through the first test.
+            if (!Char.IsDigit(e.KeyChar) && e.KeyChar != ';' && e.KeyChar != '-' && e.KeyChar != '.' && !Char.IsControl(e.KeyChar)) e.Handled = true;
 
-            // Once the text holds a ';', every key press is swallowed, including digits for the
-            // second value.
-            if(base.Text.Contains(";"))e.Handled = true;
+            // Once the text holds a ';', a second ';' is swallowed.
+            if(e.KeyChar == ';' && base.Text.Contains(";"))e.Handled = true;
 
             FormPropertySingleton.Dispose();
         }
