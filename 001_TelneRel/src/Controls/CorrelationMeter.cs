@@ -458,11 +458,11 @@ namespace TelneRel.Controls
                     );
 
                 int xpos = 0;
-                // The position is relative to Maximum only, not to Minimum. Example: Width 200,
-                // Value 90, Maximum 180 gives ceil(0.5 * 200) = 100. A Maximum of 0 puts the track
-                // at the far left.
-                if (max != 0)
-                    xpos = (int)Math.Ceiling(((double)(instant) / (double)(max)) * (double)(this.Width));
+                // The position is relative to the Minimum..Maximum range. Example: Width 200,
+                // Value 90, Minimum 0, Maximum 180 gives ceil(0.5 * 200) = 100. An empty range puts
+                // the track at the far left.
+                if (max != min)
+                    xpos = (int)Math.Ceiling(((double)(instant - min) / (double)(max - min)) * (double)(this.Width));
 
                 // Clamps so the whole track stays inside the control: with a 15-wide track, the
                 // centre stays within 7..Width-7.
@@ -504,10 +504,11 @@ namespace TelneRel.Controls
         private void CalcColors()
         {
             // The over colour is used when Value is further than (middle - LimitValue) from the
-            // middle, where middle is Maximum / 2 in integer division. Example: Maximum 180 with
+            // middle, where middle is Minimum + (Maximum - Minimum) / 2 in integer division.
+            // Example: Minimum 0, Maximum 180 with
             // LimitValue 60 gives the under colour only for 60..120. With the default LimitValue
             // 90, only exactly 90 gets the under colour.
-            int middleM = max / 2;
+            int middleM = min + (max - min) / 2;
             if ((instant < middleM) && (instant < limitValue))
                 trackColor = _trackOverColor;
             else
