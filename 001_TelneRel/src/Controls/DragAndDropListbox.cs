@@ -316,9 +316,8 @@ namespace TelneRel.Controls
     protected override void OnDragDrop(DragEventArgs drgevent)
     {
       base.OnDragDrop(drgevent);
-      // Only a single selected item is handled; with zero or several selected the drop is
-      // abandoned and the marker cleared.
-      if (this.SelectedItems != null && this.SelectedItems.Count != 1)
+      // A drop with no allowed effect is abandoned and the marker cleared.
+      if (drgevent.Effect == DragDropEffects.None)
       {
         this._isDragging = false;
         _index = -1;
@@ -501,6 +500,8 @@ namespace TelneRel.Controls
       _isDragging = false;
 
       this.ClearItems();
+      if (this.tmrAnimation != null)
+        tmrAnimation.Enabled = false;
       this.ListBox.Invalidate();
     }
     #endregion
@@ -620,7 +621,7 @@ namespace TelneRel.Controls
       if (!this.AllowDrop)
         return;
 
-      if (this.SelectedItems != null && this.SelectedItems.Count != 1)
+      if (this.SelectedItems != null && this.SelectedItems.Count == 0)
         return;
       // Empty means no drag was armed; after DoDragDrop returns the box is reset so one press
       // starts one drag.
