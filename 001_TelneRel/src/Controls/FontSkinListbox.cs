@@ -159,7 +159,7 @@ namespace TelneRel.Controls
 
       foreach (FontFamily v in System.Drawing.FontFamily.Families)
       {
-        if (v == null)
+        if (v == null || !v.IsStyleAvailable(FontStyle.Regular))
           continue;
         Items.Add(v.Name);
       }
@@ -233,6 +233,8 @@ namespace TelneRel.Controls
       {
         string strr = Items[e.Index].ToString();
         //The list item with the string and variable
+        if (nfont != null)
+          nfont.Dispose();
         nfont = new Font(strr, 10);
         int ct = 0;
         // Horizontal offset for the image; text starts at twice it to leave a gap after the icon.
