@@ -32,6 +32,7 @@ namespace TelneRel.Controls
         /// <param name="e"></param>
         protected override void OnKeyPress(KeyPressEventArgs e)
         {
+            base.OnKeyPress(e);
             // The FM flag follows the text on every key press: any existing decimal point marks it
             // FM.
             if (!Text.Contains(".") || string.IsNullOrEmpty(Text))
