@@ -396,7 +396,10 @@ namespace TelneRel.Controls
                 else
                 {
 
-                    Image = new Bitmap(fi.FullName);
+                    using (Bitmap bmpLoaded = new Bitmap(fi.FullName))
+                    {
+                        Image = bmpLoaded;
+                    }
                     ImageExtension = fi.Extension;
 
                     if (OnImageAdded != null)
