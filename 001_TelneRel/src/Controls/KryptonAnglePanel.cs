@@ -144,6 +144,9 @@ namespace TelneRel.Controls {
     private System.ComponentModel.IContainer components = null;
 
     protected override void Dispose(bool disposing) {
+      if(disposing) {
+        KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
+      }
       if(disposing && components != null) {
         components.Dispose();
       }
