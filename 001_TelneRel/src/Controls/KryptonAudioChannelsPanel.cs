@@ -44,7 +44,7 @@ namespace TelneRel.Controls
             set
             {
                 // Assigning the same text again does nothing and raises no AudioChannelChanged.
-                if (string.Compare(value, audioChannels) == 0) return;
+                if (string.Compare(value, GetAudioChannels()) == 0) return;
                 audioChannels = value;
                 FillAudioChannels();
             }
@@ -304,9 +304,9 @@ namespace TelneRel.Controls
                     string strNumInput = strInputChanelsConnSt[j];
 
                     int numInput = -1;
-                    // A piece that is not a number is skipped, and the rest of that entry is still
-                    // read.
-                    if (!int.TryParse(strNumInput, out numInput)) continue;
+                    // A piece that is not a number, or names no existing input, is skipped, and the
+                    // rest of that entry is still read.
+                    if (!int.TryParse(strNumInput, out numInput) || numInput >= numChannels) continue;
 
                     // A negative value clears the output and ignores any inputs after it in the
                     // same entry.
