@@ -152,6 +152,13 @@ namespace TelneRel.Controls
 
         #region Draw function
 
+        protected override void OnControlRemoved(ControlEventArgs e)
+        {
+            base.OnControlRemoved(e);
+            if (properties != null) properties.Remove(e.Control);
+            Invalidate();
+        }
+
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
@@ -172,7 +179,7 @@ namespace TelneRel.Controls
                 Properties.ColorBlendItemsProperty cbc = EnsureBorderExists(key).Color;
                 LinearGradientMode linear = EnsureBorderExists(key).Direction;
 
-                if (cbc != null)
+                if (cbc != null && rect.Width > 0 && rect.Height > 0)
                 {
                     using (LinearGradientBrush brush = GetLinearBrush(cbc, linear, rect))
                     {
