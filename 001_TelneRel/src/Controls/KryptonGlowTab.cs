@@ -350,7 +350,7 @@ namespace TelneRel.Controls
         {
             if (disposing)
             {
-
+                KryptonManager.GlobalPaletteChanged -= new EventHandler(KryptonManager_GlobalPaletteChanged);
             }
 
             base.Dispose(disposing);
