@@ -180,7 +180,7 @@ namespace TelneRel.Controls
             if (DropdownItemSelected == null)
                 return;
 
-            if (lastDropItemIndex == item)
+            if (!scroll && lastDropItemIndex == item)
                 return;
 
             if (DropdownItemSelected == null)
