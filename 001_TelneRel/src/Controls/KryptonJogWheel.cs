@@ -420,7 +420,7 @@ namespace TelneRel.Controls
                     if (msec == 0)
                         angleDegrees = 0;
                     else
-                        angleDegrees = lastAngleDegrees;
+                        angleDegrees = (lastAngleDegrees == float.MinValue) ? 0 : lastAngleDegrees;
                 }
                 else
                 {
