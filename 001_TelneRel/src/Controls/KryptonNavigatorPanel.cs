@@ -106,11 +106,11 @@ namespace TelneRel.Controls
         {
             // The checked index is read before the buttons are removed, because removing them
             // loses it. It is restored only when the new set has buttons; -1 is assigned when
-            // nothing was checked.
+            // nothing was checked, and the first button when the new set is too short.
             int checkedIndex = this.kTabs != null && this.kTabs.CheckedIndex >= 0 ? this.kTabs.CheckedIndex : -1;
             this.DeInitTabs();
             this.InitTabs();
-            if (this.kTabs != null && this.kTabs.CheckButtons.Count > 0) this.kTabs.CheckedIndex = checkedIndex;
+            if (this.kTabs != null && this.kTabs.CheckButtons.Count > 0) this.kTabs.CheckedIndex = checkedIndex < this.kTabs.CheckButtons.Count ? checkedIndex : 0;
         }
         
         private void InitTabs()
@@ -221,6 +221,7 @@ namespace TelneRel.Controls
 
         protected override void Dispose(bool disposing)
         {
+            KryptonManager.GlobalPaletteChanged -= KryptonManager_GlobalPaletteChanged;
             this.DeInit();
             base.Dispose(disposing);
         }
