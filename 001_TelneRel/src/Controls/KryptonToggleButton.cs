@@ -163,6 +163,12 @@ namespace TelneRel.Controls
             KryptonManager.GlobalPaletteChanged -= KryptonManager_GlobalPaletteChanged;
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) KryptonManager.GlobalPaletteChanged -= KryptonManager_GlobalPaletteChanged;
+            base.Dispose(disposing);
+        }
+
         #endregion
 
 
