@@ -21,6 +21,7 @@ namespace TelneRel.Controls
         private SizeF sfTitle = SizeF.Empty;
         private string sTitle = string.Empty;
         private Image toolTipImage = null;
+        private bool myFontsOwned = true;
         private Rectangle imgRect = new Rectangle();
         #endregion
 
@@ -137,14 +138,14 @@ namespace TelneRel.Controls
 
         protected override void Dispose(bool disposing)
         {
-            // The format and both fonts are released whether or not disposing is true.
+            // The format and both fonts, if still owned, are released whether or not disposing is true.
             if (myTextFormat != null)
                 myTextFormat.Dispose();
             myTextFormat = null;
-            if (myTitleFont != null)
+            if (myFontsOwned && myTitleFont != null)
                 myTitleFont.Dispose();
             myTitleFont = null;
-            if (myBodyFont != null)
+            if (myFontsOwned && myBodyFont != null)
                 myBodyFont.Dispose();
             myBodyFont = null;
             base.Dispose(disposing);
@@ -193,10 +194,10 @@ namespace TelneRel.Controls
 
             // With an image, the width becomes the image width and the height is title plus image.
             // Example: a 100x16 title and a 32x32 image give a 32x48 control and an image
-            // rectangle at (8, 16) sized 32x38.
+            // rectangle at (0, 16) sized 32x32.
             if (toolTipImage != null)
             {
-                imgRect = new Rectangle(8, sBounds.Height, this.toolTipImage.Width, sBounds.Height + this.toolTipImage.Height - 10);
+                imgRect = new Rectangle(0, sBounds.Height, this.toolTipImage.Width, this.toolTipImage.Height);
                 sBounds.Width = this.toolTipImage.Width;
                 sBounds.Height += this.toolTipImage.Height;
             }
@@ -217,6 +218,7 @@ namespace TelneRel.Controls
             myBackColor = palette.GetBackColor1(PaletteBackStyle.InputControlStandalone, PaletteState.Normal);
             myBorderColor = palette.GetBackColor1(PaletteBackStyle.InputControlFormLowProfile, PaletteState.Normal);
             myTextColor = palette.GetContentShortTextColor1(PaletteContentStyle.LabelSuperTip, PaletteState.Normal);
+            myFontsOwned = false;
             myBodyFont = palette.GetContentShortTextFont(PaletteContentStyle.LabelNormalStatus, PaletteState.Normal);
             myTitleFont = palette.GetContentShortTextFont(PaletteContentStyle.LabelSuperTip, PaletteState.Normal);
             palette = null;
