@@ -631,6 +631,7 @@ namespace TelneRel.Controls.Oxygen
 			// The right 15 pixels are kept for the arrow. Example: width 90, border 2 gives a text
 			// rectangle at X 2, width 73.
 			textArea = new Rectangle(border, border, this.Width - border - 15, this.Height - border);
+			rectBtn = new Rectangle(this.Width - 15, 0, 15, this.Height);
 
 		}
 
