@@ -302,7 +302,7 @@ namespace TelneRel.Controls.Oxygen
             if (_Font == null ) return;
             if (_TextTimeHeight > 0)
             {
-                if (_fontTextTime != null) _fontTextTime.Dispose();
+                if (_fontTextTime != null && _fontTextTime != _Font) _fontTextTime.Dispose();
                 _fontTextTime = new Font(_Font.FontFamily, _TextTimeHeight, _Font.Style, _Font.Unit, _Font.GdiCharSet);
             }
             else
@@ -312,7 +312,7 @@ namespace TelneRel.Controls.Oxygen
                 _fontTextTime = _Font;
             }
             if(_TextDateHeight > 0){
-                if (_fontTextDate != null) _fontTextDate.Dispose();
+                if (_fontTextDate != null && _fontTextDate != _Font) _fontTextDate.Dispose();
                 _fontTextDate = new Font(_Font.FontFamily, _TextDateHeight, _Font.Style, _Font.Unit, _Font.GdiCharSet);
             }
             else
