@@ -103,7 +103,7 @@ namespace TelneRel.Controls.Oxygen
         {
             if (index != 0) return;
             if (Maximum == Minimum) return;
-            // The highest allowed value is the range minus the bar size, so the block's far edge
+            // The highest allowed value is Minimum plus the range minus the bar size, so the block's far edge
             // stops at the end of the track. Example: Minimum 0, Maximum 100, BarSize 10 gives
             // values up to 90.
             int v = Math.Abs(Maximum - Minimum) - barSize;
@@ -113,7 +113,7 @@ namespace TelneRel.Controls.Oxygen
             // Values below Minimum are dropped rather than clamped, while values above the limit
             // are clamped.
             if (value < Minimum) return;
-            if (value > v) value = v;
+            if (value > Minimum + v) value = Minimum + v;
             base.SetValue(index, value);
         }
 
@@ -155,7 +155,7 @@ namespace TelneRel.Controls.Oxygen
 
             int posY = 0;
             // Vertical position is measured up from the bottom, so larger values sit higher.
-            posY = (Direction == SliderOrientation.Horizontal) ? 0 : this.Height - (int)(Math.Abs((value - Minimum)) * 1d / Math.Abs(Maximum - Minimum) * this.Height);
+            posY = (Direction == SliderOrientation.Horizontal) ? 0 : this.Height - brickSize.Height - (int)(Math.Abs((value - Minimum)) * 1d / Math.Abs(Maximum - Minimum) * this.Height);
             if (posY > this.Height) posY = this.Height;
             brickLocation = new Point(posX + offsetX + ((Direction == SliderOrientation.Horizontal) ? 0 : Gap),
                 posY + offsetY + ((Direction == SliderOrientation.Horizontal) ? Gap : 0));
