@@ -219,18 +219,20 @@ namespace TelneRel.Controls.Oxygen
             // 200x300 gives a centre at (100,150).
             _centerX = objLocation.X + (objSize.Width / 2f);
             _centerY = objLocation.Y + (objSize.Height / 2f);
-            STEP_SEPARATOR = _centerX / 175;
+            float halfWidth = objSize.Width / 2f;
+            float halfHeight = objSize.Height / 2f;
+            STEP_SEPARATOR = halfWidth / 175;
             // Layout follows the shorter half-dimension so the ring fits inside the rectangle.
-            // Example: centre (100,150) gives a mark radius of 100/30, about 3.33, and a ring
-            // radius of 100 - 5 = 95.
-            if (_centerX < _centerY)
+            // Example: half-dimensions 100 and 150 give a mark radius of 100/30, about 3.33, and a
+            // ring radius of 100 - 5 = 95.
+            if (halfWidth < halfHeight)
             {
-                RADIUS_FIVE_SECONDS = _centerX / 30;
+                RADIUS_FIVE_SECONDS = halfWidth / 30;
                 _radiusFiveSeconds = _centerX - objLocation.X - (RADIUS_FIVE_SECONDS * 1.5);
             }
             else
             {
-                RADIUS_FIVE_SECONDS = _centerY / 34;
+                RADIUS_FIVE_SECONDS = halfHeight / 34;
                 _radiusFiveSeconds = _centerY - objLocation.Y - (RADIUS_FIVE_SECONDS * 1.5);
             }
             // Second dots sit on a ring two mark radii inside the outer ring and are slightly
@@ -272,7 +274,7 @@ namespace TelneRel.Controls.Oxygen
             _rectDigit4 = new Rectangle((int)(intX + STEP_SEPARATOR), intY, (int)size.Width, (int)size.Height);
 
             // Seconds digits sit below the centre line, one on each side of the centre.
-            size = objGraphics.MeasureString("0", _fontTextSeconds);
+            size = _fontTextSeconds != null ? objGraphics.MeasureString("0", _fontTextSeconds) : objSize;
             intY = (int)(_centerY + (size.Height / 2) - (_TextSecondsHeight / 2));
             intX = (int)(_centerX - (size.Width * 3 / 4));
             _rectDigitSec1 = new Rectangle(intX, intY, (int)size.Width, (int)size.Height);
@@ -324,7 +326,7 @@ namespace TelneRel.Controls.Oxygen
             // font itself.
             if (_TextTimeHeight > 0)
             {
-                if (_fontTextTime != null) _fontTextTime.Dispose();
+                if (_fontTextTime != null && _fontTextTime != _Font) _fontTextTime.Dispose();
                 _fontTextTime = new Font(_Font.FontFamily,
                                             _TextTimeHeight,
                                             _Font.Style,
@@ -333,13 +335,13 @@ namespace TelneRel.Controls.Oxygen
             }
             else
             {
-                // From here on both fields can hold the same object as _Font, so DeInit and later
-                // calls may dispose that object more than once.
+                // From here on both fields can hold the same object as _Font, so DeInit may
+                // dispose that object more than once.
                 _fontTextTime = _Font;
             }
             if (_TextSecondsHeight > 0)
             {
-                if (_fontTextSeconds != null) _fontTextSeconds.Dispose();
+                if (_fontTextSeconds != null && _fontTextSeconds != _Font) _fontTextSeconds.Dispose();
                 _fontTextSeconds = new Font(_Font.FontFamily,
                                                 _TextSecondsHeight,
                                                 _Font.Style,
