@@ -37,18 +37,36 @@ namespace TelneRel.Controls.Oxygen
             // The TouchObject is built before any handle exists; it is registered later in
             // OnHandleCreated.
             toucher = new TouchObject(this);
-            toucher.TouchDown += TouchDown;
-            toucher.TouchUp += TouchUp;
-            toucher.TouchMove += TouchMove;
+            toucher.TouchDown += ForwardTouchDown;
+            toucher.TouchUp += ForwardTouchUp;
+            toucher.TouchMove += ForwardTouchMove;
+        }
+
+        private void ForwardTouchDown(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchDown;
+            if (handler != null) handler(sender, e);
+        }
+
+        private void ForwardTouchUp(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchUp;
+            if (handler != null) handler(sender, e);
+        }
+
+        private void ForwardTouchMove(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchMove;
+            if (handler != null) handler(sender, e);
         }
 
         protected override void Dispose(bool disposing)
         {
             if (toucher != null)
             {
-                toucher.TouchDown -= TouchDown;
-                toucher.TouchUp -= TouchUp;
-                toucher.TouchMove -= TouchMove;
+                toucher.TouchDown -= ForwardTouchDown;
+                toucher.TouchUp -= ForwardTouchUp;
+                toucher.TouchMove -= ForwardTouchMove;
             }
             base.Dispose(disposing);
         }
