@@ -37,18 +37,36 @@ namespace TelneRel.Controls.Oxygen
             // The TouchObject is built before any handle exists; it is registered later in
             // OnHandleCreated.
             toucher = new TouchObject(this);
-            toucher.TouchDown += TouchDown;
-            toucher.TouchUp += TouchUp;
-            toucher.TouchMove += TouchMove;
+            toucher.TouchDown += OnToucherTouchDown;
+            toucher.TouchUp += OnToucherTouchUp;
+            toucher.TouchMove += OnToucherTouchMove;
+        }
+
+        private void OnToucherTouchDown(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchDown;
+            if (handler != null) handler(sender, e);
+        }
+
+        private void OnToucherTouchUp(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchUp;
+            if (handler != null) handler(sender, e);
+        }
+
+        private void OnToucherTouchMove(object sender, WMTouchEventArgs e)
+        {
+            EventHandler<WMTouchEventArgs> handler = TouchMove;
+            if (handler != null) handler(sender, e);
         }
 
         protected override void Dispose(bool disposing)
         {
             if (toucher != null)
             {
-                toucher.TouchDown -= TouchDown;
-                toucher.TouchUp -= TouchUp;
-                toucher.TouchMove -= TouchMove;
+                toucher.TouchDown -= OnToucherTouchDown;
+                toucher.TouchUp -= OnToucherTouchUp;
+                toucher.TouchMove -= OnToucherTouchMove;
             }
             base.Dispose(disposing);
         }
