@@ -310,6 +310,7 @@ namespace TelneRel.Controls.Oxygen
                 if (meter.Minimum == value) return;
                 if (value > meter.Maximum) meter.Minimum = meter.Maximum;
                 else meter.Minimum = value;
+                if (meter.Value < meter.Minimum) meter.Value = meter.Minimum;
                 ResizeControl();
                 this.Invalidate();
             }
