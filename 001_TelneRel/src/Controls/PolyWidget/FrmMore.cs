@@ -77,8 +77,8 @@ namespace TelneRel.Controls.PolyWidget
             if (Top + Height > screenH)
             {
                 // Moves the form up so its bottom meets the primary screen's bottom edge.
+                if (Height > screenH) Height = screenH - windowB;
                 Top = screenH - Height;
-                if (Top + Height > screenH) Height = screenH - windowB;
             }  
         }
     }
