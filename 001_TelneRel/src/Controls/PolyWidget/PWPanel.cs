@@ -644,13 +644,13 @@ namespace TelneRel.Controls.PolyWidget
                 this.mButtonRows = 1;
             
             // colLimit is the number of buttons per row, rounded up when max does not divide
-            // evenly. For eight buttons in three rows, 8 / 3 = 2 with remainder 2, so (8 + 2) / 3
+            // evenly. For eight buttons in three rows, 8 / 3 = 2 with remainder 2, so (8 + 3 - 1) / 3
             // = 3 per row. Eight buttons in one row gives 8.
             var colLimit = max / this.mButtonRows;
             var mod = max % this.mButtonRows;
 
             if (mod > 0)
-                colLimit = (max + mod) / this.mButtonRows;
+                colLimit = (max + this.mButtonRows - 1) / this.mButtonRows;
 
             if (colLimit < 1)
                 colLimit = 1;
