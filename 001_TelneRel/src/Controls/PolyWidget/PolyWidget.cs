@@ -154,7 +154,7 @@ namespace TelneRel.Controls.PolyWidget {
             if (m.Msg == WM_NCHITTEST) {
                 // WM_NCHITTEST packs the cursor's screen position into LParam, x in the low 16
                 // bits and y in the high 16 bits.
-                Point screenPoint = new Point(m.LParam.ToInt32() & 0xFFFF, m.LParam.ToInt32() >> 16);
+                Point screenPoint = new Point((short)(m.LParam.ToInt32() & 0xFFFF), (short)(m.LParam.ToInt32() >> 16));
                 Point clientPoint = PointToClient(screenPoint);
                 Rectangle grabRegion = GetGrabRegion();
 
