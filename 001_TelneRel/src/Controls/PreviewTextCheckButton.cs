@@ -52,7 +52,14 @@ namespace TelneRel.Controls
         public int SquareSize
         {
             get { return _squareSize; }
-            set { _squareSize = value; }
+            set
+            {
+                _squareSize = value;
+                iWidth = Width / _squareSize + 1;
+                iHeight = Height / _squareSize + 1;
+                sSquare = new Size(_squareSize, _squareSize);
+                Invalidate();
+            }
         }
 
         /// <summary>
@@ -85,6 +92,13 @@ namespace TelneRel.Controls
         ~PreviewTextCheckButton()
         {
             Koolkit.KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+                Koolkit.KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
+            base.Dispose(disposing);
         }
 
         #endregion
@@ -210,10 +224,9 @@ namespace TelneRel.Controls
             {
                 for (int y = iMargin; y < area.Height; y += _squareSize)
                 {
-                    // A square is filled when x and y have the same parity. With square size 5 and
-                    // margin 2, x runs 2, 7, 12 with parity 0, 1, 0, so neighbouring squares
-                    // alternate.
-                    bool b = (((x % 2 == 0) && (y % 2 == 0)) | ((x % 2 == 1) && (y % 2 == 1)));
+                    // A square is filled when its column and row indices have the same parity, so
+                    // neighbouring squares alternate.
+                    bool b = (((x - iMargin) / _squareSize + (y - iMargin) / _squareSize) % 2 == 0);
 
                     if (b)
                     {
