@@ -74,6 +74,12 @@ namespace TelneRel.Controls
             InitColors();
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) Koolkit.KryptonManager.GlobalPaletteChanged -= new EventHandler(KryptonManager_GlobalPaletteChanged);
+            base.Dispose(disposing);
+        }
+
         ~PreviewTextPanel()
         {
             Koolkit.KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
@@ -139,10 +145,9 @@ namespace TelneRel.Controls
                 {
                     for (int y = 0; y < Height; y += _squareSize)
                     {
-                        // A square is filled when x and y have the same parity. With square size
-                        // 5, x runs 0, 5, 10 with parity 0, 1, 0, so neighbouring squares
-                        // alternate.
-                        bool b = (((x % 2 == 0) && (y % 2 == 0)) | ((x % 2 == 1) && (y % 2 == 1)));
+                        // A square is filled when its column and row indices have the same
+                        // parity, so neighbouring squares alternate.
+                        bool b = ((x / _squareSize + y / _squareSize) % 2 == 0);
                         if (b)
                         {
                             using (SolidBrush br = new SolidBrush(cNormal))
