@@ -59,14 +59,15 @@ namespace TelneRel.Data.DataSource
         {
             for (int i = 0; i < lsFileRows.Count; i++)
             {
+                if (lsFileRows[i].IndexOf("\"") < 0)
+                    continue;
 
                 // IndexOf matches anywhere in the line, and the branches are checked in order, so
                 // a line holding both "brano" and "album" sets only the title.
                 if (lsFileRows[i].IndexOf("brano") > -1)
                 {
                     string[] sSplit = lsFileRows[i].Split(new string[] { "\"" }, StringSplitOptions.None);
-                    // A matching line with no double quote has no sSplit[1], and this throws
-                    // IndexOutOfRangeException, which the loop does not catch.
+                    // A line with no double quote is skipped above, so sSplit[1] exists here.
                     sCurrentSong.sTitle = sSplit[1];
                 }
                 else if (lsFileRows[i].IndexOf("artista") > -1)
