@@ -32,7 +32,7 @@ namespace TelneRel.Data.DataSource
             {
                 _ssManager = new SqlServerManager();
 
-                _ssManager.OpenConnection(_sHost,3306,_sDbName,_sUname,_sPword);
+                _ssManager.OpenConnection(_sHost,1433,_sDbName,_sUname,_sPword);
                 Console.WriteLine(_ssManager.IsConnected);
                 
             }
