@@ -67,6 +67,10 @@ namespace TelneRel.Data.DataSource.Interfaces_Abstract
         public string print()
         {
             string sPrint = string.Empty;
+            if (_lsRows == null)
+            {
+                return sPrint;
+            }
             for (int i = 0; i < _lsRows.Count; i++)
             {
                 sPrint += _lsRows[i] + "\n";
