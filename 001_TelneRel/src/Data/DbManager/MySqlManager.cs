@@ -104,7 +104,7 @@ namespace TelneRel.Data.DbManager
             // open, the query fails or no rows come back.
             if (string.IsNullOrEmpty(colName)) return strResult;
 
-            if (_SqlConnection.State != ConnectionState.Open) return strResult;
+            if (!IsConnected) return strResult;
 
             try
             {
@@ -200,6 +200,7 @@ namespace TelneRel.Data.DbManager
         public bool ChangeDatabase(String sDatabaseName)
         {
             if (string.IsNullOrEmpty(sDatabaseName)) return false;
+            if (_SqlConnection == null) return false;
 
             // Reconnects only when the name differs from the current database and the connection
             // is open. Any other non-empty name returns true without reconnecting.
@@ -226,19 +227,19 @@ namespace TelneRel.Data.DbManager
             ArrayList arrList = new ArrayList();
 
             // A closed connection gives an empty array rather than null.
-            if (_SqlConnection.State != ConnectionState.Open) return ((String[])arrList.ToArray(typeof(String)));
+            if (!IsConnected) return ((String[])arrList.ToArray(typeof(String)));
            
             _SqlCommand = new MySQLCommand();
             _SqlCommand.Connection = _SqlConnection;
             _SqlCommand.CommandType = CommandType.Text;
             _SqlCommand.CommandText = "SHOW databases";
 
-            _SqlReader = _SqlCommand.ExecuteReader();
-
-            if (_SqlReader == null) return ((String[])arrList.ToArray(typeof(String)));
-
             try
             {
+                _SqlReader = _SqlCommand.ExecuteReader();
+
+                if (_SqlReader == null) return ((String[])arrList.ToArray(typeof(String)));
+
                 while (_SqlReader.Read())
                 {
                     arrList.Add(_SqlReader.GetString(0));
@@ -556,8 +557,9 @@ namespace TelneRel.Data.DbManager
             {
                 if (disposing)
                 {
-                    // Only the shared reader and command are released here.
+                    // The shared reader and command are released, then the connection is closed.
                     DisposeObjects();
+                    CloseConnection();
                 }
             }
             this.disposedValue = true;
