@@ -184,7 +184,8 @@ namespace TelneRel.Data.DbManager
             if (alVals.Count > 0)
             {
                 retVal = new string[alVals.Count];
-                Array.Copy(alVals.ToArray(), retVal, alVals.Count);
+                for (int i = 0; i < alVals.Count; i++)
+                    retVal[i] = alVals[i].ToString();
             }
 
             return retVal;
@@ -213,13 +214,14 @@ namespace TelneRel.Data.DbManager
         private string OpenConnection()
         {
             string s = null;
+            string dataSource = _SqlServerPort > 0 ? _SqlServerName + "," + _SqlServerPort.ToString() : _SqlServerName;
             if (_SqlDBName.Length > 0)
             {
-                s = "Data Source=" + _SqlServerName + ";Initial Catalog=" + _SqlDBName + ";User ID=" + _SqlUsername + ";Password=" + _SqlPassword;
+                s = "Data Source=" + dataSource + ";Initial Catalog=" + _SqlDBName + ";User ID=" + _SqlUsername + ";Password=" + _SqlPassword;
             }
             else
             {
-                s = "Data Source=" + _SqlServerName + ";User ID=" + _SqlUsername + ";Password=" + _SqlPassword;
+                s = "Data Source=" + dataSource + ";User ID=" + _SqlUsername + ";Password=" + _SqlPassword;
             }
 
             try
@@ -522,7 +524,7 @@ namespace TelneRel.Data.DbManager
                 {
                     for (short i = 0; i <= inParms.Count - 1; i++)
                     {
-                        cmd.Parameters.Add(new SqlParameter("?parms" + i.ToString(), inParms[i]));
+                        cmd.Parameters.Add(new SqlParameter("@parms" + i.ToString(), inParms[i]));
                     }
                 }
 
@@ -559,6 +561,7 @@ namespace TelneRel.Data.DbManager
                 if (disposing)
                 {
                     DisposeObjects();
+                    CloseConnection();
                 }
             }
             disposedValue = true;
@@ -644,7 +647,13 @@ namespace TelneRel.Data.DbManager
             if (!b)
                 return "";
 
-            strSQLCommand = "INSERT INTO " + table + "(" + fields + ") VALUES(" + @params + ")";
+            string values = "";
+            foreach (SqlParameter p in para)
+            {
+                if (p != null)
+                    values += ToSqlLiteral(p) + ",";
+            }
+            strSQLCommand = "INSERT INTO " + table + "(" + fields + ") VALUES(" + values.TrimEnd(new char[] { ',' }) + ")";
 
             return strSQLCommand;
         }
@@ -682,9 +691,8 @@ namespace TelneRel.Data.DbManager
                         case System.Data.DbType.Date:
                         case System.Data.DbType.DateTime:
                             para[i].DbType = System.Data.DbType.DateTime;
-                            para[i].Value = new DateTime(2012, 02, 14);
 
-                            strSQLCommand += (para[i].Value?.ToString()) + ", ";
+                            strSQLCommand += ((DateTime)para[i].Value).ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Quote("'") + ", ";
                             break;
                         default:
                             strSQLCommand += para[i].Value.ToString().Replace("'", "''").Quote("'") + ", ";
@@ -697,6 +705,23 @@ namespace TelneRel.Data.DbManager
             strSQLCommand += conditions;
 
             return strSQLCommand;
+        }
+
+        private static string ToSqlLiteral(SqlParameter p)
+        {
+            switch (p.DbType)
+            {
+                case DbType.Boolean:
+                case DbType.Int16:
+                    return ToSqlNumericLiteral(p.Value);
+                case DbType.Double:
+                    return p.Value.ToString().ReplaceDecimalSeparatorWithDot();
+                case DbType.Date:
+                case DbType.DateTime:
+                    return ((DateTime)p.Value).ToString("yyyy-MM-dd'T'HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture).Quote("'");
+                default:
+                    return p.Value.ToString().Replace("'", "''").Quote("'");
+            }
         }
 
         private static string ToSqlNumericLiteral(object value)
@@ -736,7 +761,15 @@ namespace TelneRel.Data.DbManager
             {
                 string colName = dictionary.ElementAt(i).Key;
 
-                int ordinalCol = dr.GetOrdinal(colName);
+                int ordinalCol = -1;
+                for (int c = 0; c < dr.FieldCount; c++)
+                {
+                    if (string.Equals(dr.GetName(c), colName, StringComparison.OrdinalIgnoreCase))
+                    {
+                        ordinalCol = c;
+                        break;
+                    }
+                }
                 if (ordinalCol == -1)
                     continue;
 
@@ -862,6 +895,12 @@ namespace TelneRel.Data.DbManager
                     case "integer":
                     case "int32":
                         colType = "int";
+                        break;
+                    case "int64":
+                        colType = "bigint";
+                        break;
+                    case "decimal":
+                        colType = "float";
                         break;
                     case "float":
                     case "double":
