@@ -105,6 +105,7 @@ namespace TelneRel.EasterEgg.BackToTheFuture
         /// </summary>
         void ChangeDatetime(DateTime dt)
         {
+            dt = dt.ToUniversalTime();
             SYSTEMTIME st = new SYSTEMTIME();
 
             st.wYear      = (ushort)dt.Year;
