@@ -267,6 +267,8 @@ namespace TelneRel.EasterEgg.Battleships
         {
             base.OnMouseClick(e);
 
+            if (cpuTurn) return;
+
             // A right click, or any click after the game has ended, starts a new game.
             if (e.Button == MouseButtons.Right | isEnded)
             {
