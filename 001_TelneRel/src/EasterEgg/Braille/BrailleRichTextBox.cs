@@ -79,7 +79,7 @@ namespace TelneRel.EasterEgg.Braille
             {
                 // The wheel delta sits in the high word of WParam, so its sign decides the
                 // direction; turning forward raises y.
-                if (m.WParam.ToInt32() > 0)
+                if (unchecked((short)((m.WParam.ToInt64() >> 16) & 0xFFFF)) > 0)
                     y += 10;
                 else
                     y -= 10;
