@@ -59,11 +59,11 @@ namespace TelneRel.EasterEgg.Chess
             // may never hold focus.
             form.KeyPreview = true;
 
-            form.KeyUp += (object s, KeyEventArgs e) => { picEasterEgg.KeyPressedUp(e); };
+            form.KeyUp += (object s, KeyEventArgs e) => { if (picEasterEgg != null) picEasterEgg.KeyPressedUp(e); };
             // Stops the clock timer and releases the square images when the form closes.
             form.FormClosing += (object s, FormClosingEventArgs e) =>
             {
-                picEasterEgg.Dispose();
+                if (picEasterEgg != null) picEasterEgg.Dispose();
             };
 
             success = true;
