@@ -572,8 +572,8 @@ namespace TelneRel.EasterEgg.Chess
                 if (j > -1)
                 {
                     // Selects and highlights moves only in a normal game or a finalized manual
-                    // board, and never in an AI-only game. Every other click places the current
-                    // manual piece.
+                    // board, and never in an AI-only game. A click while a manual board is still
+                    // being set up places the current manual piece.
                     if ((!m_manualBoard || (m_manualBoard && m_finalizedBoard)) && !m_aigame)
                     {
                         //let's see what are the possibilities from this box
@@ -598,7 +598,7 @@ namespace TelneRel.EasterEgg.Chess
 
                         this.Invalidate();
                     }
-                    else
+                    else if (m_manualBoard && !m_finalizedBoard)
                     {
                         // Both the game model and the display must be updated, or the drawn board
                         // and the rules would disagree.
