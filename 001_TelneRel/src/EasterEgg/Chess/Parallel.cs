@@ -60,19 +60,22 @@ namespace TelneRel.EasterEgg.Chess
             for (int cpu = 0; cpu < Parallel.NumberOfParallelTasks; cpu++)
             {
                 bool hasItems;
+                int itemIndex = 0;
                 lock (syncRoot)
                 {
                     // MoveNext, Current and the index bump happen under one lock, so no other
                     // worker can advance between them.
                     hasItems = enumerator.MoveNext();
-                    item[cpu] = enumerator.Current;
+                    if (hasItems)
+                        item[cpu] = enumerator.Current;
                     index++;
+                    itemIndex = index;
                 }
 
                 if (hasItems)
                 {
                     // Start work.
-                    IAsyncResult result = invokeAction.BeginInvoke(enumerator, action, item[cpu], syncRoot, cpu, index, null, null);
+                    IAsyncResult result = invokeAction.BeginInvoke(enumerator, action, item[cpu], syncRoot, cpu, itemIndex, null, null);
                     asyncResults.Add(result);
                 }
             }
@@ -82,6 +85,7 @@ namespace TelneRel.EasterEgg.Chess
             {
                 // Returns only after every started worker has run out of items.
                 result.AsyncWaitHandle.WaitOne();
+                invokeAction.EndInvoke(result);
             }
         }
 
@@ -103,7 +107,8 @@ namespace TelneRel.EasterEgg.Chess
                 lock (syncRoot)
                 {
                     hasItems = enumerator.MoveNext();
-                    item = enumerator.Current;
+                    if (hasItems)
+                        item = enumerator.Current;
                     index++;
                     i = index;
                 }
