@@ -115,6 +115,7 @@ namespace TelneRel.EasterEgg.CommandPrompt
             });
             tmr.Enabled = true;
 
+            result = true;
             return result;
         }
 
