@@ -140,6 +140,7 @@ namespace TelneRel.EasterEgg.ConnectFour {
                         if (value >= 0 && value < 7)
                         {
                             DropCoin(value, b.Player);
+                            if (b == null) return;
                             int res = b.Add(value, b.Player);
                             // The board changes and the CPU replies only when Add returns 0.
                             if (res == 0)
@@ -152,6 +153,7 @@ namespace TelneRel.EasterEgg.ConnectFour {
                                 {
                                     b.Column = b.Think();
                                     DropCoin(b.Column, b.CPU);
+                                    if (b == null) return;
                                     int res2 = b.Add(b.Column, b.CPU);
                                     if (res2 == 0)
                                     {
@@ -235,7 +237,7 @@ namespace TelneRel.EasterEgg.ConnectFour {
                 go--;
                 // Row 0 is the bottom, so stop past it.
                 if (go < 0) break;
-                if (b.Board[c, go] != 0)
+                if (b == null || b.Board[c, go] != 0)
                     break;
                 this.Invalidate();
                 ShortWaitMsec(200);   //delay 
