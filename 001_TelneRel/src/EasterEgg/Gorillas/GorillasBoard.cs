@@ -416,7 +416,7 @@ namespace TelneRel.EasterEgg.Gorillas
 
                         xfact =  xfact + xstep;
                         yfy = yfy + Scl(6);
-                    } while (!(Hit | xfact != Scl(TallStart)));
+                    } while (!(Hit | xfact == Scl(TallStart)));
 
                     // The banana is not drawn while it is over the sun or on the step where it
                     // hits.
@@ -763,7 +763,7 @@ namespace TelneRel.EasterEgg.Gorillas
                 if (BHeight < improveY) BHeight = improveY;
 
                 // Buildings are clamped between 5 px short of Height - GHeight and GHeight.
-                if (atY - BHeight > (Height - GHeight))
+                if (BHeight > (Height - GHeight))
                     BHeight = (Height - GHeight) - 5;
                 if (BHeight < GHeight)
                     BHeight = GHeight;
