@@ -60,6 +60,9 @@ namespace TelneRel.EasterEgg.Gorillas
         {
             // Tells the game thread to stop before its resources are released.
             if (board != null) board.ExitApp = true;
+            // A brief wait lets the game thread see ExitApp before the Abort.
+            LibSystem.ShortWaitMsec(33);
+            DisposeThread();
             board = null;
             if (panelViews != null)
             {
@@ -80,9 +83,6 @@ namespace TelneRel.EasterEgg.Gorillas
             if (g != null) g.Dispose();
             g = null;
 
-            // A brief wait lets the game thread see ExitApp before the Abort.
-            LibSystem.ShortWaitMsec(33);
-            DisposeThread();
             base.Dispose(disposing);
         }
 
@@ -121,6 +121,7 @@ namespace TelneRel.EasterEgg.Gorillas
             try
             {
                 cThread.Abort();
+                cThread.Join();
             } catch { }
             finally {
                 cThread = null;
