@@ -131,7 +131,7 @@ namespace TelneRel.EasterEgg.GuitarHero
                 {
                     // Looks for overlap at the far end of the tail; it must overlap on a later
                     // held check for the tail to count.
-                    Rectangle rect = new Rectangle(this.Bounds.X, this.Bounds.Y - this.Bounds.Height + this.Duration, this.Bounds.Width, this.Bounds.Height);
+                    Rectangle rect = new Rectangle(this.Bounds.X, this.Bounds.Y - this.Duration, this.Bounds.Width, this.Bounds.Height);
                     this.captureDuration = rect.IntersectsWith(area);
                 }
                 else this.captureDuration = true;
