@@ -85,11 +85,13 @@ namespace TelneRel.EasterEgg.GuitarHero
             form.KeyPreview = true;
             form.KeyDown += (object s, KeyEventArgs e) =>
             {
-                this.picEasterEgg.KeyPressedDown(e.KeyData);
+                if (this.picEasterEgg != null)
+                    this.picEasterEgg.KeyPressedDown(e.KeyData);
             };
             form.KeyUp += (object s, KeyEventArgs e) =>
             {
-                this.picEasterEgg.KeyPressedUp(e.KeyData);
+                if (this.picEasterEgg != null)
+                    this.picEasterEgg.KeyPressedUp(e.KeyData);
             };
             bReturn = true;
             return bReturn;
