@@ -78,6 +78,7 @@ namespace TelneRel.EasterEgg.KITT
             wavFmt.wBitsPerSample = 16;
             wavFmt.nBlockAlign = (ushort)(wavFmt.nChannels * wavFmt.wBitsPerSample / 8);
             wavFmt.cbSize = (ushort)Marshal.SizeOf(wavFmt);
+            Deinitialize();
             recorder = new Record(wavFmt);
             // The level handler is attached only if recording on device 0 starts; otherwise both
             // levels stay 0.
@@ -135,7 +136,7 @@ namespace TelneRel.EasterEgg.KITT
 
                 // Maximum of 2 channels
                 if (args.numberofchannels > 1)
-                    this.VURight = args.leftlevel;
+                    this.VURight = args.rightlevel;
             }
             catch
             {
