@@ -409,6 +409,8 @@ namespace TelneRel.EasterEgg.KITT.Sounds
         {
             if (recording == true)
             {
+                recording = false;
+                stopstruct.Stopping = true;
                 uint i = waveInStop(hWaveIn);
 
                 bool b;
@@ -419,6 +421,12 @@ namespace TelneRel.EasterEgg.KITT.Sounds
                 }
                 else
                 {
+                    i = waveInReset(hWaveIn);
+                    if (i > 0)
+                    {
+                        b = mciGetErrorString(i, errmsg, (uint)errmsg.Capacity);
+                    }
+
                     i = waveInClose(hWaveIn);
                     if (i > 0)
                     {
@@ -430,6 +438,9 @@ namespace TelneRel.EasterEgg.KITT.Sounds
                 }
             }
         }
+
+        [DllImport("winmm.dll")]
+        private static extern uint waveInReset(IntPtr hwi);
 
         /// <summary>
         /// Splits interleaved 16-bit frames into left and right sample arrays; assumes two bytes
