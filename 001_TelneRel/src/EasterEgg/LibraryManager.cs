@@ -24,7 +24,7 @@ namespace TelneRel.EasterEgg
 		}
 		~EasterEgg()
 		{
-			Dispose();
+			// The eggs own controls that belong to the UI thread, so they are not disposed here.
 		}
 
 		private void InitializeEggs()
@@ -307,6 +307,7 @@ namespace TelneRel.EasterEgg
 					var imgOriginal = (img.Clone() as System.Drawing.Image);
 					if (zoom > 1)
 					{
+						imgOriginal.Dispose();
 						imgOriginal = ResizeImage(img, (int)(img.Width * zoom), (int)(img.Height * zoom));
 						int w = 0;
 						if (img.Width > 0)
@@ -399,7 +400,8 @@ namespace TelneRel.EasterEgg
 				form.KeyPreview = true;
 				form.KeyDown += new KeyEventHandler((s, e) =>
 				{
-					picEasterEgg.PlayerKeyDown(e.KeyData);
+					if (picEasterEgg != null)
+						picEasterEgg.PlayerKeyDown(e.KeyData);
 				});
 				bResult = true;
 				return bResult;
