@@ -33,15 +33,21 @@ namespace TelneRel.EasterEgg.LunarLander
                 points.Add(new PointF(x, rand.Next(TotalHeight)));
             }
 
-            // Two to four flat strips, each made by inserting a point 30 pixels right of a random
-            // point at the same height.
+            // Up to four flat strips, each made by inserting a point 30 pixels right of a random
+            // point at the same height, where it fits before the next point.
             int n = rand.Next(3) + 2;
             for (int i = 0; i < n; i++)
             {
                 var randomPointIndex = rand.Next(points.Count);
+                float stripEndX = points[randomPointIndex].X + landingStripWidth;
+                float nextX = randomPointIndex + 1 < points.Count ? points[randomPointIndex + 1].X : Width;
+                if (stripEndX > nextX)
+                {
+                    continue;
+                }
                 points.Insert(
                     randomPointIndex + 1,
-                    new PointF(points[randomPointIndex].X + landingStripWidth, points[randomPointIndex].Y));
+                    new PointF(stripEndX, points[randomPointIndex].Y));
             }
 
             // The closing point puts the terrain at the full Width.
