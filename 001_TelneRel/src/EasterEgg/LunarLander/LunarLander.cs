@@ -90,12 +90,14 @@ namespace TelneRel.EasterEgg.LunarLander
                     // they can be forwarded to the game.
                     form.KeyDown += delegate(object s, KeyEventArgs e)
                     {
-                        this.picEasterEgg.KeyPressedDown(e.KeyData);
+                        if (this.picEasterEgg != null)
+                            this.picEasterEgg.KeyPressedDown(e.KeyData);
                     };
 
                     form.KeyUp += delegate(object s, KeyEventArgs e)
                     {
-                        this.picEasterEgg.KeyPressedUp(e.KeyData);
+                        if (this.picEasterEgg != null)
+                            this.picEasterEgg.KeyPressedUp(e.KeyData);
                     };
                     
                     retval = true;
