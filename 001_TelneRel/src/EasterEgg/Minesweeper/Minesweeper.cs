@@ -72,7 +72,7 @@ namespace TelneRel.EasterEgg.Minesweeper
             form.KeyPreview = true;
             form.KeyUp += (s, e) =>
             {
-                picEasterEgg.KeyPressedUp(e);
+                if (picEasterEgg != null) picEasterEgg.KeyPressedUp(e);
             };
             initialized = true;
 
