@@ -70,8 +70,8 @@ namespace TelneRel.EasterEgg.Pong {
 
             // KeyPreview sends both key-down and key-up to the game wherever focus is on the form.
             form.KeyPreview = true;
-            form.KeyDown += new KeyEventHandler((s, e) => picEasterEgg.PlayerKeyDown(e.KeyData));
-            form.KeyUp += new KeyEventHandler((s, e) => picEasterEgg.PlayerKeyUp(e.KeyData));
+            form.KeyDown += new KeyEventHandler((s, e) => { if (null != picEasterEgg) { picEasterEgg.PlayerKeyDown(e.KeyData); } });
+            form.KeyUp += new KeyEventHandler((s, e) => { if (null != picEasterEgg) { picEasterEgg.PlayerKeyUp(e.KeyData); } });
 
             ret = true;
             return ret;
