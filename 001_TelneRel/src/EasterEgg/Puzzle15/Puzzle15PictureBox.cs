@@ -169,8 +169,25 @@ namespace TelneRel.EasterEgg.Puzzle15
         {
             base.OnResize(e);
             // Every resize discards the labels and lays out an ordered board sized to the new
-            // bounds; the shuffled layout is not redrawn until NewGame runs.
+            // bounds; a game in progress is then laid out again from its current state.
             BuildGame();
+            if (GameOn)
+            {
+                RemoveAllControls();
+                int padding = MARGIN * (LENGTH - 1) / LENGTH / 2;
+                for (int i = 0; i < LENGTH; i++)
+                {
+                    for (int j = 0; j < LENGTH; j++)
+                    {
+                        int value = CurrentState.State[i, j];
+                        if (value == 0)
+                        {
+                            continue;
+                        }
+                        AddControl(value, padding + (W_SIZE + PADDING) * j, padding + (H_SIZE + PADDING) * i);
+                    }
+                }
+            }
         }
         /// <summary>
         /// Handles the OnPaint event from the 
