@@ -74,10 +74,10 @@ namespace TelneRel.EasterEgg.PuzzleImage
                     // them.
                     form.KeyPreview = true;
                     // The handler is never removed, so key presses go to the picture box for as
-                    // long as the form lives.
+                    // long as the form lives and the picture box has not been disposed.
                     form.KeyUp += new KeyEventHandler((object s, KeyEventArgs e) =>
                     {
-                        picEasterEgg.KeyPressedUp(e);
+                        if (picEasterEgg != null) picEasterEgg.KeyPressedUp(e);
                     });
                     outPut = true;
                     return outPut;
