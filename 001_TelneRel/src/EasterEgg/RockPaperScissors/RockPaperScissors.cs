@@ -85,7 +85,7 @@ namespace TelneRel.EasterEgg.RockPaperScissors
             // KeyPreview lets the form see key events before the focused child. The panel is
             // disposed when the form closes.
             form.KeyPreview = true;
-            form.FormClosing += (s, e) => { this.picEasterEgg.Dispose(); };
+            form.FormClosing += (s, e) => { if (this.picEasterEgg != null) this.picEasterEgg.Dispose(); };
 
             initResult = true;
             return initResult;
