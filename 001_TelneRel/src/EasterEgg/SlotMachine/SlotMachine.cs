@@ -11,6 +11,8 @@ namespace TelneRel.EasterEgg.SlotMachine
     class SlotMachine : IEasterEgg, IDisposable
     {
         private SlotMachinePanel picEasterEgg = null;
+        private Form hostForm = null;
+        private KeyEventHandler keyUpHandler = null;
 
         public string Key
         {
@@ -80,10 +82,12 @@ namespace TelneRel.EasterEgg.SlotMachine
             // KeyPreview lets the form see keys before a focused child does, so digit and Escape
             // reach the game whatever has focus.
             form.KeyPreview = true;
-            form.KeyUp += new KeyEventHandler((s, e) =>
+            keyUpHandler = new KeyEventHandler((s, e) =>
             {
-                picEasterEgg.KeyPressedUp(e);
+                if (picEasterEgg != null) picEasterEgg.KeyPressedUp(e);
             });
+            hostForm = form;
+            form.KeyUp += keyUpHandler;
 
             rtnValue = true;
             #endregion
@@ -101,6 +105,9 @@ namespace TelneRel.EasterEgg.SlotMachine
         public void Dispose()
         {
             // Safe to call twice: the field is cleared after the first disposal.
+            if (hostForm != null && keyUpHandler != null) hostForm.KeyUp -= keyUpHandler;
+            hostForm = null;
+            keyUpHandler = null;
             if (picEasterEgg == null) return;
             picEasterEgg.Dispose();
             picEasterEgg = null;
