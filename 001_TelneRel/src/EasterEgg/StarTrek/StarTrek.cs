@@ -16,6 +16,8 @@ namespace TelneRel.EasterEgg.StarTrek
         #region Private members
         private StarTrekPictureBox picEasterEgg;
         private string key = "047";
+        private Form keyForm;
+        private KeyEventHandler keyHandler;
         #endregion Private members
 
         #region Public properties
@@ -93,10 +95,14 @@ namespace TelneRel.EasterEgg.StarTrek
             // KeyPreview sends key presses to the form before its controls, so Escape reaches the
             // handler whatever has focus.
             form.KeyPreview = true;
-            form.KeyDown += delegate(Object s, KeyEventArgs e)
+            if (keyForm != null) keyForm.KeyDown -= keyHandler;
+            keyForm = form;
+            keyHandler = delegate(Object s, KeyEventArgs e)
             {
-                picEasterEgg.KeyPressedDown(e.KeyData);
+                if (picEasterEgg != null)
+                    picEasterEgg.KeyPressedDown(e.KeyData);
             };
+            form.KeyDown += keyHandler;
 
             // The original controls are hidden only after the floating windows are shown. This
             // also hides the picture box that was just added.
@@ -114,6 +120,11 @@ namespace TelneRel.EasterEgg.StarTrek
 
         public void Dispose()
         {
+            if (keyForm != null)
+            {
+                keyForm.KeyDown -= keyHandler;
+                keyForm = null;
+            }
             if (picEasterEgg == null) return;
 
             picEasterEgg.Dispose();
