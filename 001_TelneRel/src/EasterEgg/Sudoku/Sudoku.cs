@@ -83,7 +83,8 @@ namespace TelneRel.EasterEgg.Sudoku
             form.KeyPreview = true;
             form.KeyDown += new KeyEventHandler((s, e) =>
             {
-                picEasterEgg.KeyDown(e);
+                if (picEasterEgg != null)
+                    picEasterEgg.KeyDown(e);
             });
             retVal = true;
 
