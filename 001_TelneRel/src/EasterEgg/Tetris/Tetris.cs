@@ -22,6 +22,8 @@ namespace TelneRel.EasterEgg.Tetris
         private string key = "121";
 
         private TetrisPictureBox picEasterEgg;
+        private Form hostForm;
+        private KeyEventHandler keyDownHandler;
 
         public Tetris()
         { }
@@ -54,10 +56,12 @@ namespace TelneRel.EasterEgg.Tetris
             // KeyPreview lets the form see keys before child controls do, so every key press
             // reaches the game.
             form.KeyPreview = true;
-            form.KeyDown += (s, e) =>
+            keyDownHandler = (s, e) =>
             {
                 picEasterEgg.KeyDown(e);
             };
+            hostForm = form;
+            form.KeyDown += keyDownHandler;
             // Unlike the text adventure, reports success once the game is in place.
             ret = true;
             return ret;
@@ -66,6 +70,9 @@ namespace TelneRel.EasterEgg.Tetris
         public void Dispose()
         {
             if (picEasterEgg == null) return;
+            if (hostForm != null && keyDownHandler != null) hostForm.KeyDown -= keyDownHandler;
+            hostForm = null;
+            keyDownHandler = null;
             picEasterEgg.Dispose();
             picEasterEgg = null;
         }
