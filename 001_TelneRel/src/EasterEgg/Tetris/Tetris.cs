@@ -62,7 +62,7 @@ namespace TelneRel.EasterEgg.Tetris
             };
             hostForm = form;
             form.KeyDown += keyDownHandler;
-            // Unlike the text adventure, reports success once the game is in place.
+            // Reports success once the game is in place.
             ret = true;
             return ret;
         }

@@ -219,6 +219,7 @@ namespace TelneRel.EasterEgg.TextAdventure
                 tmr.Enabled = false;
             };
             tmr.Enabled = true;
+            ret = true;
             return ret;
         }
 
