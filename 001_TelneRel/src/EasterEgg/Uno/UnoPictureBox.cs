@@ -204,7 +204,7 @@ namespace TelneRel.EasterEgg.Uno
 
                 // Hand areas are added in hand order during the last paint, after sorting, so the
                 // area index is the hand index.
-                Int32 index = playerCardsArea.FindIndex(r => r.Contains(upLocation));
+                Int32 index = playerCardsArea.FindLastIndex(r => r.Contains(upLocation));
                 cardChoose = manager.Human.SelectCard(index);
                 if (cardChoose == null) return;
 
