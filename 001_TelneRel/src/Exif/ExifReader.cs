@@ -35,7 +35,7 @@ namespace TelneRel.Exif
         /// before switching on them.
         /// </summary>
         sRGB = 0x0001,
-        Uncalibrated = 0x0FFF,
+        Uncalibrated = 0xFFFF,
     }
 
     ///	<remarks>
