@@ -42,6 +42,11 @@ namespace TelneRel.FTPVersionChecker
                  return ENUM_CheckResult.None;
 
              string[] content = File.ReadAllLines(sFile);
+             if (content.Length == 0)
+             {
+                 LastException = new Exception("Incorrect file content");
+                 return ENUM_CheckResult.Failed;
+             }
              DateTime dtRemote = DateTime.MinValue;
              string[] vRemote = content[0].Split(new char[] { '>' });
              if (vRemote.Length <= 2)
