@@ -450,9 +450,9 @@ namespace TelneRel.Forms.Controls
                 if (flowControls == null)
                     return;
                 
-                // Overflow is checked before this cell is stored, so the count it reports leaves
-                // out the control being added.
-                Control cResize = ResizeControl(c, !bJustFlow);
+                // Overflow is checked after this cell is stored, so the count it reports includes
+                // the control being added.
+                Control cResize = ResizeControl(c, false);
 
                 if (cResize == null)
                     return;
@@ -469,6 +469,9 @@ namespace TelneRel.Forms.Controls
 
                 flowControls.Add( new STRUCT_FLOW_CELL(cResize, iRow, iColumn)) ;
 
+                if (!bJustFlow)
+                    CheckScrollVisible();
+
                 cResize = null;
 
                 if (!bJustFlow)
@@ -484,8 +487,8 @@ namespace TelneRel.Forms.Controls
         [Description("Event fires when the scroll has been visible.")]
         public event ScrollVisibleEventHandler ScrollVisible;
         /// <summary>
-        /// Raised with whether the content exceeds the visible grid and the rounded number of lines
-        /// the items fill.
+        /// Raised with whether the content exceeds the visible grid and the number of lines the
+        /// items fill, counting a partial line.
         /// </summary>
         public delegate void ScrollVisibleEventHandler(Boolean bVisible, Int32 iCount);
 
@@ -574,11 +577,10 @@ namespace TelneRel.Forms.Controls
             if (_flowDirection == FlowDirection.LeftToRight | _flowDirection == FlowDirection.RightToLeft)
             {
                 Double dColums = (Double)_columns;
-                // The page count is items divided by cells per line, rounded by Convert.ToInt32
-                // with banker's rounding. Example: 7 items over 3 columns gives 2.33, reported as
-                // 2, even though a third line exists.
+                // The page count is items divided by cells per line, rounded up. Example: 7 items
+                // over 3 columns gives 2.33, reported as 3, counting the partial third line.
                 Double dResult = (Double)flowControls.Count / dColums;
-                iPaginas = Convert.ToInt32(dResult);
+                iPaginas = Convert.ToInt32(Math.Ceiling(dResult));
 
                 // Overflow compares the panel height, less 6 pixels and one spacing per row, with
                 // the height the filled lines would need at the current cell size.
@@ -588,7 +590,7 @@ namespace TelneRel.Forms.Controls
             {
                 Double dRows = (Double)_rows;
                 Double dResult = (Double)flowControls.Count / dRows;
-                iPaginas = Convert.ToInt32(dResult);
+                iPaginas = Convert.ToInt32(Math.Ceiling(dResult));
 
                 bVisible = (this.Width - 6 * _columns - _spacing * _columns) <= (dResult * _maxWidth);
             }
@@ -722,6 +724,13 @@ namespace TelneRel.Forms.Controls
         /// resize and paint do not call them unless they are wired to events.
         /// </summary>
         protected void OnResize(Object sender, EventArgs e)
+        {
+            base.OnResize(e);
+
+            ResizeFlowTable();
+        }
+
+        protected override void OnResize(EventArgs e)
         {
             base.OnResize(e);
 
