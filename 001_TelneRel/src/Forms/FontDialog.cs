@@ -376,9 +376,9 @@ namespace TelneRel.Forms
 
         private void SearchSize(string sSize, bool bSelected)
         {
-            // FindString matches by prefix, so "1" finds "10" and "2" finds "20"; a typed size of
-            // 1 therefore scrolls to 10 and selects it.
-            int index = lstSize.FindString(sSize, 0);
+            // FindStringExact matches the whole item, so a typed size that is not in the list
+            // finds nothing and is kept as typed.
+            int index = lstSize.FindStringExact(sSize, 0);
             if (index < 0)
             {
                 // The flag stops nudSize_ValueChanged from calling SearchSize again while the
