@@ -33,8 +33,8 @@ namespace TelneRel.Forms
         private const int _WM_SIZE = 0x0005;
         private const int _WM_NOTIFY = 0x004E;
         private const int _WM_INITDIALOG = 0x0110;
-        private const int _CDN_SELCHANGE = 64934;
-        private const int _CDN_FOLDERCHANGE = 64935;
+        private const int _CDN_SELCHANGE = -602;
+        private const int _CDN_FOLDERCHANGE = -603;
         private const uint _CDM_GETFILEPATH = 1125;
 
         internal const int _OFN_OVERWRITEPROMPT = 0x2;
@@ -134,7 +134,9 @@ namespace TelneRel.Forms
                 // _MAX_PATH characters.
                 UnicodeEncoding converter = new UnicodeEncoding();
                 Byte[] fileBytes = converter.GetBytes(_filename);
-                Marshal.Copy(fileBytes, 0, _fileNameBuffer, fileBytes.Length);
+                int len = Math.Min(fileBytes.Length, (_MAX_PATH - 1) * 2);
+                Marshal.Copy(fileBytes, 0, _fileNameBuffer, len);
+                Marshal.WriteInt16(_fileNameBuffer, len, 0);
                 converter = null;
                 _ofn.lpstrFile = _fileNameBuffer;
             }
@@ -156,14 +158,18 @@ namespace TelneRel.Forms
                 UnicodeEncoding converter = new UnicodeEncoding();
                 Byte[] fileBytes = converter.GetBytes(directory);
                 Marshal.Copy(fileBytes, 0, _fileNameBuffer, fileBytes.Length);
+                Marshal.WriteInt16(_fileNameBuffer, fileBytes.Length, 0);
                 int pos = (directory.Length * 2) + 2;
                 for (int i = 1; i < _filenames.Length; i++)
                 {
                     string s = Path.GetFileName(_filenames[i]);
                     fileBytes = converter.GetBytes(s);
-                    Marshal.Copy(fileBytes, 0, _fileNameBuffer, fileBytes.Length);
-                    pos += (fileBytes.Length * 2) + 2;
+                    if (pos + fileBytes.Length + 4 > _MAX_PATH * 2) break;
+                    Marshal.Copy(fileBytes, 0, new IntPtr(_fileNameBuffer.ToInt64() + pos), fileBytes.Length);
+                    Marshal.WriteInt16(_fileNameBuffer, pos + fileBytes.Length, 0);
+                    pos += fileBytes.Length + 2;
                 }
+                Marshal.WriteInt16(_fileNameBuffer, pos, 0);
                 converter = null;
                 _ofn.lpstrFile = _fileNameBuffer;
             }
@@ -419,6 +425,7 @@ namespace TelneRel.Forms
         protected virtual void CalcFilenames()
         {
             List<string> files = new List<string>();
+            IntPtr pStart = _ofn.lpstrFile;
             long pIntPtrlFile = (long)_ofn.lpstrFile;
 
             // An empty string marks the final null of the double-null list.
@@ -426,7 +433,7 @@ namespace TelneRel.Forms
             {
                 try
                 {
-                    if (File.Exists(fileName)) files.Add(fileName);
+                    if (File.Exists(fileName) || (files.Count == 0 ? Directory.Exists(fileName) : File.Exists(Path.Combine(files[0], fileName)))) files.Add(fileName);
                 }
                 catch
                 {
@@ -435,6 +442,8 @@ namespace TelneRel.Forms
                 pIntPtrlFile += fileName.Length * 2 + 2; //plus 2 for the terminating null char
                 _ofn.lpstrFile = (IntPtr)pIntPtrlFile;
             }
+
+            _ofn.lpstrFile = pStart;
 
             // When nothing is found, _filename and _filenames keep their earlier values.
             if (files.Count == 0) return;
@@ -631,12 +640,12 @@ namespace TelneRel.Forms
         }
 
         /// <summary>
-        /// Rebuilds Flags from flagStandard and the three options each time. Read-only is hidden
-        /// unless ShowReadOnly is set.
+        /// Applies flagStandard and the three options each time, keeping any other flags already
+        /// set. Read-only is hidden unless ShowReadOnly is set.
         /// </summary>
         private void SetFlags()
         {
-            int flags = flagStandard;
+            int flags = (_ofn.Flags & ~(_OFN_SHOWHELP | _OFN_HIDEREADONLY | _OFN_ALLOWMULTISELECT)) | flagStandard;
             if (_showHelp) flags |= _OFN_SHOWHELP;
             if (!_showReadOnly) flags |= _OFN_HIDEREADONLY;
             if (_multiSelect) flags |= _OFN_ALLOWMULTISELECT;
