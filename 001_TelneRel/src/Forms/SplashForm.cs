@@ -476,7 +476,7 @@ namespace TelneRel.Forms
             {
                 if (hdcScreen != IntPtr.Zero)
                 {
-                    hOld = modWindows.ReleaseDC(IntPtr.Zero, hdcScreen);
+                    modWindows.ReleaseDC(IntPtr.Zero, hdcScreen);
                 }
                 // The previous object is selected back into the memory DC before the bitmap is
                 // deleted, because a bitmap still selected into a DC should not be deleted.
