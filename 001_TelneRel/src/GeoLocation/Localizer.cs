@@ -146,6 +146,8 @@ namespace TelneRel.GeoLocation
         private double GetFloat(XElement sValue)
         {
             double dbValue = 0d;
+            if (sValue == null)
+                return dbValue;
             dbValue = (double)VBLikeFunction.VBLikeFunction.Val(sValue.Value);
             return dbValue;            
         }
