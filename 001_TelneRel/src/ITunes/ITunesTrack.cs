@@ -78,7 +78,7 @@ namespace TelneRel.ITunes
             E = this.GetElement(xDict, "Kind");
             if (E != null) this.Kind = (string)E;
             E = this.GetElement(xDict, "Size");
-            if (E != null) this.Size = (int)E;
+            if (E != null) this.Size = (int)Math.Min((long)E, int.MaxValue);
             E = this.GetElement(xDict, "Total Time");
             if (E != null) this.TotalTime = (int)E;
             E = this.GetElement(xDict, "Disc Number");
