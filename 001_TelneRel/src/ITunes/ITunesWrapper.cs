@@ -11,6 +11,8 @@ namespace TelneRel.ITunes
     public class ITunesWrapper : IDisposable
     {
         private Thread           tTunes   = null;
+        private readonly object  _threadLock = new object();
+        private readonly object  _loadLock   = new object();
 
         public delegate void LoadCallback(ITunesWrapper wrapper, bool bResult);
 
@@ -36,6 +38,8 @@ namespace TelneRel.ITunes
         {
             if (string.IsNullOrEmpty(_filename))      return false;
             if (_tracks == null)                      return false;
+
+            _tracks.Clear();
 
             XElement xDoc  = null;
 
@@ -104,11 +108,14 @@ namespace TelneRel.ITunes
 
         public void LoadAsync(LoadCallback callback)
         {
-            if (tTunes == null)
-                InitThread();
+            lock (_threadLock)
+            {
+                if (tTunes == null || tTunes.ThreadState != ThreadState.Unstarted)
+                    InitThread();
 
-            // Start the thread parsing the library file
-            tTunes.Start(callback); 
+                // Start the thread parsing the library file
+                tTunes.Start(callback); 
+            }
         }
 
         public void Dispose()
@@ -125,14 +132,19 @@ namespace TelneRel.ITunes
 
             bool success;
 
-            success      = Load();
-
-            // The callback runs on the background thread, not on the caller's.
-            if (callback != null) callback(this, success);
+            lock (_loadLock)
+                success  = Load();
 
             // A Thread object starts only once, so clearing the field makes the next LoadAsync
             // create a new one.
-            tTunes      = null;
+            lock (_threadLock)
+            {
+                if (tTunes == Thread.CurrentThread)
+                    tTunes  = null;
+            }
+
+            // The callback runs on the background thread, not on the caller's.
+            if (callback != null) callback(this, success);
         }
 
         private void InitThread()
