@@ -333,9 +333,8 @@ namespace TelneRel.Logger {
                 return;
             }
 
-            // If another thread holds the queue the entry is silently dropped rather than waiting.
-            if (!System.Threading.Monitor.TryEnter(queue))
-                return;
+            // If another thread holds the queue the caller waits for it before adding the entry.
+            System.Threading.Monitor.Enter(queue);
 
             try {
                 this.queue.Enqueue(_log);
