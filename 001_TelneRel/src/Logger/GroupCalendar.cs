@@ -271,7 +271,7 @@ namespace TelneRel.Logger
             if (ldDt == null || !( ldDt.Count > 0 )) return;
 
             // Paint the days
-            paintLoggedDays(ldDt, DateTime.MinValue);
+            LoadLoggedDays(ldDt, false);
             ldDt = null;
         }
         #endregion // PRIVATE_METHODS
