@@ -240,7 +240,9 @@ namespace TelneRel.Logger
         private void listFilters_ItemCheck(object sender, ItemCheckEventArgs e)
         {
             // Every check change reapplies all three filters, not only the one that changed.
-            autoFilters();
+            // Deferred so the new check state is in place before filtering.
+            if (this.IsHandleCreated) this.BeginInvoke(new MethodInvoker(autoFilters));
+            else autoFilters();
         }
 
         /*
@@ -248,7 +250,8 @@ namespace TelneRel.Logger
          */
         private void listApplications_ItemCheck(object sender, ItemCheckEventArgs e)
         {
-            autoFilters();
+            if (this.IsHandleCreated) this.BeginInvoke(new MethodInvoker(autoFilters));
+            else autoFilters();
         }
 
         /*
