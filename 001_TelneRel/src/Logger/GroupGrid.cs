@@ -156,7 +156,8 @@ namespace TelneRel.Logger
                             // iCount.
                             sl.RemoveRange(0, iRow);
                             int iOffset = sl.Count - iCount;
-                            sl.RemoveRange(iCount, iOffset);
+                            if (iOffset > 0)
+                                sl.RemoveRange(iCount, iOffset);
                         }
                     }
                 }
