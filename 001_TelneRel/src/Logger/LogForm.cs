@@ -336,15 +336,19 @@ namespace TelneRel.Logger
             this.gPreview.Preview = String.Empty;
 
             bLoading = true;
+            try
+            {
+                List<STRUCT_Log> LogList = _Logger.createStructs(e.Start);
 
-            List<STRUCT_Log> LogList = _Logger.createStructs(e.Start);
-
-            this.StartLoading();
-            FillLogs(LogList);
-            LogList = null;
-            this.CloseLoading();
-
-            bLoading = false;
+                this.StartLoading();
+                FillLogs(LogList);
+                LogList = null;
+                this.CloseLoading();
+            }
+            finally
+            {
+                bLoading = false;
+            }
         }
 
         private void Filters_ItemCheck(List<STRUCT_Log> logs)
