@@ -12,6 +12,7 @@ namespace TelneRel
         public delegate void LogHandler(Logger.STRUCT_Log Log);
 
         Queue<MailMessage> MessageList;
+        private readonly object queueLock = new object();
         public event LogHandler OnLog;
         public bool DisableMail { get; set; } = false;
         private BackgroundWorker bgJob;
@@ -41,6 +42,17 @@ namespace TelneRel
             this.bgJob.WorkerSupportsCancellation = true;
             this.bgJob.WorkerReportsProgress = true;
             this.bgJob.DoWork += JobWorker;
+            this.bgJob.RunWorkerCompleted += JobCompleted;
+        }
+
+        private void JobCompleted(object sender, RunWorkerCompletedEventArgs e)
+        {
+            if (e.Cancelled) return;
+            lock (this.queueLock)
+            {
+                if (this.MessageList != null && this.MessageList.Count > 0 && !this.bgJob.IsBusy)
+                    this.bgJob.RunWorkerAsync();
+            }
         }
 
         public void SendMessage(string from, string to, string sObject, string sMessage)
@@ -64,12 +76,15 @@ namespace TelneRel
             }
             else
             {
-                if (this.MessageList == null) this.MessageList = new Queue<MailMessage>();
-                this.MessageList.Enqueue(m);
+                lock (this.queueLock)
+                {
+                    if (this.MessageList == null) this.MessageList = new Queue<MailMessage>();
+                    this.MessageList.Enqueue(m);
            
-                // A worker that is already running picks up the new message, because it drains the
-                // queue until it is empty.
-                if (!this.bgJob.IsBusy) this.bgJob.RunWorkerAsync();
+                    // A worker that is already running picks up the new message, because it drains the
+                    // queue until it is empty.
+                    if (!this.bgJob.IsBusy) this.bgJob.RunWorkerAsync();
+                }
 			}
 		}
 
@@ -109,14 +124,18 @@ namespace TelneRel
                 // Waits 100 ms before every check, so each queued message is delayed by at least
                 // that much.
                 TelneRel.Functions.SystemInfo.LibSystem.ShortWaitMsec(100);
-                if (this.MessageList.Count == 0)
-                    return;
-                if (bgSnd.CancellationPending)
+                MailMessage msg;
+                lock (this.queueLock)
                 {
-                    e.Cancel = true;
-                    return;
+                    if (this.MessageList.Count == 0)
+                        return;
+                    if (bgSnd.CancellationPending)
+                    {
+                        e.Cancel = true;
+                        return;
+                    }
+                    msg = this.MessageList.Dequeue();
                 }
-                MailMessage msg = this.MessageList.Dequeue();
 
                 SendMessagePrivate(msg);
             }
