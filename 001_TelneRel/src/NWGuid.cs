@@ -11,11 +11,13 @@ namespace TelneRel
     [Serializable]
     public class NWGuid
     {
+        // Declared before Empty, whose construction already generates a value under this lock.
+        private static readonly object _Sync = new object();
         [NonSerialized]
         public static readonly NWGuid Empty = new NWGuid("00010101-0000000000-0000");
         /// <summary>
-        /// Shared by all instances. Both generating a value and parsing a 24-character value
-        /// overwrite these fields.
+        /// Shared by all instances. Generating a value overwrites these fields; parsing a
+        /// 24-character value overwrites them only when it is not older than the last one.
         /// </summary>
         private static DateTime _LastDateTime = new DateTime();
         private static Int32 _Counter = new Int32();
@@ -88,8 +90,16 @@ namespace TelneRel
                     );
                     // Parsing feeds the shared counter and time, so the next generated value
                     // continues from the parsed one if it falls in the same millisecond.
-                    _Counter = Convert.ToInt32(sValue.Substring(20, 4), 16);
-                    _LastDateTime = dtmP;
+                    lock (_Sync)
+                    {
+                        DateTime dtmLast = new DateTime(_LastDateTime.Ticks - _LastDateTime.Ticks % TimeSpan.TicksPerMillisecond);
+                        Int32 iCounter = Convert.ToInt32(sValue.Substring(20, 4), 16);
+                        if (dtmP > dtmLast || (dtmP == dtmLast && iCounter > _Counter))
+                        {
+                            _Counter = iCounter;
+                            _LastDateTime = dtmP;
+                        }
+                    }
                 }
                 catch
                 {
@@ -108,18 +118,24 @@ namespace TelneRel
 
         private void GenerateGuid()
         {
-            DateTime dtmP = DateTime.UtcNow.ToUniversalTime();
-            // The counter increases only when the previous value came from the same millisecond;
-            // otherwise it restarts at 0.
-            if (_LastDateTime.Year == dtmP.Year & _LastDateTime.Month == dtmP.Month & _LastDateTime.Day == dtmP.Day & _LastDateTime.Hour == dtmP.Hour & _LastDateTime.Minute == dtmP.Minute & _LastDateTime.Second == dtmP.Second & _LastDateTime.Millisecond == dtmP.Millisecond)
+            DateTime dtmP;
+            Int32 iCounter;
+            lock (_Sync)
             {
-                _Counter += 1;
+                dtmP = DateTime.UtcNow.ToUniversalTime();
+                // The counter increases only when the previous value came from the same millisecond;
+                // otherwise it restarts at 0.
+                if (_LastDateTime.Year == dtmP.Year & _LastDateTime.Month == dtmP.Month & _LastDateTime.Day == dtmP.Day & _LastDateTime.Hour == dtmP.Hour & _LastDateTime.Minute == dtmP.Minute & _LastDateTime.Second == dtmP.Second & _LastDateTime.Millisecond == dtmP.Millisecond)
+                {
+                    _Counter += 1;
+                }
+                else
+                {
+                    _Counter = 0;
+                }
+                _LastDateTime = dtmP;
+                iCounter = _Counter;
             }
-            else
-            {
-                _Counter = 0;
-            }
-            _LastDateTime = dtmP;
             System.Text.StringBuilder sValue = new System.Text.StringBuilder();
             sValue.Append(string.Format("{0:X4}", dtmP.Year));
             sValue.Append(string.Format("{0:X2}", dtmP.Month));
@@ -132,7 +148,7 @@ namespace TelneRel
             sValue.Append("-");
             // Above 65535 the counter needs more than four hex digits, and the value grows past 24
             // characters.
-            sValue.Append(string.Format("{0:X4}", _Counter));
+            sValue.Append(string.Format("{0:X4}", iCounter));
             _Value = sValue.ToString();
             sValue = null;
         }
