@@ -588,7 +588,7 @@ namespace TelneRel.Scheduler
 				return iRet;
 
 			int iYear = dNow.Year;
-			if (_Schedule == ENUM_SCHEDULE.ONE_TIME)
+			if (_Schedule == ENUM_SCHEDULE.ONE_TIME || _NextStart.ToUniversalTime().Year > iYear)
 				iYear = _NextStart.ToUniversalTime().Year;
 
 			System.DateTime NextStart = new DateTime(
@@ -838,7 +838,7 @@ namespace TelneRel.Scheduler
 
 			if (_MultipleWeek > 0)
 			{
-                if (Convert.ToInt32((d2.Subtract(d1)).TotalDays / 7) % _MultipleWeek == 0)
+                if (Convert.ToInt32(Math.Floor(dUtcNow.Date.Subtract(_StartTime.ToUniversalTime().Date).TotalDays / 7)) % _MultipleWeek == 0)
 				{
 					if ((_WeeklyDays & (Int32)(Math.Pow(2, (Int32)dUtcNow.DayOfWeek))) > 0)
 					{
@@ -928,12 +928,14 @@ namespace TelneRel.Scheduler
 			int iDiff = ((dUtcNow.Year * 12) + dUtcNow.Month) - ((_NextStart.Year * 12) + _NextStart.Month);
 			if (_MultipleMonth > 0)
 			{
-				if (iDiff % _MultipleMonth == 0)
+				if (iDiff % _MultipleMonth == 0 && dUtcNow.Day == _NextStart.Day)
 				{
 					if (_NextStart.ToOADate() < dUtcNow.ToOADate())
+					{
 						_NextStart = _NextStart.AddMonths(_MultipleMonth);
-					if (iRet == ENUM_SCHEDULER_ACTION.NOP)
-						iRet = ENUM_SCHEDULER_ACTION.START;
+						if (iRet == ENUM_SCHEDULER_ACTION.NOP)
+							iRet = ENUM_SCHEDULER_ACTION.START;
+					}
 				}
 			}
 			return iRet;
@@ -962,8 +964,8 @@ namespace TelneRel.Scheduler
 				if (_MultipleMonth != 0)
 					iMult = iDiff / _MultipleMonth;
 
-				_NextStart = _StartTime.ToUniversalTime().AddMonths(iMult);
-				_NextEnd = _EndTime.ToUniversalTime().AddMonths(iMult);
+				_NextStart = _StartTime.ToUniversalTime().AddMonths(iMult * _MultipleMonth);
+				_NextEnd = _EndTime.ToUniversalTime().AddMonths(iMult * _MultipleMonth);
 			}
 		}
 		#endregion
