@@ -60,8 +60,8 @@ namespace TelneRel
         {
             initialProcess = p;
 
-            // A value of -1 means not yet measured; GetTotalUsage checks for a negative process
-            // value to choose its method.
+            // A value of -1 means not yet measured; the cached value is returned until a sample
+            // has been taken.
             _totCpuUsage = -1;
             _processCpuUsage = -1;
             _lastRun = DateTime.MinValue;
@@ -170,15 +170,16 @@ namespace TelneRel
             // The previous system kernel and user times are rebuilt from the stored 64-bit values
             // rather than from the FILETIME fields, so GetTotalUsage updating _prevSysKernel and
             // _prevSysUser does not shift the baseline used here.
-            _prevSysKernel.dwLowDateTime = (int)(_sysKernel & 0xffffffff);
-            _prevSysKernel.dwHighDateTime = (int)(_sysKernel >> 32);
+            FILETIME prevKernel, prevUser;
+            prevKernel.dwLowDateTime = (int)(_sysKernel & 0xffffffff);
+            prevKernel.dwHighDateTime = (int)(_sysKernel >> 32);
 
-            _prevSysUser.dwLowDateTime = (int)(_sysUser & 0xffffffff);
-            _prevSysUser.dwHighDateTime = (int)(_sysUser >> 32);
+            prevUser.dwLowDateTime = (int)(_sysUser & 0xffffffff);
+            prevUser.dwHighDateTime = (int)(_sysUser >> 32);
 
             // calculate Idle time 
-            ulong sysKernelDiff = SubtractTimes(sysKernel, _prevSysKernel);
-            ulong sysUserDiff = SubtractTimes(sysUser, _prevSysUser);
+            ulong sysKernelDiff = SubtractTimes(sysKernel, prevKernel);
+            ulong sysUserDiff = SubtractTimes(sysUser, prevUser);
 
             // Kernel time as returned by GetSystemTimes includes idle time, so this total covers
             // all cores, busy and idle, over the interval.
@@ -198,16 +199,16 @@ namespace TelneRel
             // store the times
             _totalTicks = procTime.Ticks;
 
-            _prevSysKernel = sysKernel;
-            _prevSysUser = sysUser;
+            prevKernel = sysKernel;
+            prevUser = sysUser;
 
             uint uiLow = 0;
-            uiLow = (uint)(_prevSysKernel.dwLowDateTime);
-            _sysKernel = ((long)_prevSysKernel.dwHighDateTime) << 32 | ((long)uiLow &
+            uiLow = (uint)(prevKernel.dwLowDateTime);
+            _sysKernel = ((long)prevKernel.dwHighDateTime) << 32 | ((long)uiLow &
                 (uint)0xffffffff);
 
-            uiLow = (uint)(_prevSysUser.dwLowDateTime);
-            _sysUser = ((long)_prevSysUser.dwHighDateTime) << 32 | ((long)uiLow &
+            uiLow = (uint)(prevUser.dwLowDateTime);
+            _sysUser = ((long)prevUser.dwHighDateTime) << 32 | ((long)uiLow &
               (uint)0xffffffff);
 
             _processCpuUsage = ret;
@@ -242,10 +243,7 @@ namespace TelneRel
                     return ret;
                 }
 
-                // A negative process usage means GetUsage has never produced a value, so system
-                // usage is derived here from idle time; once GetUsage has run, its process figure
-                // is copied instead.
-                if (_processCpuUsage < 0)
+                // System usage is derived here from idle time.
                 {
                     FILETIME sysIdle, sysKernel, sysUser;
 
@@ -290,10 +288,6 @@ namespace TelneRel
                     _prevSysUser = sysUser;
 
                     _totCpuUsage = cpuCopy;
-                }
-                else
-                {
-                    _totCpuUsage = _processCpuUsage;
                 }
 
                 // The performance counter value takes priority when it could be created; the
@@ -443,22 +437,22 @@ namespace TelneRel
     );
 
         /// <summary>
-        /// Size 40 matches ten 32-bit fields; the size fields are declared uint, so on a 64-bit
-        /// process only the leading fields line up with the native layout.
+        /// The size fields are pointer-sized, so the layout matches the native structure in both
+        /// 32-bit and 64-bit processes.
         /// </summary>
-        [StructLayout(LayoutKind.Sequential, Size = 40)]
+        [StructLayout(LayoutKind.Sequential)]
         private struct PROCESS_MEMORY_COUNTERS
         {
             public uint cb;
             public uint PageFaultCount;
-            public uint PeakWorkingSetSize;
-            public uint WorkingSetSize;
-            public uint QuotaPeakPagedPoolUsage;
-            public uint QuotaPagedPoolUsage;
-            public uint QuotaPeakNonPagedPoolUsage;
-            public uint QuotaNonPagedPoolUsage;
-            public uint PagefileUsage;
-            public uint PeakPagefileUsage;
+            public UIntPtr PeakWorkingSetSize;
+            public UIntPtr WorkingSetSize;
+            public UIntPtr QuotaPeakPagedPoolUsage;
+            public UIntPtr QuotaPagedPoolUsage;
+            public UIntPtr QuotaPeakNonPagedPoolUsage;
+            public UIntPtr QuotaNonPagedPoolUsage;
+            public UIntPtr PagefileUsage;
+            public UIntPtr PeakPagefileUsage;
         }
 
         [DllImport("psapi.dll", EntryPoint = "GetProcessMemoryInfo", SetLastError = true)]
