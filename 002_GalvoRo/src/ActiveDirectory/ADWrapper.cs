@@ -60,6 +60,7 @@ namespace GalvoRo.ActiveDirectory
                     using (DirectorySearcher oDS = new DirectorySearcher(oDE))
                     {
                         oDS.Filter = "(&(objectCategory=person)(objectClass=user))";
+                        oDS.PageSize = 1000;
                         using (SearchResultCollection oSRC = oDS.FindAll())
                         {
                             foreach (SearchResult oSR in oSRC)
