@@ -31,7 +31,7 @@ namespace DJProLibrary
         public static string AudioFormats()
         {
             if (mCardkind == EnumCardKind.BASS)
-                return "All Audio Types|*.aac;*.acm;*.flac;*.m4a;*.mp2;*.mp3;*.mp4;*.ogg;*.opus;*.wma";
+                return "All Audio Types|*.aac;*.acm;*.flac;*.m4a;*.mp2;*.mp3;*.mp4;*.ogg;*.opus;*.wma;*.wav";
             else
                 return "All Audio Types|*.mp3;*.wav|MP3|*.mp3|WAV|*.wav";
         }
