@@ -120,8 +120,8 @@ namespace DJProLibrary.Data
 
             LoggerFactory.Instance.AddLog(ENUM_LogType.DEBUG, "DatabasePath = " + DatabasePath);
 
-            // Any failure while opening or loading is swallowed. InitCommon still goes on to
-            // logging, so Categories, Tables and MusicSources can stay null after it returns.
+            // Any failure while opening or loading is logged. InitCommon still goes on to
+            // logging; Categori, Categories and Tables fall back to empty, MusicSources can stay null.
             try
             {
                 DataBaseManager = new DbManagerDJPro();
@@ -158,9 +158,12 @@ namespace DJProLibrary.Data
 
                 FindDuplicates("DJJPRGEV");
             }
-            catch
+            catch (Exception ex)
             {
-
+                LogToFile(ENUM_LogType.ERROR, "InitCommon: " + ex.Message);
+                if (null == Categori) Categori = new List<DataRow>();
+                if (null == Categories) Categories = new List<DataRow>();
+                if (null == Tables) Tables = new string[0];
             }
 
 
@@ -476,7 +479,7 @@ namespace DJProLibrary.Data
             if (onlyFromCategori && null != mCategoriesOFC && mCategoriesOFC.Count > 0) { return mCategoriesOFC; }
 
             List<Categori> categories = new List<Categori>();
-            // Categories stays null when the radio database could not be opened: there are none.
+            // Categories is null before InitCommon and empty when the radio database could not be opened.
             for (int i = 0; Categories != null && i < Categories.Count; i++)
             {
                 Categori cat = null;
