@@ -111,11 +111,10 @@ namespace DJProLibrary.DateTimes
         /// <returns>DateTime of first day of week</returns>
         public static DateTime GetLastDateOfWeek(this DateTime dayInWeek, DayOfWeek firstDay)
         {
-            // This walks forward to the next date that falls on the given weekday (same day if it
-            // matches), so callers wanting the true last day must pass the weekday that ends the
-            // week.
+            // This walks forward to the date whose following day falls on the given first weekday
+            // (same day if it already ends the week), giving the last day of the week.
             var firstDayInWeek = dayInWeek.Date;
-            while (firstDayInWeek.DayOfWeek != firstDay)
+            while (firstDayInWeek.AddDays(1).DayOfWeek != firstDay)
                 firstDayInWeek = firstDayInWeek.AddDays(1);
 
             return firstDayInWeek;
