@@ -145,7 +145,7 @@ namespace DJProLibrary
             if (String.IsNullOrEmpty(searchPattern)) return foundFiles;
             if (di == null || !di.Exists) return foundFiles;
             // Empty pieces are dropped. For example ".mp3||.wav" gives two filters. Each piece
-            // goes to GetFiles as a wildcard pattern as it stands.
+            // goes to GetFiles as a wildcard pattern, with a leading "*" added when it has no wildcard.
             String[] extensions = searchPattern.Split(new Char[] { '|' }, StringSplitOptions.RemoveEmptyEntries);
             if (extensions == null) return foundFiles;
             List<FileInfo> list = new List<FileInfo>();
@@ -160,7 +160,7 @@ namespace DJProLibrary
                 // A failing filter is logged and skipped; the other filters still run.
                 try
                 {
-                    FileInfo[] files = di.GetFiles(filter, folderPathSearchOption);
+                    FileInfo[] files = di.GetFiles(filter.Contains("*") || filter.Contains("?") ? filter : "*" + filter, folderPathSearchOption);
                     if (files == null || files.Length == 0)
                     {
                         continue;
@@ -273,6 +273,7 @@ namespace DJProLibrary
                 // stream is copied. Only the first four bytes are inspected.
                 stream.BaseStream.CopyTo(memstream, 4);
                 bom = memstream.ToArray();
+                if (bom.Length < 4) Array.Resize(ref bom, 4);
             }
             // Rewinds the stream so the caller can still read it from the start after detection.
             stream.BaseStream.Seek(0, SeekOrigin.Begin); // necessario
