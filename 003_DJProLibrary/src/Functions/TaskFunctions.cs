@@ -40,7 +40,7 @@ namespace DJProLibrary.Functions
         /// </returns>
         public static Task RunProcessAsync(string fileName, string arguments, bool hidden)
         {
-            // The task completes only when the process exits, never with a fault.
+            // The task completes when the process exits or when no new process is started, never with a fault.
             var tcs = new TaskCompletionSource<bool>();
             System.Diagnostics.Process process = null;
             if (hidden)
@@ -72,7 +72,11 @@ namespace DJProLibrary.Functions
             };
             // If Start throws, the exception reaches the caller directly and the task is never
             // returned.
-            process.Start();
+            if (!process.Start())
+            {
+                tcs.TrySetResult(true);
+                process.Dispose();
+            }
             return tcs.Task;
         }
     }
