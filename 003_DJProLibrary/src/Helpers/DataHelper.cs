@@ -506,7 +506,7 @@ namespace DJProLibrary.Helpers
             {
                 // Index arithmetic here uses the name positions; for "X/B12 Y" with /B at 1 and
                 // the space at 5, the text read starts at 3.
-                value = (filename.Substring(index + command.Length, idxNext - (index + command.Length - 1))).ToDouble();
+                value = (filename.Substring(index + command.Length, idxNext - (index + command.Length))).ToDouble();
                 filename = filename.Left(index-1) + filename.Substring(idxNext);
             }
             else
