@@ -551,10 +551,12 @@ namespace DJProLibrary
 			{
 				if (Directory.Exists(Path.Combine(path, "BIN\\WINDOWS\\")))
 				{
+					num = path.Length;
 					SetPathsDJProClassic(path, path.Length);
 				}
 				else if (Directory.Exists(Path.Combine(path, "CONFIG\\")))
 				{
+					num = path.Length;
 					SetPathsDJProEnterprise(path, path.Length);
 				}
 			}
@@ -873,7 +875,7 @@ namespace DJProLibrary
 			ConfigFolder = Path.Combine(folder.Substring(0, iPos), "CONFIG\\");
 			ConfigOnAirFolder = ConfigFolder;
 			DataBaseFolder = Path.Combine(folder.Substring(0, iPos), "DBPRO\\");
-			ColumnsFolder = Path.Combine(ConfigFolder, "CONFIG\\SETTING\\");
+			ColumnsFolder = Path.Combine(ConfigFolder, "SETTING\\");
 			RadioPathType = FoldersType.NewDJProStructure;
 		}
 
