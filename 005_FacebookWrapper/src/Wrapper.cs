@@ -216,6 +216,7 @@ namespace FacebookWrapper
             parameters.Add("fields", "id,from,created_time,message,attachments");
             parameters.Add("format", "json");
             parameters.Add("since", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtFrom))));
+            parameters.Add("until", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtTo))));
             parameters.Add("limit", iLimit);
 
             // The callback travels as user state and comes back in Facebook_GetCompleted.
@@ -241,6 +242,7 @@ namespace FacebookWrapper
             // This value is truncated rather than rounded up, so 1000.7 becomes 1000, unlike in
             // the other requests.
             parameters.Add("since", (int)(double)DateHelper.ConvertDateToDouble(dtFrom));
+            parameters.Add("until", (int)(double)DateHelper.ConvertDateToDouble(dtTo));
             parameters.Add("limit", iLimit);
 
             // Synchronous calls do not raise GetCompleted, so an API error here is thrown to the
@@ -261,6 +263,7 @@ namespace FacebookWrapper
             parameters.Add("fields", "id,from,created_time,message,attachments");
             parameters.Add("format", "json");
             parameters.Add("since", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtFrom))));
+            parameters.Add("until", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtTo))));
             parameters.Add("limit", iLimit);
 
             fb.GetAsync("me/home", parameters, callback);
@@ -278,6 +281,7 @@ namespace FacebookWrapper
             parameters.Add("fields", "id,from,created_time,message,attachments");
             parameters.Add("format", "json");
             parameters.Add("since", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtFrom))));
+            parameters.Add("until", (int)(Math.Ceiling((double)DateHelper.ConvertDateToDouble(dtTo))));
             parameters.Add("limit", iLimit);
 
             JsonObject jsonObjects = (JsonObject)(fb.Get("me/home", parameters));

@@ -34,7 +34,8 @@ namespace FlickrNet
         {
             JObject answer = Method("flickr.photos.search", "&tags=" + Uri.EscapeDataString(options.Tags ?? "")
                 + "&per_page=" + options.PerPage + "&extras=date_taken,icon_server,url_s,url_m,url_l"
-                + (options.MinTakenDate > DateTime.MinValue ? "&min_taken_date=" + options.MinTakenDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) : ""));
+                + (options.MinTakenDate > DateTime.MinValue ? "&min_taken_date=" + options.MinTakenDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) : "")
+                + (options.MaxTakenDate > DateTime.MinValue ? "&max_taken_date=" + options.MaxTakenDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) : ""));
             PhotoCollection photos = new PhotoCollection();
             foreach (JObject p in answer["photos"]["photo"])
             {
@@ -103,6 +104,7 @@ namespace FlickrNet
     public class PhotoSearchOptions
     {
         public DateTime MinTakenDate { get; set; }
+        public DateTime MaxTakenDate { get; set; }
         public string Tags { get; set; }
         public int PerPage { get; set; }
     }

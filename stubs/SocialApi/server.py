@@ -1,8 +1,8 @@
 #!/usr/bin/env python3
 """Stand-in for the online Flickr, Facebook Graph and X (Twitter) APIs, which can't be had here.
 It answers on 127.0.0.1 from the posts in a data file, read again at every request (so a post
-added to the file arrives at the next search), filtered as each query asks: tags and taken date
-(Flickr), hashtag or mention, since id and date (X), feed, news feed or page and since time (Facebook).
+added to the file arrives at the next search), filtered as each query asks: tags and taken dates
+(Flickr), hashtag or mention, since id and date (X), feed, news feed or page and since and until time (Facebook).
 Pictures are the files beside the data file. Sign-in is a plain stand-in: POST /signin with
 service, email and password answers a token for a user of the data file, else 401.
 
@@ -90,8 +90,9 @@ class Handler(BaseHTTPRequestHandler):
             return self.answer(200, {"stat": "fail", "code": 112, "message": "Method not found"})
         tags = {t.strip().lower() for t in query.get("tags", "").split(",") if t.strip()}
         since = query.get("min_taken_date", "")
+        until = query.get("max_taken_date", "9999")
         folder = os.path.dirname(os.path.abspath(DATA))
-        photos = [p for p in load()["flickr"] if tags & {t.lower() for t in p["tags"]} and p["taken"] >= since]
+        photos = [p for p in load()["flickr"] if tags & {t.lower() for t in p["tags"]} and since <= p["taken"] <= until]
         photos = photos[:int(query.get("per_page", 100))]
         self.answer(200, {"stat": "ok", "photos": {"photo": [{
             "id": p["id"], "owner": p["owner"], "title": p["title"], "datetaken": p["taken"],
@@ -133,7 +134,8 @@ class Handler(BaseHTTPRequestHandler):
         if posts is None:
             return self.answer(404, {"error": {"message": "Unknown path components: /" + path, "type": "OAuthException", "code": 2500}})
         since = float(query.get("since", 0) or 0)
-        posts = [p for p in posts if unix(p["created_time"]) >= since][:int(query.get("limit", 25))]
+        until = float(query.get("until", 0) or "inf")
+        posts = [p for p in posts if since <= unix(p["created_time"]) <= until][:int(query.get("limit", 25))]
         self.answer(200, {"data": [dict({k: v for k, v in p.items() if k != "image"}, **({"attachments": {"data": [{
             "type": "photo", "title": "", "url": self.base() + "images/" + p["image"], "target": {"id": p["id"] + "_photo"},
             "media": {"image": {"src": self.base() + "images/" + p["image"]}}}]}} if p.get("image") else {})) for p in posts]})
