@@ -135,7 +135,7 @@ namespace FlickrWrapper
                return false;
            }
            
-           PhotoSearchOptions options = new PhotoSearchOptions{MinTakenDate = dtFrom, Tags = query, PerPage = iLimit};
+           PhotoSearchOptions options = new PhotoSearchOptions{MinTakenDate = dtFrom, MaxTakenDate = dtTo, Tags = query, PerPage = iLimit};
 
            Flickr flickr = new Flickr(key, secret, _accessToken);
 
@@ -165,7 +165,7 @@ namespace FlickrWrapper
                return result;
            }
 
-           PhotoSearchOptions options = new PhotoSearchOptions { MinTakenDate = dtFrom, Tags = query, PerPage = iLimit };
+           PhotoSearchOptions options = new PhotoSearchOptions { MinTakenDate = dtFrom, MaxTakenDate = dtTo, Tags = query, PerPage = iLimit };
 
            Flickr flickr = new Flickr(key, secret, _accessToken);
 
@@ -222,6 +222,11 @@ namespace FlickrWrapper
 
            if (res.HasError)
            {
+               FlickrCallback errorCallback = res.UserData as FlickrCallback;
+
+               if (null != errorCallback)
+                   errorCallback(new List<Photo>(), res.Error);
+
                if (string.IsNullOrEmpty(res.ErrorMessage))
                {
                    return;
