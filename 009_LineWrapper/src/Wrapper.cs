@@ -76,9 +76,13 @@ namespace LineWrapper
 		{
 			bool bRet = false;
 			if (client == null) return bRet;
-			// A stored access token counts as already logged in, so this returns true without
-			// contacting the service.
-			if (!string.IsNullOrEmpty(_accessToken)) return !bRet;
+			// A stored access token is used for a token login instead of the password; OnLogin
+			// reports the result.
+			if (!string.IsNullOrEmpty(_accessToken))
+			{
+				client.TokenLogin(_accessToken);
+				return !bRet;
+			}
 
 			bRet = client.Login(sEmail,password);
 
