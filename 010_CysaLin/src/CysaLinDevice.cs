@@ -190,7 +190,14 @@ namespace CysaLin
                         return false;
                     }
 
-                    bSent = sendChunk(chunks[i], i, iTotal);
+                    try
+                    {
+                        bSent = sendChunk(chunks[i], i, iTotal);
+                    }
+                    catch (Exception ex) when (ex is HttpRequestException || ex is System.Threading.Tasks.TaskCanceledException || ex is AggregateException)
+                    {
+                        bSent = false;
+                    }
 
                     if (bSent)
                         break;
