@@ -249,9 +249,10 @@ namespace CysaLin
             firmwareUploadingProc.Start();
             firmwareUploadingProc.BeginOutputReadLine();
             firmwareUploadingProc.WaitForExit();
+            var exitCode = firmwareUploadingProc.ExitCode;
             firmwareUploadingProc.Close();
             firmwareUploadingProc.OutputDataReceived -= OutputHandler;
-            return true;
+            return exitCode == 0;
         }
 
         void OutputHandler(object sendingProcess, DataReceivedEventArgs outLine)
