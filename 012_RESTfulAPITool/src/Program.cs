@@ -101,7 +101,7 @@ namespace RESTfulAPITool
                 else
                 {
                     //split command line parameters
-                    string[] strArrSplitted = CommandLine.Split(new Char[] { '-' }, StringSplitOptions.RemoveEmptyEntries);
+                    string[] strArrSplitted = (" " + CommandLine).Split(new string[] { " -" }, StringSplitOptions.RemoveEmptyEntries);
                     // Split never returns null, so in practice this branch is not taken and the
                     // loop below always runs.
                     if (strArrSplitted == null)
