@@ -27,6 +27,8 @@ namespace SHCustomWebSite
 
         private CustomWebSite cws = null;
 
+        private Image avatar = null;
+
         public CustomWebSitePanel()
         {
             #region Constructor
@@ -278,6 +280,7 @@ namespace SHCustomWebSite
             if (this.cboConsiderAs.Items.Count > 0)
                 cboConsiderAs.SelectedItem = GetTcpCommand(cws.TcpCommand);
 
+            this.avatar = cws.Avatar;
             cmdAvatar.Values.Image = PluginSingleton.ResizetAvatar(cws.Avatar, 16, 16);
 
             txtName.Text = cws.Name;
@@ -325,7 +328,7 @@ namespace SHCustomWebSite
             if (this.cboConsiderAs.SelectedItem != null)
                 this.cws.TcpCommand = SetTcpCommand();
 
-            cws.Avatar = this.cmdAvatar.Values.Image;
+            cws.Avatar = this.avatar ?? this.cmdAvatar.Values.Image;
 
             #endregion GetPanel
         }
@@ -351,8 +354,9 @@ namespace SHCustomWebSite
                         // The source keeps the avatar at the size GetAvatar returns by default;
                         // the button gets a 16x16 copy. With no source set, only the button
                         // changes.
+                        this.avatar = PluginSingleton.GetAvatar(openFileDialog1.FileName);
                         if (this.cws != null)
-                            this.cws.Avatar = PluginSingleton.GetAvatar(openFileDialog1.FileName);
+                            this.cws.Avatar = this.avatar;
 
                         cmdAvatar.Values.Image = PluginSingleton.GetAvatar(openFileDialog1.FileName, 16, 16);
                     }
@@ -386,6 +390,7 @@ namespace SHCustomWebSite
             if (iSource == null || iSource.Avatar == null)
                 return;
 
+            this.avatar = iSource.Avatar;
             this.cmdAvatar.Values.Image = PluginSingleton.ResizetAvatar(iSource.Avatar, 16, 16);
             iSource = null;
             #endregion cboConsiderAs_SelectedIndexChanged
