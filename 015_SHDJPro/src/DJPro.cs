@@ -484,6 +484,11 @@ namespace SHDJPro
                             ConversionCompleted();
                         }
                     }
+                    else
+                    {
+                        LoggerFactory.Instance.AddLog(ENUM_LogType.ERROR, "SHDJPro/ParseMessageMedia: video clip not handled " + originFilename);
+                        return result;
+                    }
                 }
                 else // convert audio from audio file
                 {
