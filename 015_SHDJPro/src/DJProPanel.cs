@@ -133,8 +133,8 @@ namespace SHDJPro
                         sourceSet.AddPermission(targetRead);
 
                         // Passes only when the current AppDomain's permission set covers write
-                        // access to this folder; it reads no file-system ACL and writes no file.
-                        if (sourceSet.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet))
+                        // access to this folder and a temporary file can be created in it.
+                        if (sourceSet.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet) && PluginSingleton.CanWriteToFolder(targetDir.FullName))
                         {
                             Return = true;
                             this.lblResult.Text = Translator.Instance.T("Test connection successfully.");

@@ -199,6 +199,27 @@ namespace SocialHubLibrary
         private static extern int SHGetKnownFolderPath(ref Guid id, int flags, IntPtr token, out IntPtr path);
 
         /// <summary>
+        /// True when a temporary file can be created in the folder; it is deleted again when it is
+        /// closed.
+        /// </summary>
+        public static bool CanWriteToFolder(string folder)
+        {
+            try
+            {
+                using (new FileStream(Path.Combine(folder, Path.GetRandomFileName()), FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)) { }
+                return true;
+            }
+            catch (UnauthorizedAccessException)
+            {
+                return false;
+            }
+            catch (IOException)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
         /// Retrieve downloads path by specific folder
         /// </summary>
         /// <returns></returns>
