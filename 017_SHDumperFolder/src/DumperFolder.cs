@@ -215,8 +215,8 @@ namespace SHDumperFolder {
                     string cmd = cmds[i];
                     if (string.IsNullOrEmpty(cmd)) continue;
                     // Matches every file or folder directly in TargetDir whose name starts with
-                    // the command, including the ".jpg" images.
-                    FileSystemInfo[] partial = dinfo.GetFileSystemInfos(cmd + "*", SearchOption.TopDirectoryOnly);
+                    // the command and an underscore, including the ".jpg" images.
+                    FileSystemInfo[] partial = dinfo.GetFileSystemInfos(cmd + "_*", SearchOption.TopDirectoryOnly);
                     if (partial == null) continue;
                     sorted.AddRange(partial);
                     partial = null;
@@ -274,7 +274,7 @@ namespace SHDumperFolder {
                 for (int i = 0; i < cmds.Count; i++) {
                     string cmd = cmds[i];
                     if (string.IsNullOrEmpty(cmd)) continue;
-                    FileSystemInfo[] partial = dinfo.GetFileSystemInfos(cmd + "*", SearchOption.TopDirectoryOnly);
+                    FileSystemInfo[] partial = dinfo.GetFileSystemInfos(cmd + "_*", SearchOption.TopDirectoryOnly);
                     if (partial == null) continue;
                     sorted.AddRange(partial);
                     partial = null;
