@@ -133,7 +133,7 @@ namespace SHMultiDumper
 						// with Limit 100 and 120 lines this runs 21 times, leaving 99, then 100.
 						for (int i = lineCount; i > (Limit - 1); i--)
 						{
-							if (TimeStampOrder == SortOrder.Ascending)
+							if (TimeStampOrder != SortOrder.Descending)
 							{
 								DeleteImage(sLine[0]);
 								sLine.RemoveAt(0); //First
@@ -147,7 +147,7 @@ namespace SHMultiDumper
 							}
 						}
 
-						if (TimeStampOrder == SortOrder.Ascending)
+						if (TimeStampOrder != SortOrder.Descending)
 							sLine.Add(sbLine.ToString());
 						else if (TimeStampOrder == SortOrder.Descending)
 							sLine.Insert(0, sbLine.ToString());
