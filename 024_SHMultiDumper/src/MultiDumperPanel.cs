@@ -120,11 +120,12 @@ namespace SHMultiDumper
                     return flag;
                 }
                 // This compares a write permission for the folder against the permission set
-                // granted to the current AppDomain. No file is created in the folder.
+                // granted to the current AppDomain. A temporary file is then created in the folder
+                // and deleted again when it is closed.
                 PermissionSet writePermission = new PermissionSet(PermissionState.None);
                 FileIOPermission fPermission = new FileIOPermission(FileIOPermissionAccess.Write, di.FullName);
                 writePermission.AddPermission(fPermission);
-                if (writePermission.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet))
+                if (writePermission.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet) && PluginSingleton.CanWriteToFolder(di.FullName))
                 {
                     flag = true;
                     lblResult.Text = Translator.Instance.T("Test connection successfully.");
