@@ -186,12 +186,12 @@ namespace SHSms
             if (pdu is GsmComm.PduConverter.SmsSubmitPdu)
             {
                 GsmComm.PduConverter.SmsSubmitPdu temp = (GsmComm.PduConverter.SmsSubmitPdu)pdu;
-                return temp.UserDataText.Substring(7, temp.UserDataText.Length - 7);
+                return temp.GetUserDataTextWithoutHeader();
             }
             else if (pdu is GsmComm.PduConverter.SmsDeliverPdu)
             {
                 GsmComm.PduConverter.SmsDeliverPdu temp = (GsmComm.PduConverter.SmsDeliverPdu)pdu;
-                return temp.UserDataText.Substring(7, temp.UserDataText.Length - 7);
+                return temp.GetUserDataTextWithoutHeader();
             }
             else if (pdu is GsmComm.PduConverter.SmsStatusReportPdu)
             {

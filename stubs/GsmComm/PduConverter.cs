@@ -16,6 +16,10 @@ namespace GsmComm.PduConverter
         /// <summary>The user data decoded in the alphabet the coding scheme names, a user data header included.</summary>
         public string UserDataText { get; protected set; }
 
+        /// <summary>Set where the first octet's user data header indicator is.</summary>
+        protected bool HasHeader;
+        private int alphabet;
+
         /// <summary>
         /// Decodes a PDU written in hexadecimal as a modem lists it, the service centre's address
         /// first; the kind is the message type indicator of its first octet.
@@ -43,7 +47,7 @@ namespace GsmComm.PduConverter
             if (withValidity) pos += validityFormat == 2 ? 1 : validityFormat == 0 ? 0 : 7;
             else pos += 7; // the service centre's time stamp, read by the caller
             int length = data[pos++];
-            int alphabet = Alphabet(dcs);
+            alphabet = Alphabet(dcs);
             int octets = alphabet == 0 ? (length * 7 + 7) / 8 : length;
             octets = Math.Min(octets, data.Length - pos);
             UserData = new byte[octets];
@@ -52,6 +56,18 @@ namespace GsmComm.PduConverter
             if (alphabet == 0) UserDataText = Gsm7.Decode(Gsm7.Unpack(UserData, length));
             else if (alphabet == 2) UserDataText = Encoding.BigEndianUnicode.GetString(UserData);
             else UserDataText = Encoding.GetEncoding(28591).GetString(UserData);
+        }
+
+        /// <summary>
+        /// The user data text after its header: the header's octets, its length octet first, are
+        /// septets rounded up in the 7-bit alphabet and two octets a character in UCS-2.
+        /// </summary>
+        public string GetUserDataTextWithoutHeader()
+        {
+            if (!HasHeader || UserData.Length == 0) return UserDataText;
+            int octets = UserData[0] + 1;
+            int skip = alphabet == 0 ? (octets * 8 + 6) / 7 : alphabet == 2 ? octets / 2 : octets;
+            return UserDataText.Substring(Math.Min(skip, UserDataText.Length));
         }
 
         /// <summary>0 for the GSM 7-bit alphabet, 1 for 8-bit data, 2 for UCS-2.</summary>
@@ -99,6 +115,7 @@ namespace GsmComm.PduConverter
 
         internal SmsDeliverPdu(byte[] data, int pos)
         {
+            HasHeader = (data[pos] & 0x40) != 0;
             pos++;
             OriginatingAddress = ReadAddress(data, ref pos);
             SCTimestamp = new SmsTimestamp(data, pos + 2);
@@ -114,6 +131,7 @@ namespace GsmComm.PduConverter
         internal SmsSubmitPdu(byte[] data, int pos)
         {
             int validityFormat = (data[pos] >> 3) & 0x03;
+            HasHeader = (data[pos] & 0x40) != 0;
             pos += 2; // first octet, message reference
             DestinationAddress = ReadAddress(data, ref pos);
             ReadUserData(data, ref pos, true, validityFormat);
