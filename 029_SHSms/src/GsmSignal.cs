@@ -175,6 +175,7 @@ namespace SHSms
                         break;
 
                     case SignalDirection.TopBottom:
+                        myMatrix = new System.Drawing.Drawing2D.Matrix();
                         break;
 
                     case SignalDirection.RightLeft:
@@ -185,6 +186,7 @@ namespace SHSms
                         break;
 
                     case SignalDirection.BottomTop:
+                        myMatrix = new System.Drawing.Drawing2D.Matrix();
                         break;
                 }
 
