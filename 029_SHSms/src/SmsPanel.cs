@@ -152,6 +152,7 @@ namespace SHSms
                 }
 
                 int i = 10;
+                bool opened = false;
                 int timeout = (int)this.nudTimeout.Value;
                 // This unboxing only works because FillCombos adds the speeds as int values.
                 // Adding them as strings would throw here and in GetPanel.
@@ -182,6 +183,7 @@ namespace SHSms
                     // If the port is not open, the operator and signal queries are skipped for
                     // this pass, and the loop retries until the counter runs out.
                     if (!isOpen) continue;
+                    opened = true;
 
                     this.lblCommInfo.Values.ExtraText = this.sms.GetOperator(sPortCom, nBaudRate, timeout);
                     if (string.IsNullOrEmpty(this.lblCommInfo.Values.ExtraText))
@@ -202,6 +204,7 @@ namespace SHSms
                 }
                 // When the countdown ends, the labels, description and bars are cleared.
                 this.ResetSignal();
+                if (!opened) return false;
             }
             catch
             {
