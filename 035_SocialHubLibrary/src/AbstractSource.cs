@@ -207,7 +207,11 @@ namespace SocialHubLibrary
             Message m = null;
             string sAttachment = string.Empty;
             if (!string.IsNullOrEmpty(attachment))
-                sAttachment = new Uri(attachment).ToString();
+            {
+                Uri attachmentUri = null;
+                if (Uri.TryCreate(attachment, UriKind.Absolute, out attachmentUri))
+                    sAttachment = attachmentUri.ToString();
+            }
 
             m = new Message();
             m.Sender = sender;
@@ -377,7 +381,8 @@ namespace SocialHubLibrary
             {
                 using (MemoryStream ms = new MemoryStream(byteArrayIn))
                 {
-                    img = Image.FromStream(ms);
+                    using (Image tmp = Image.FromStream(ms))
+                        img = new Bitmap(tmp);
                     ms.Close();
                 }
             }
@@ -558,7 +563,14 @@ namespace SocialHubLibrary
             if (imageBytes == null)
                 return null;
 
-            return Image.FromStream(new MemoryStream(imageBytes));
+            try
+            {
+                return Image.FromStream(new MemoryStream(imageBytes));
+            }
+            catch (ArgumentException)
+            {
+                return null;
+            }
         }
 
         private bool CheckPing(string sIp, int iMaxTimes, ref int iTimes)
