@@ -49,7 +49,7 @@ namespace SocialHubLibrary
                 // field.
                 SetAttachmentParent();
                 if (PropertyChanged != null)
-                    PropertyChanged(_sender, new System.ComponentModel.PropertyChangedEventArgs("Sender"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Sender"));
             }
         }
 
@@ -65,7 +65,7 @@ namespace SocialHubLibrary
                 if (_picture == value) return;
                 _picture = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_picture, new System.ComponentModel.PropertyChangedEventArgs("Picture"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Picture"));
             }
         }
 
@@ -84,7 +84,7 @@ namespace SocialHubLibrary
                 // straight away.
                 SetAttachmentParent();
                 if (PropertyChanged != null)
-                    PropertyChanged(_mm, new System.ComponentModel.PropertyChangedEventArgs("Attachment"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Attachment"));
             }
         }
 
@@ -97,7 +97,7 @@ namespace SocialHubLibrary
                 if (String.Compare(_body, value) == 0) return;
                 _body = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_body, new System.ComponentModel.PropertyChangedEventArgs("Body"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Body"));
             }
         }
 
@@ -110,7 +110,7 @@ namespace SocialHubLibrary
                 if (_receivedDatetime == value) return;
                 _receivedDatetime = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_receivedDatetime, new System.ComponentModel.PropertyChangedEventArgs("ReceivedDatetime"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("ReceivedDatetime"));
             }
         }
 
@@ -123,7 +123,7 @@ namespace SocialHubLibrary
                 if (_sentDatetime == value) return;
                 _sentDatetime = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_sentDatetime, new System.ComponentModel.PropertyChangedEventArgs("SentDatetime"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("SentDatetime"));
             }
         }
 
@@ -136,7 +136,7 @@ namespace SocialHubLibrary
                 if (_read == value) return;
                 _read = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_read, new System.ComponentModel.PropertyChangedEventArgs("Read"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Read"));
             }
         }
 
@@ -149,7 +149,7 @@ namespace SocialHubLibrary
                 if (_sent == value) return;
                 _sent = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_sent, new System.ComponentModel.PropertyChangedEventArgs("Sent"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Sent"));
             }
         }
 
@@ -162,7 +162,7 @@ namespace SocialHubLibrary
                 if (String.Compare(_bodyModified, value) == 0) return;
                 _bodyModified = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_bodyModified, new System.ComponentModel.PropertyChangedEventArgs("BodyModified"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("BodyModified"));
             }
         }
 
@@ -178,7 +178,7 @@ namespace SocialHubLibrary
                 _locked = value;
 
                 if (PropertyChanged != null)
-                    PropertyChanged(_locked, new System.ComponentModel.PropertyChangedEventArgs("Locked"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("Locked"));
             }
         }
 
@@ -194,7 +194,7 @@ namespace SocialHubLibrary
                 if (_sourceAvatar == value) return;
                 _sourceAvatar = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_sourceAvatar, new System.ComponentModel.PropertyChangedEventArgs("SourceAvatar"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("SourceAvatar"));
             }
         }
 
@@ -209,7 +209,7 @@ namespace SocialHubLibrary
                 _sourceName = value;
                 SetAttachmentParent();
                 if (PropertyChanged != null)
-                    PropertyChanged(_sourceName, new System.ComponentModel.PropertyChangedEventArgs("SourceName"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("SourceName"));
             }
         }
 
@@ -225,7 +225,7 @@ namespace SocialHubLibrary
                 if (_targetAvatar == value) return;
                 _targetAvatar = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_targetAvatar, new System.ComponentModel.PropertyChangedEventArgs("TargetAvatar"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("TargetAvatar"));
             }
         }
 
@@ -238,7 +238,7 @@ namespace SocialHubLibrary
                 if (String.Compare(_targetName, value) == 0) return;
                 _targetName = value;
                 if (PropertyChanged != null)
-                    PropertyChanged(_targetName, new System.ComponentModel.PropertyChangedEventArgs("TargetName"));
+                    PropertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs("TargetName"));
             }
         }
 
