@@ -24,7 +24,7 @@ namespace SocialHubLibrary
 
         #region Default Init
 
-        protected MultiMedia() { }
+        protected MultiMedia() { PercentageDownload = -1; }
 
         #endregion
 
