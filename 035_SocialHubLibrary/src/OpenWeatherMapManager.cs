@@ -100,8 +100,8 @@ namespace SocialHubLibrary
             {
                 try
                 {
-                    // Decoded as ASCII, so any non-ASCII byte in a city name becomes '?'.
-                    path = Encoding.ASCII.GetString(client.DownloadData(new Uri(_path)));
+                    // Decoded as UTF-8, so non-ASCII characters in city names are kept.
+                    path = Encoding.UTF8.GetString(client.DownloadData(new Uri(_path)));
                 }
                 catch { path = string.Empty; }
             }
