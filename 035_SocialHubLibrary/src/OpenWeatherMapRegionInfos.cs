@@ -120,13 +120,8 @@ namespace SocialHubLibrary {
 			// Only a start index of zero is handled; any other index leaves everything unchanged.
 			if (arrayIndex != 0)
 				return;
-			// Entries flow from the array into this dictionary, not the other way; keys already
-			// present are skipped, so duplicates in the array keep the first value.
-			foreach (KeyValuePair<WeatherRegionInfo, List<OpenWeatherMapCountryCity>> i  in array) {
-				if (ContainsKey(i.Key))
-					continue;
-				riCities.Add(i.Key, i.Value);
-			}
+			// Entries are copied from this dictionary into the array.
+			((ICollection<KeyValuePair<WeatherRegionInfo, List<OpenWeatherMapCountryCity>>>)riCities).CopyTo(array, arrayIndex);
 		}
 		public bool Remove(
 					KeyValuePair<WeatherRegionInfo, List<OpenWeatherMapCountryCity>>
