@@ -121,7 +121,7 @@ namespace SocialHubLibrary
 
                 // The file is read through a stream and copied into a new Bitmap, so the returned
                 // image does not keep the file open or locked.
-                using (FileStream fs = new FileStream(sFilename, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite))
+                using (FileStream fs = new FileStream(sFilename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                 {
                     Image img = Image.FromStream(fs);
                     // The image is resized only when both width and height are positive; otherwise
