@@ -241,17 +241,15 @@ namespace SocialHubLibrary
             sNamespace = t.Namespace;
             if (string.IsNullOrEmpty(sNamespace))
                 return target;
-            // Type.ToString gives the full name, for example "Ns.MyTarget", which Activator needs
-            // as the type name.
+            // Type.ToString gives the full name, for example "Ns.MyTarget".
             sClassName = t.ToString();
             if (string.IsNullOrEmpty(sClassName))
                 return target;
 
             try
             {
-                // The namespace is passed as the assembly name, so this only succeeds when the
-                // plugin's assembly name matches its namespace.
-                target = (System.Activator.CreateInstance(sNamespace, sClassName).Unwrap() as ITarget);
+                // The instance is built from the Type itself, whatever assembly it was loaded from.
+                target = (System.Activator.CreateInstance(t) as ITarget);
             }
             catch
             {
@@ -286,9 +284,8 @@ namespace SocialHubLibrary
 
             try
             {
-                // The namespace is passed as the assembly name, so this only succeeds when the
-                // plugin's assembly name matches its namespace.
-                source = (System.Activator.CreateInstance(sNamespace, sClassName).Unwrap() as ISource);
+                // The instance is built from the Type itself, whatever assembly it was loaded from.
+                source = (System.Activator.CreateInstance(t) as ISource);
             }
             catch
             {
