@@ -110,6 +110,8 @@ namespace SocialHubLibrary
                         //so we destroy that and start over.
                         if (sources.Count > 0)
                             running[sourceType] = sources[0];
+                        else
+                            running.Remove(sourceType);
                     }
                     else
                     {
