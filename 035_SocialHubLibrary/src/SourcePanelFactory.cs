@@ -85,8 +85,8 @@ namespace SocialHubLibrary
 
             try
             {
-                // As in ReflectionHelper, the namespace is passed as the assembly name.
-                guiRetVal = (System.Activator.CreateInstance(sNamespace, sClassName).Unwrap() as ISourcePanel);
+                // The full name of the type's own assembly is passed as the assembly name.
+                guiRetVal = (System.Activator.CreateInstance(t.Assembly.FullName, sClassName).Unwrap() as ISourcePanel);
             }
             catch
             {
