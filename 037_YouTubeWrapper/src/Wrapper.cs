@@ -99,7 +99,10 @@ namespace YouTubeWrapper
             bool bReturn = false;
 
             if (!string.IsNullOrEmpty(_accessToken))
+            {
+                _isInitialized = true;
                 return !bReturn;
+            }
 
             //Fire event that we have connected to YouTube
             if (Connected != null)
@@ -258,7 +261,7 @@ namespace YouTubeWrapper
                 if (string.IsNullOrEmpty(sValue))
                     continue;
 
-                sb.Append(sValue).Append("+");
+                sb.Append(Uri.EscapeDataString(sValue)).Append("+");
             }
             if (sb.Length > 0)
                 sb.Remove(sb.Length - 1, 1);
