@@ -113,12 +113,12 @@ namespace SHDumper
                     lblResult.Text=Translator.Instance.T("The folder doesn't exist.");
                     return retVal;
                 }
-                // This only asks whether the AppDomain's .NET permission grant covers writing to
-                // the folder. No file is opened or created.
+                // This asks whether the AppDomain's .NET permission grant covers writing to the
+                // folder, and creates a temporary file there.
                 System.Security.PermissionSet permset=new System.Security.PermissionSet(System.Security.Permissions.PermissionState.None);
                 System.Security.Permissions.FileIOPermission acc=new System.Security.Permissions.FileIOPermission(System.Security.Permissions.FileIOPermissionAccess.Write,path.FullName);
                 permset.AddPermission(acc);
-                if(permset.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet))
+                if(permset.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet) && PluginSingleton.CanWriteToFolder(path.FullName))
                 {
                     retVal=true;
                     lblResult.Text=Translator.Instance.T("Test connection successfully.");

@@ -183,15 +183,15 @@ namespace SHSingleDumper
                             return checking;
                         }
 
-                        // Nothing is written to the folder. The test only asks whether write
-                        // access to its full path is within the permissions granted to the current
-                        // application domain.
+                        // The test asks whether write access to its full path is within the
+                        // permissions granted to the current application domain, and creates a
+                        // temporary file there.
                         System.Security.PermissionSet pSet = new System.Security.PermissionSet(System.Security.Permissions.PermissionState.None);
                         System.Security.Permissions.FileIOPermission fPerm = new System.Security.Permissions.FileIOPermission(System.Security.Permissions.FileIOPermissionAccess.Write, dir.FullName);
 
                         pSet.AddPermission(fPerm);
 
-                        if (pSet.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet))
+                        if (pSet.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet) && PluginSingleton.CanWriteToFolder(dir.FullName))
                         {
                             checking = true;
 

@@ -179,13 +179,13 @@ namespace SHWatchFolder
 						return ret;
 					}
 					// Builds a set holding only write access to this folder. The test passes only
-					// if that set is within the current AppDomain's grant.
+					// if that set is within the current AppDomain's grant and a file can be created.
 					PermissionSet ps = new PermissionSet(PermissionState.None);
 					FileIOPermission pr = new FileIOPermission(FileIOPermissionAccess.Write, info.FullName);
 					ps.AddPermission(pr);
 
 					// Control if write all is necessary
-					if (ps.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet))
+					if (ps.IsSubsetOf(AppDomain.CurrentDomain.PermissionSet) && PluginSingleton.CanWriteToFolder(info.FullName))
 					{
 						ret = true;
 						lblResult.Text = Translator.Instance.T("Test connection successfully.");
