@@ -70,7 +70,7 @@ namespace TelneRel.EasterEgg.BackToTheFuture
             // and +/- reach the panel.
             form.KeyPreview = true;
             form.KeyUp    += (s, e) => { picEasterEgg.KeyPressedUp(e); };
-            form.KeyPress += (s, e) => { picEasterEgg.KeyPressed(e); };
+            form.KeyPress += (s, e) => { if (picEasterEgg != null) picEasterEgg.KeyPressed(e); };
 
             // The panel sends the destination DateTime as the sender, so this cast relies on that
             // event's contract. The clock is set before Exit, while the application is still

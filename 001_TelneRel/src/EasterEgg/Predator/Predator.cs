@@ -73,7 +73,7 @@ namespace TelneRel.EasterEgg.Predator {
             // KeyPreview lets the form see key presses before the focused child does, so a space
             // press reaches the box wherever focus is.
             form.KeyPreview = true;
-            form.KeyUp += new KeyEventHandler((s, e) => picEasterEgg.KeyPressedUp(e));
+            form.KeyUp += new KeyEventHandler((s, e) => { if (picEasterEgg != null) picEasterEgg.KeyPressedUp(e); });
 
             // The result reports only whether the snapshot could be set as the image. The controls
             // hidden above stay hidden either way.

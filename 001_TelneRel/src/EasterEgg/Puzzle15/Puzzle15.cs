@@ -85,7 +85,7 @@ namespace TelneRel.EasterEgg.Puzzle15
             // KeyPreview makes the form raise KeyUp before the focused child does, so every
             // released key reaches the puzzle whichever control has focus.
             form.KeyPreview = true;
-            form.KeyUp += (s, e) => { this.picEasterEgg.KeyPressedUp(e); };
+            form.KeyUp += (s, e) => { if (this.picEasterEgg != null) this.picEasterEgg.KeyPressedUp(e); };
 
             initResult = true;
             return initResult;

@@ -82,7 +82,7 @@ namespace TelneRel.EasterEgg.Wordle
 			form.KeyPreview = true;
 			form.KeyPress += new KeyPressEventHandler ((s, e) =>
 			{
-				picEasterEgg.KeyboardPress (e);
+				if (picEasterEgg != null) picEasterEgg.KeyboardPress (e);
 			});
 
 			changed = true;
