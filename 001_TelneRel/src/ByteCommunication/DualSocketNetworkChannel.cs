@@ -285,11 +285,11 @@ namespace TelneRel.ByteCommunication
 
         /// <summary>
         /// Only the first incoming client gets a reply connection; later clients are ignored while
-        /// a sender exists.
+        /// a connected sender exists.
         /// </summary>
         private void sockRecv_SocketClientConnected(Socket client)
         {
-            if (sockSender != null)
+            if (sockSender != null && sockSender.IsConnected)
                 return;
             if (client == null)
                 return;
