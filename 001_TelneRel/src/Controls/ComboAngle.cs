@@ -67,9 +67,9 @@ namespace TelneRel.Controls
         /// </summary>
         private void ComboAngle_KeyPress(object sender, KeyPressEventArgs e)
         {
-            // Only digit characters reach the text; every other key, Backspace included, is
-            // swallowed.
-            if (!Char.IsNumber(e.KeyChar) || !Char.IsDigit(e.KeyChar)) e.Handled = true;
+            // Only digit characters and control keys such as Backspace reach the text; every other
+            // key is swallowed.
+            if (!Char.IsDigit(e.KeyChar) && !Char.IsControl(e.KeyChar)) e.Handled = true;
 
             FormPropertySingleton.Dispose();
         }
