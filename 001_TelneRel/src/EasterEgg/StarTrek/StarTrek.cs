@@ -37,8 +37,7 @@ namespace TelneRel.EasterEgg.StarTrek
 
         /// <summary>
         /// Captures an image of each child of the single container, shows each image as a floating
-        /// layered window at the child's screen position, and hides the original children. It
-        /// returns false even when the effect starts.
+        /// layered window at the child's screen position, and hides the original children.
         /// </summary>
         public bool Initialize(Form form)
         {
@@ -113,7 +112,7 @@ namespace TelneRel.EasterEgg.StarTrek
             }
 
             txResult = null;
-            ret = false;
+            ret = true;
 
             return ret;
         }
