@@ -1059,6 +1059,7 @@ namespace TelneRel.Controls
 		#region Disposing
 		protected override void Dispose(bool disposing)
 		{
+			if (disposing) KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
 			// The hover item is a child of this panel and is disposed here along with the loaded
 			// cursors.
 			if(cMouseHover != null)
