@@ -123,6 +123,10 @@ namespace BackEnd.Tests.SocialHub
             Assert.True(last.IsLastPartial);
             Assert.Equal("Tonight at eight the station plays the requests of the week: send your song with a short dedication and we read the best ones on air. Thanks to everyone who wrote in! Bye.",
                 first.CompleteSms + last.CompleteSms);
+            // In UCS-2 the six header octets are three characters.
+            DecodedMessage ucsFirst = Decoded("00440C9193331332547600086221512151330012050003020201004300690074007400E00020");
+            DecodedMessage ucsLast = Decoded("00440C9193331332547600086221512151330016050003020202006400690020006E006F007400740065");
+            Assert.Equal("Città di notte", ucsFirst.CompleteSms + ucsLast.CompleteSms);
 
             // A message written to be sent names its destination; a status report, the message it reports on.
             DecodedMessage submit = Decoded("0011000B916407281553F80000AA0AE8329BFD4697D9EC37", PhoneMessageStatus.StoredUnsent);

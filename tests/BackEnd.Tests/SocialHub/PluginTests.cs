@@ -106,6 +106,12 @@ namespace BackEnd.Tests.SocialHub
 
             Assert.True(dumper.WithdrawsMessage());
             Assert.Empty(Directory.GetFiles(dumper.TargetDir));
+
+            // A file whose name only starts with the command is not the source's and stays.
+            string other = Path.Combine(dumper.TargetDir, "WATCHFOLDER list.txt");
+            File.WriteAllText(other, "kept");
+            Assert.True(dumper.WithdrawsMessage());
+            Assert.True(File.Exists(other));
         }
 
         [Fact]
@@ -115,10 +121,13 @@ namespace BackEnd.Tests.SocialHub
             IMessage[] three = { Msg("a", "one"), Msg("b", "città"), Msg("c", "three") };
             MultiDumper ascending = Send(new MultiDumper { Name = "asc", TargetDir = Folder("asc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Ascending }, three);
             MultiDumper descending = Send(new MultiDumper { Name = "desc", TargetDir = Folder("desc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Descending }, three);
+            MultiDumper unordered = Send(new MultiDumper { Name = "none", TargetDir = Folder("none"), CGFormat = true, Limit = 2 }, three);
 
             Encoding latin = Encoding.GetEncoding(1252);
             Assert.Equal(new[] { "<text>b<br>città</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(ascending.TargetDir, "asc.txt"), latin));
             Assert.Equal(new[] { "<text>c<br>three</text>", "<text>b<br>città</text>" }, File.ReadAllLines(Path.Combine(descending.TargetDir, "desc.txt"), latin));
+            // With no order chosen, lines are added at the end.
+            Assert.Equal(new[] { "<text>b<br>città</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(unordered.TargetDir, "none.txt"), latin));
         }
 
         [Fact]

@@ -60,6 +60,13 @@ namespace BackEnd.Tests.TelneRel
             Assert.Equal(ENUM_SCHEDULER_ACTION.START, s.MustDoIt(Utc(9, 10, 30))); // Wednesday
             Assert.Equal(ENUM_SCHEDULER_ACTION.ALT, s.IsToStop(Utc(9, 12, 30)));
             Assert.Equal(ENUM_SCHEDULER_ACTION.NOP, s.IsToStop(Utc(10, 12, 30)));  // Thursday
+
+            // Every second week: the next Monday is skipped, the one after starts.
+            Sched fortnight = Make(ENUM_SCHEDULE.EVERY_WEEK, Utc(7, 10, 0));
+            fortnight.MultipleWeek = 2;
+            fortnight.WeekDays = 2;
+            Assert.Equal(ENUM_SCHEDULER_ACTION.NOP, fortnight.MustDoIt(Utc(14, 10, 30)));
+            Assert.Equal(ENUM_SCHEDULER_ACTION.START, fortnight.MustDoIt(Utc(21, 10, 30)));
         }
 
         [Fact]
