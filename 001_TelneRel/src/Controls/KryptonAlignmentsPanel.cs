@@ -1,7 +1,7 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Koolkit = ComponentFactory.Krypton.Toolkit;
+using Krypton = ComponentFactory.Krypton.Toolkit;
 namespace TelneRel.Controls
 {
     public partial class KryptonAlignmentsPanel : KryptonBasicPanel
@@ -51,7 +51,7 @@ namespace TelneRel.Controls
             // Keeps kAlignment_CheckedButtonChanged from raising the event while the checked
             // button is set from code.
             bLoading = true;
-            foreach (Koolkit.KryptonCheckButton kButton in kAlignment.CheckButtons)
+            foreach (Krypton.KryptonCheckButton kButton in kAlignment.CheckButtons)
             {
                 if (kButton == null || kButton.Tag == null) return;
                 // Each button's Tag must hold a ContentAlignments, as the designer assigns.

@@ -2,7 +2,7 @@ using System;
 using Syst = System;
 using System.Drawing;
 using System.Windows.Forms;
-using Koolkit = ComponentFactory.Krypton.Toolkit;
+using Krypton = ComponentFactory.Krypton.Toolkit;
 using TelneRel.Functions.Drawing;
 
 namespace TelneRel.Controls
@@ -11,7 +11,7 @@ namespace TelneRel.Controls
     /// Panel that paints sample text with a GraphicText effect over a checkerboard in the current
     /// Krypton palette's colours.
     /// </summary>
-    public class PreviewTextPanel : Koolkit.KryptonPanel
+    public class PreviewTextPanel : Krypton.KryptonPanel
     {
         #region Default variables
 
@@ -69,20 +69,20 @@ namespace TelneRel.Controls
 
             // Colours and font follow the global palette, so they are reloaded whenever it
             // changes.
-            Koolkit.KryptonManager.GlobalPaletteChanged += new EventHandler(KryptonManager_GlobalPaletteChanged);
+            Krypton.KryptonManager.GlobalPaletteChanged += new EventHandler(KryptonManager_GlobalPaletteChanged);
 
             InitColors();
         }
 
         protected override void Dispose(bool disposing)
         {
-            if (disposing) Koolkit.KryptonManager.GlobalPaletteChanged -= new EventHandler(KryptonManager_GlobalPaletteChanged);
+            if (disposing) Krypton.KryptonManager.GlobalPaletteChanged -= new EventHandler(KryptonManager_GlobalPaletteChanged);
             base.Dispose(disposing);
         }
 
         ~PreviewTextPanel()
         {
-            Koolkit.KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
+            Krypton.KryptonManager.GlobalPaletteChanged -= new System.EventHandler(KryptonManager_GlobalPaletteChanged);
         }
 
         #endregion
@@ -129,7 +129,7 @@ namespace TelneRel.Controls
             {
                 // Anti-aliasing and ClearType are used only when the palette does not use system
                 // colours.
-                if (Koolkit.KryptonManager.CurrentGlobalPalette != null && !Koolkit.KryptonManager.CurrentGlobalPalette.ColorTable.UseSystemColors)
+                if (Krypton.KryptonManager.CurrentGlobalPalette != null && !Krypton.KryptonManager.CurrentGlobalPalette.ColorTable.UseSystemColors)
                 {
                     g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit;
                     g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias;
@@ -204,11 +204,11 @@ namespace TelneRel.Controls
         /// <summary>This function will initializate the Color defined.</summary>
         private void InitColors()
         {
-            Koolkit.IPalette p = Koolkit.KryptonManager.CurrentGlobalPalette;
+            Krypton.IPalette p = Krypton.KryptonManager.CurrentGlobalPalette;
             if (p == null) return;
-            cAlternate = p.GetBackColor1(Koolkit.PaletteBackStyle.ButtonCommon, Koolkit.PaletteState.Disabled);
-            cNormal = p.GetBackColor1(Koolkit.PaletteBackStyle.ButtonCommonAlternate, Koolkit.PaletteState.Disabled);
-            Font = p.GetContentShortTextFont(Koolkit.PaletteContentStyle.ButtonCommon, Koolkit.PaletteState.Disabled);
+            cAlternate = p.GetBackColor1(Krypton.PaletteBackStyle.ButtonCommon, Krypton.PaletteState.Disabled);
+            cNormal = p.GetBackColor1(Krypton.PaletteBackStyle.ButtonCommonAlternate, Krypton.PaletteState.Disabled);
+            Font = p.GetContentShortTextFont(Krypton.PaletteContentStyle.ButtonCommon, Krypton.PaletteState.Disabled);
             p = null;
             Invalidate();
         }
