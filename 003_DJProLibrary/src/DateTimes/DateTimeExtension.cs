@@ -108,16 +108,16 @@ namespace DJProLibrary.DateTimes
         /// </summary>
         /// <param name="dayInWeek">Date of day in a week</param>
         /// <param name="firstDay">First day of week considering</param>
-        /// <returns>DateTime of first day of week</returns>
+        /// <returns>DateTime of last day of week</returns>
         public static DateTime GetLastDateOfWeek(this DateTime dayInWeek, DayOfWeek firstDay)
         {
             // This walks forward to the date whose following day falls on the given first weekday
             // (same day if it already ends the week), giving the last day of the week.
-            var firstDayInWeek = dayInWeek.Date;
-            while (firstDayInWeek.AddDays(1).DayOfWeek != firstDay)
-                firstDayInWeek = firstDayInWeek.AddDays(1);
+            var lastDayInWeek = dayInWeek.Date;
+            while (lastDayInWeek.AddDays(1).DayOfWeek != firstDay)
+                lastDayInWeek = lastDayInWeek.AddDays(1);
 
-            return firstDayInWeek;
+            return lastDayInWeek;
         }
     }
 } // End namespace DJProLibrary.DateTimes
