@@ -37,24 +37,24 @@ namespace TelneRel.Controls.Oxygen
             // The TouchObject is built before any handle exists; it is registered later in
             // OnHandleCreated.
             toucher = new TouchObject(this);
-            toucher.TouchDown += OnToucherTouchDown;
-            toucher.TouchUp += OnToucherTouchUp;
-            toucher.TouchMove += OnToucherTouchMove;
+            toucher.TouchDown += ForwardTouchDown;
+            toucher.TouchUp += ForwardTouchUp;
+            toucher.TouchMove += ForwardTouchMove;
         }
 
-        private void OnToucherTouchDown(object sender, WMTouchEventArgs e)
+        private void ForwardTouchDown(object sender, WMTouchEventArgs e)
         {
             EventHandler<WMTouchEventArgs> handler = TouchDown;
             if (handler != null) handler(sender, e);
         }
 
-        private void OnToucherTouchUp(object sender, WMTouchEventArgs e)
+        private void ForwardTouchUp(object sender, WMTouchEventArgs e)
         {
             EventHandler<WMTouchEventArgs> handler = TouchUp;
             if (handler != null) handler(sender, e);
         }
 
-        private void OnToucherTouchMove(object sender, WMTouchEventArgs e)
+        private void ForwardTouchMove(object sender, WMTouchEventArgs e)
         {
             EventHandler<WMTouchEventArgs> handler = TouchMove;
             if (handler != null) handler(sender, e);
@@ -64,9 +64,9 @@ namespace TelneRel.Controls.Oxygen
         {
             if (toucher != null)
             {
-                toucher.TouchDown -= OnToucherTouchDown;
-                toucher.TouchUp -= OnToucherTouchUp;
-                toucher.TouchMove -= OnToucherTouchMove;
+                toucher.TouchDown -= ForwardTouchDown;
+                toucher.TouchUp -= ForwardTouchUp;
+                toucher.TouchMove -= ForwardTouchMove;
             }
             base.Dispose(disposing);
         }
