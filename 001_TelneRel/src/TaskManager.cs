@@ -199,16 +199,13 @@ namespace TelneRel
             // store the times
             _totalTicks = procTime.Ticks;
 
-            prevKernel = sysKernel;
-            prevUser = sysUser;
-
             uint uiLow = 0;
-            uiLow = (uint)(prevKernel.dwLowDateTime);
-            _sysKernel = ((long)prevKernel.dwHighDateTime) << 32 | ((long)uiLow &
+            uiLow = (uint)(sysKernel.dwLowDateTime);
+            _sysKernel = ((long)sysKernel.dwHighDateTime) << 32 | ((long)uiLow &
                 (uint)0xffffffff);
 
-            uiLow = (uint)(prevUser.dwLowDateTime);
-            _sysUser = ((long)prevUser.dwHighDateTime) << 32 | ((long)uiLow &
+            uiLow = (uint)(sysUser.dwLowDateTime);
+            _sysUser = ((long)sysUser.dwHighDateTime) << 32 | ((long)uiLow &
               (uint)0xffffffff);
 
             _processCpuUsage = ret;
