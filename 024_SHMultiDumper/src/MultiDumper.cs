@@ -119,56 +119,61 @@ namespace SHMultiDumper
 						if (!string.IsNullOrEmpty(s)) sbLine.Append(s).Append("<br>");
 						sbLine.Append(sbody);
 						sbLine.Append("</text>");
-
-						int lineCount = 0;
-						System.Collections.Generic.List<string> sLine = new System.Collections.Generic.List<string>(); 
-						
-						if (File.Exists(filePath))
-						{							
-							sLine.AddRange(File.ReadAllLines(filePath, Encoding.GetEncoding(_codePageEncoding)));
-							lineCount = sLine.Count;
-						}
-
-						// Trims to Limit - 1 entries so the new one brings the file back to Limit;
-						// with Limit 100 and 120 lines this runs 21 times, leaving 99, then 100.
-						for (int i = lineCount; i > (Limit - 1); i--)
-						{
-							if (TimeStampOrder != SortOrder.Descending)
-							{
-								DeleteImage(sLine[0]);
-								sLine.RemoveAt(0); //First
-							}
-							else if(TimeStampOrder == SortOrder.Descending)
-							{
-								// Descending keeps the oldest entry at the end; i - 1 is always
-								// the current last index because each pass removes one line.
-								DeleteImage(sLine[i-1]);
-								sLine.RemoveAt(i-1); //Last - reading from the end
-							}
-						}
-
-						if (TimeStampOrder != SortOrder.Descending)
-							sLine.Add(sbLine.ToString());
-						else if (TimeStampOrder == SortOrder.Descending)
-							sLine.Insert(0, sbLine.ToString());
-
-						sbLine = null;
-
-						// Rewrites the whole file in the chosen code page rather than appending.
-						using (TextWriter tw = new StreamWriter(filePath, false, Encoding.GetEncoding(_codePageEncoding)))
-						{
-							for (int i = 0; i < sLine.Count; ++i) tw.WriteLine(sLine[i]);
-						}						
-						sLine = null;
-
 					}
+					else
+					{
+						// The plain format puts the sender and the body on one line, without the CG tags.
+						if (!string.IsNullOrEmpty(s)) sbLine.Append(s).Append(" - ");
+						sbLine.Append(sbody);
+					}
+
+					int lineCount = 0;
+					System.Collections.Generic.List<string> sLine = new System.Collections.Generic.List<string>(); 
+					
+					if (File.Exists(filePath))
+					{							
+						sLine.AddRange(File.ReadAllLines(filePath, Encoding.GetEncoding(_codePageEncoding)));
+						lineCount = sLine.Count;
+					}
+
+					// Trims to Limit - 1 entries so the new one brings the file back to Limit;
+					// with Limit 100 and 120 lines this runs 21 times, leaving 99, then 100.
+					for (int i = lineCount; i > (Limit - 1); i--)
+					{
+						if (TimeStampOrder != SortOrder.Descending)
+						{
+							DeleteImage(sLine[0]);
+							sLine.RemoveAt(0); //First
+						}
+						else if(TimeStampOrder == SortOrder.Descending)
+						{
+							// Descending keeps the oldest entry at the end; i - 1 is always
+							// the current last index because each pass removes one line.
+							DeleteImage(sLine[i-1]);
+							sLine.RemoveAt(i-1); //Last - reading from the end
+						}
+					}
+
+					if (TimeStampOrder != SortOrder.Descending)
+						sLine.Add(sbLine.ToString());
+					else if (TimeStampOrder == SortOrder.Descending)
+						sLine.Insert(0, sbLine.ToString());
+
+					sbLine = null;
+
+					// Rewrites the whole file in the chosen code page rather than appending.
+					using (TextWriter tw = new StreamWriter(filePath, false, Encoding.GetEncoding(_codePageEncoding)))
+					{
+						for (int i = 0; i < sLine.Count; ++i) tw.WriteLine(sLine[i]);
+					}						
+					sLine = null;
 
 					sbLine = null;
 					
 				}
 				
 				// Reaching here counts as dumped even when nothing was written, such as a hidden
-				// body or CGFormat off.
+				// body.
 				message.Sent = true;				
 				bDump = message.Sent;				
 			}

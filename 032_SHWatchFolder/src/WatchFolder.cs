@@ -483,19 +483,20 @@ namespace SHWatchFolder
             // returned again by the next check, including those already sent.
             try
             {
-                // The per-file SendMessage catches its own errors, so a file that failed to send
-                // is still recorded as processed when the loop completes.
+                // The per-file SendMessage catches its own errors; a file that failed to send, such
+                // as one still locked by its writer, is taken out of the batch and read again by
+                // the next check.
                 for (var i = 0; i < fToAdd.Count; i++)
                 {
                     var f = fToAdd[i];
                     if (f == null) continue;
-                    SendMessage(f);
+                    if (!SendMessage(f)) fToAdd[i] = null;
                     f = null;
                     //Short wait between files.
                     LibSystem.ShortWaitMsec(1);
                 }
                 //Add to processed item only when done.
-                this.filesPath.AddRange(fToAdd.ToArray());
+                this.filesPath.AddRange(fToAdd.FindAll(x => x != null));
             }
             catch
             {
@@ -510,10 +511,11 @@ namespace SHWatchFolder
         /// Sends the file message to the processing engine.
         /// </summary>
         /// <param name="f">The file who needs to be processed.</param>
-        private void SendMessage(FileInfo f)
+        /// <returns>False when the file could not be read, so that it is tried again.</returns>
+        private bool SendMessage(FileInfo f)
         {
-            if (f == null) return;
-            if (String.IsNullOrEmpty(f.FullName)) return;
+            if (f == null) return false;
+            if (String.IsNullOrEmpty(f.FullName)) return false;
             try
             {
                 // The sender is the bare file name; for "C:\in\hello.txt" it is "hello".
@@ -559,7 +561,9 @@ namespace SHWatchFolder
             catch(Exception ex)
             {
                 base.LaunchPluginStatusChanged(new Status(this.Name + " - " + ex.Message, "WATCH FOLDER SENDING FAILED", DateTime.Now, ENUM_LogType.ERROR));
+                return false;
             }
+            return true;
         }
 
         /// <summary>

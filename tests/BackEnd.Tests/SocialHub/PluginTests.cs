@@ -74,6 +74,16 @@ namespace BackEnd.Tests.SocialHub
             IMessage message = Assert.Single(_source.Incoming);
             Assert.Equal("news", message.Sender);
             Assert.Equal("breaking", message.Body);
+
+            // A file still held by its writer can't be read yet: it is read once the writer lets it go.
+            using (StreamWriter writer = new StreamWriter(new FileStream(Path.Combine(_source.FolderPath, "late.txt"), FileMode.Create, FileAccess.Write, FileShare.None)))
+            {
+                writer.Write("later");
+                writer.Flush();
+                for (int i = 0; i < 10; i++) { _hub.SourceDispatcher.Timer(true); Thread.Sleep(50); }
+            }
+            for (int i = 0; i < 60 && arrived == 1; i++) { _hub.SourceDispatcher.Timer(true); Thread.Sleep(50); }
+            Assert.Equal("later", _source.Incoming.Last().Body);
         }
 
         [Fact]
@@ -122,12 +132,15 @@ namespace BackEnd.Tests.SocialHub
             MultiDumper ascending = Send(new MultiDumper { Name = "asc", TargetDir = Folder("asc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Ascending }, three);
             MultiDumper descending = Send(new MultiDumper { Name = "desc", TargetDir = Folder("desc"), CGFormat = true, Limit = 2, TimeStampOrder = SortOrder.Descending }, three);
             MultiDumper unordered = Send(new MultiDumper { Name = "none", TargetDir = Folder("none"), CGFormat = true, Limit = 2 }, three);
+            MultiDumper plain = Send(new MultiDumper { Name = "plain", TargetDir = Folder("plain"), Limit = 2 }, three);
 
             Encoding latin = Encoding.GetEncoding(1252);
             Assert.Equal(new[] { "<text>b<br>città</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(ascending.TargetDir, "asc.txt"), latin));
             Assert.Equal(new[] { "<text>c<br>three</text>", "<text>b<br>città</text>" }, File.ReadAllLines(Path.Combine(descending.TargetDir, "desc.txt"), latin));
             // With no order chosen, lines are added at the end.
             Assert.Equal(new[] { "<text>b<br>città</text>", "<text>c<br>three</text>" }, File.ReadAllLines(Path.Combine(unordered.TargetDir, "none.txt"), latin));
+            // Without the CG format each line holds the sender and the body.
+            Assert.Equal(new[] { "b - città", "c - three" }, File.ReadAllLines(Path.Combine(plain.TargetDir, "plain.txt"), latin));
         }
 
         [Fact]
