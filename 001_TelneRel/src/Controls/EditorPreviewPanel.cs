@@ -468,7 +468,8 @@ namespace TelneRel.Controls
 		{
 			if(currentControls == null) return;
 
-			foreach(EditorPictureBox c in currentControls)
+			// A copy is walked, since each removal takes the item out of currentControls too.
+			foreach(EditorPictureBox c in currentControls.ToArray())
 			{
 				if(c == null) continue;
 				this.Controls.Remove(c);

@@ -24,6 +24,42 @@ namespace BackEnd.Tests.TelneRel
             }
         }
 
+        /// <summary>An Oxygen list that a test moves the pointer over.</summary>
+        private class PointedList : global::TelneRel.Controls.Oxygen.ListBox
+        {
+            public void Hover(Point at)
+            {
+                Cursor.Position = PointToScreen(at);
+                OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, at.X, at.Y, 0));
+            }
+        }
+
+        [Fact]
+        public void TheOxygenListFollowsThePointerAndTheVuMeterTellsItsValue()
+        {
+            using (Form form = new Form { Location = new Point(0, 0), StartPosition = FormStartPosition.Manual })
+            {
+                PointedList list = new PointedList { Size = new Size(140, 100), DataSource = new[] { "Red", "Green", "Blue" } };
+                form.Controls.Add(list);
+                form.Show();
+                Application.DoEvents();
+                int told = 0;
+                list.SelectedIndexChanged += (s, e) => told++;
+                Point green = list.GetItemRectangle(1).Location + new Size(5, 5);
+                list.Hover(green);
+                list.Hover(green + new Size(1, 0));
+                Assert.Equal(new[] { 1, 1 }, new[] { list.SelectedIndex, told });
+                list.Hover(new Point(5, 95));
+                Assert.Equal(new[] { -1, 2 }, new[] { list.SelectedIndex, told });
+            }
+
+            global::TelneRel.Controls.Oxygen.VuMeter vu = new global::TelneRel.Controls.Oxygen.VuMeter { Minimum = 0, Maximum = 100, Value = 70 };
+            global::TelneRel.Controls.Oxygen.SliderEventArgs changed = null;
+            vu.ValueChanged += (s, e) => changed = e;
+            vu.Value = 150;
+            Assert.Equal(new[] { 70, 100 }, new[] { changed.OldValue, changed.NewValue });
+        }
+
         [Fact]
         public void TheRoutingMatrixReadsWritesAndTogglesConnections()
         {
@@ -75,6 +111,9 @@ namespace BackEnd.Tests.TelneRel
             editor.ExternalSafeAreaPercentage = -10;
             editor.SetToSafeArea(ContentAlignment.MiddleLeft);
             Assert.Equal(0, item.Left);
+
+            editor.RemoveSelectedControls();
+            Assert.Empty(editor.Controls.OfType<EditorPictureBox>());
         }
 
         [Fact]

@@ -432,9 +432,8 @@ namespace TelneRel.Controls.Oxygen
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
-            // Hover selects items, so the selection is cleared on every move and set again only
-            // when the pointer is over a visible row.
-            _selectedIndex = -1;
+            // Hover selects items: the selection follows the pointer over the visible rows and is
+            // cleared, with SelectedIndexChanged, when the pointer is over none of them.
             arrowUpHover = false;
             arrowDownHover = false;
             if (_items == null)
@@ -451,6 +450,11 @@ namespace TelneRel.Controls.Oxygen
                     SelectedIndex = i;
                     return;
                 }
+            }
+            if (_selectedIndex != -1)
+            {
+                _selectedIndex = -1;
+                OnSelectedIndexChanged(this, EventArgs.Empty);
             }
 
             arrowUpHover = arrowUpArea.Contains(point);

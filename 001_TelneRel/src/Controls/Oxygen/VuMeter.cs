@@ -345,12 +345,14 @@ namespace TelneRel.Controls.Oxygen
             {
                 if (meter == null) return;
                 if (value == meter.Value) return;
+                int oldValue = meter.Value;
                 if (value < meter.Minimum) meter.Value = meter.Minimum;
                 else if (value > meter.Maximum) meter.Value = meter.Maximum;
                 else meter.Value = value;
                 // The brick colours depend on Value, so the list is rebuilt before repainting.
                 ResizeControl();
                 this.Invalidate();
+                if (ValueChanged != null && meter.Value != oldValue) ValueChanged(this, new SliderEventArgs(0, oldValue, meter.Value));
             }
         }
         /// <summary>
