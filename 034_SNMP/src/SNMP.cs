@@ -921,12 +921,13 @@ public abstract class SNMP
 		s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, iTimeout);
 
 
-		if ( port <= 0 || string.IsNullOrEmpty(host) ) return;
+		if ( port <= 0 || string.IsNullOrEmpty(host) ) { s.Close(); return; }
 
 		IPEndPoint ipe = new IPEndPoint(IPAddress.Parse(host), port);
 		EndPoint ep = (EndPoint)ipe;
 		Int32 sent = 0;
 		sent = s.SendTo(packetToSend, snmpLen, SocketFlags.None, ipe);
+		s.Close();
 	}// func
 
 	/// <summary>
@@ -946,6 +947,7 @@ public abstract class SNMP
 
 		if ( port <= 0 || string.IsNullOrEmpty(host) )
 		{
+			s.Close();
 			answer[0] = 0xFF;
 			return answer;
 		}
@@ -964,6 +966,7 @@ public abstract class SNMP
 		{
 			answer[0] = 0xFF;
 		}
+		s.Close();
 		return answer;
 	}// func
 
@@ -998,12 +1001,13 @@ public abstract class SNMP
 		s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, iTimeout);
 
 
-		if ( port <= 0 || string.IsNullOrEmpty(host) ) return 0;
+		if ( port <= 0 || string.IsNullOrEmpty(host) ) { s.Close(); return 0; }
 
 		IPEndPoint ipe = new IPEndPoint(IPAddress.Parse(host), port);
 		EndPoint ep = (EndPoint)ipe;
 		Int32 sent = 0;
 		sent = s.SendTo(packetToSend, snmpLen, SocketFlags.None, ipe);
+		s.Close();
 		return sent;
 	}// func
 	#endregion
