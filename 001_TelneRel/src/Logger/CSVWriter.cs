@@ -2,12 +2,13 @@ using System;
 using System.Text;
 using System.Collections.Generic;
 using System.IO;
+using TelneRel.Functions.Date;
 
 namespace TelneRel.Logger
 {
     /// <summary>
-    /// Writes one message per line, with the type description and message joined by " - ", to a CSV
-    /// file; reading and batch writing throw NotSupportedException.
+    /// Writes one message per line, as the date and time, the type description and the message
+    /// parted by ';', to a CSV file; reading and batch writing throw NotSupportedException.
     /// </summary>
     internal class CSVWriter : ILogWriter
     {
@@ -16,8 +17,10 @@ namespace TelneRel.Logger
                 try
                 {
                     StringBuilder sb = new StringBuilder();
+                    sb.Append(LibDate.DateToString(logToWrite.Datetime, true));
+                    sb.Append(";");
                     sb.Append(EnumDescription.GetDescription(logToWrite.LogType));
-                    sb.Append(" - ");
+                    sb.Append(";");
                     sb.Append(logToWrite.Message);
                     WriteCSV(sb.ToString(), sFile);
                     return true;

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text;
 using System.IO;
+using TelneRel.Functions.Date;
 using TelneRel.Functions.File;
 
 
@@ -9,7 +10,7 @@ namespace TelneRel.Logger
 {
     /// <summary>
     /// Text writer for log lines; it writes through LibFile.le and parses lines back by splitting
-    /// on '-'.
+    /// on the '-' after the date and on the tabs.
     /// </summary>
     internal class LeWriter : ILogWriter
     {
@@ -20,21 +21,23 @@ namespace TelneRel.Logger
         private STRUCT_Log GetStructFromLine(string sLine)
         {
             STRUCT_Log lgLine = new STRUCT_Log();
-            // The date, type and message are split on '-', so a date text or message with a dash
-            // yields extra parts and changes which branch runs below.
-            string[] sParts = sLine.Split(csSplitterTypeChar);
-            lgLine.Datetime = DateTime.Parse(sParts[0]);
-            // Three parts mean "date-type-message"; any other count is read as "date-message" with
-            // type NONE.
-            if (sParts.Length == 3)
+            // WriteLog writes "date - type<TAB>[application<TAB>]message": the first '-' ends the
+            // date, and tabs split the rest, so a dash in the message stays in it.
+            string[] sParts = sLine.Split(new char[] { csSplitterTypeChar }, 2);
+            lgLine.Datetime = LibDate.StringToDate(sParts[0], true);
+            sParts = sParts[1].TrimStart(' ').Split(new char[] { csSplitterChar[0] }, 3);
+            // Two or three parts mean "type-message" or "type-application-message"; a line with no
+            // tab is read as the message with type NONE.
+            if (sParts.Length >= 2)
             {
-                lgLine.LogType = (ENUM_LogType)EnumDescription.GetValue(typeof(ENUM_LogType), sParts[1]);
-                lgLine.Message = sParts[2];
+                lgLine.LogType = (ENUM_LogType)EnumDescription.GetValue(typeof(ENUM_LogType), sParts[0]);
+                if (sParts.Length == 3) lgLine.Application = sParts[1];
+                lgLine.Message = sParts[sParts.Length - 1];
             }
             else
             {
                 lgLine.LogType = ENUM_LogType.NONE;
-                lgLine.Message = sParts[1];
+                lgLine.Message = sParts[0];
             }
             return lgLine;
         }
@@ -110,7 +113,7 @@ namespace TelneRel.Logger
             List<STRUCT_Log> logList = new List<STRUCT_Log>();
             foreach (string s in lines)
             {
-                // A line whose date does not parse throws and ends the whole read.
+                // A line with no '-' after its date throws and ends the whole read.
                 STRUCT_Log log = GetStructFromLine(s);
                 logList.Add(log);
             }
