@@ -128,9 +128,8 @@ namespace DJProLibrary
         public static string RemoveLastFolder(string path)
         {
             if (string.IsNullOrEmpty(path)) return "";
-            // The directory name is taken twice, so "C:\A\B\file.mp3" returns "C:\A". A path
-            // ending in a separator loses only one folder.
-            string dirName = Path.GetDirectoryName(path);
+            // The path is given one separator at its end, so "C:\A\B" and "C:\A\B\" both return "C:\A".
+            string dirName = Path.GetDirectoryName(path.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) + Path.DirectorySeparatorChar);
             string prevDirectory = Path.GetDirectoryName(dirName);
             return prevDirectory;
         }
