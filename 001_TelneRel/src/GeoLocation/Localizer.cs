@@ -110,9 +110,9 @@ namespace TelneRel.GeoLocation
         }
 
         /// <summary>
-        /// Only Angle carries the sign, and Minutes and Seconds are never negative. The int cast
-        /// truncates toward zero, so -12.51 gives Angle -12, Minutes 30 and Seconds about 36,
-        /// within floating-point rounding.
+        /// The first part that is not zero carries the sign, and the others are never negative.
+        /// The int cast truncates toward zero, so -12.51 gives Angle -12, Minutes 30 and Seconds
+        /// about 36, within floating-point rounding, and -0.51 gives Angle 0 and Minutes -30.
         /// </summary>
         public static AngleLatLogInfo ConvertGPSToAngle(double dLocation)
         {
@@ -123,9 +123,9 @@ namespace TelneRel.GeoLocation
             dbMinutes = Math.Abs(dLocation - objAngle.Angle);
             double dbMinutesToSeconds = 0d;
             dbMinutesToSeconds = (dbMinutes * 60d);
-            objAngle.Minutes = (int)dbMinutesToSeconds;
-            dbMinutes = Math.Abs(dbMinutesToSeconds - objAngle.Minutes);
-            objAngle.Seconds = (dbMinutes * 60d);
+            objAngle.Minutes = (int)dbMinutesToSeconds * (objAngle.Angle == 0 && dLocation < 0 ? -1 : 1);
+            dbMinutes = Math.Abs(dbMinutesToSeconds - Math.Abs(objAngle.Minutes));
+            objAngle.Seconds = (dbMinutes * 60d) * (objAngle.Angle == 0 && objAngle.Minutes == 0 && dLocation < 0 ? -1 : 1);
             return objAngle;
         }
         public static double ConvertAngleToGPS(AngleLatLogInfo objAngle)
@@ -134,12 +134,12 @@ namespace TelneRel.GeoLocation
         }
 
         /// <summary>
-        /// The sign comes from iAngle alone and applies to the whole sum, so (-12, 30, 36) gives
-        /// -(12 + 0.5 + 0.01) = -12.51.
+        /// A negative part gives its sign to the whole sum, so (-12, 30, 36) gives
+        /// -(12 + 0.5 + 0.01) = -12.51 and (0, -30, 36) gives -0.51.
         /// </summary>
         public static double ConvertAngleToGPS(int iAngle, int iMinutes, double dSeconds)
         {
-            return (Math.Abs(iAngle) + (iMinutes / 60d) + (dSeconds / 3600)) * (iAngle < 0 ? -1 : 1);
+            return (Math.Abs(iAngle) + (Math.Abs(iMinutes) / 60d) + (Math.Abs(dSeconds) / 3600)) * (iAngle < 0 || iMinutes < 0 || dSeconds < 0 ? -1 : 1);
         }
 
 
