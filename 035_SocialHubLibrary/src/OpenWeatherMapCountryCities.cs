@@ -562,10 +562,10 @@ namespace SocialHubLibrary
                             // equality test above ignores case. So "paris" matches "Paris" but not
                             // "Paris-Nord".
                             if (!c.Name.StartsWith(n)) continue;
-
-                            findOne = true;
-                            break;
                         }
+
+                        findOne = true;
+                        break;
                     }
 
                     if (!findOne) continue;
@@ -621,10 +621,10 @@ namespace SocialHubLibrary
                         if (string.Compare(c.Name, n, true) != 0)
                         {
                             if (!c.Name.StartsWith(n)) continue;
-
-                            findOne = true;
-                            break;
                         }
+
+                        findOne = true;
+                        break;
                     }
                     if (!findOne) continue;
                 }
