@@ -40,7 +40,7 @@ namespace BackEnd.Tests.SNMP
                 // 750 in the fewest bytes.
                 Assert.Equal(new byte[] { 0x02, 0xEE }, tiger.GetMPXDeviation("127.0.0.1", device.Port, 1000).Value);
 
-                // Each request closes its socket: twenty more leave no descriptor open.
+                // Each request closes its socket: forty more leave no descriptor open.
                 int open = System.IO.Directory.GetFiles("/proc/self/fd").Length;
                 for (int i = 0; i < 20; i++) tiger.SetRT("127.0.0.1", device.Port, 1000, "Blue Night - Ann Lee");
                 for (int i = 0; i < 20; i++) tiger.GetMPXStatus("127.0.0.1", device.Port, 1000);
