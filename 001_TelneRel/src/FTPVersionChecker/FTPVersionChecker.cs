@@ -114,7 +114,17 @@ namespace TelneRel.FTPVersionChecker
             CheckVersionDelegate worker = (CheckVersionDelegate)((System.Runtime.Remoting.Messaging.AsyncResult)ar).AsyncDelegate;
             AsyncOperation async = (AsyncOperation)ar.AsyncState;
 
-            ENUM_CheckResult result = worker.EndInvoke(ar);
+            // A check that throws, such as on a version that is not a number, ends as Failed.
+            ENUM_CheckResult result;
+            try
+            {
+                result = worker.EndInvoke(ar);
+            }
+            catch (Exception ex)
+            {
+                _LastException = ex;
+                result = ENUM_CheckResult.Failed;
+            }
 
             lock (_sync)
             {

@@ -21,6 +21,17 @@ namespace BackEnd.Tests.TelneRel
             return folder;
         }
 
+        /// <summary>Starts an asynchronous check and gives the result its completion reports.</summary>
+        private static ENUM_CheckResult Completed(IVersionChecker checker, Func<bool> start)
+        {
+            ENUM_CheckResult result = ENUM_CheckResult.None;
+            ManualResetEvent done = new ManualResetEvent(false);
+            checker.CheckVersionCompleted += (sender, setup, version, r) => { result = r; done.Set(); };
+            Assert.True(start());
+            Assert.True(done.WaitOne(10000));
+            return result;
+        }
+
         [Fact]
         public void TheFtpCheckDownloadsANewerSetupAndReportsTheSameVersionOrAMissingFile()
         {
@@ -48,6 +59,11 @@ namespace BackEnd.Tests.TelneRel
 
                 Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.0.0", new DateTime(2026, 12, 1, 10, 30, 0)));
                 Assert.Equal(ENUM_CheckResult.None, checker.CheckVersion("1.2.1.0", new DateTime(2026, 1, 1)));
+
+                // A current version that is not a number ends the asynchronous check as failed.
+                Assert.Equal(ENUM_CheckResult.Failed, Completed(checker, () => checker.CheckVersionAsynch("one.two", DateTime.MinValue)));
+                Assert.IsType<FormatException>(checker.LastException);
+                Assert.False(checker.IsBusy);
 
                 checker.FileVersionName = "missing.txt";
                 Assert.Equal(ENUM_CheckResult.Failed, checker.CheckVersion("1.1.0.0", new DateTime(2026, 1, 1)));
@@ -97,6 +113,8 @@ namespace BackEnd.Tests.TelneRel
                 Assert.False(File.Exists(Path.Combine(local, "Setup_1.2.0.0.exe")));
                 Assert.Equal(ENUM_CheckResult.Downloaded, checker.CheckVersion("1.1.9.0", new DateTime(2026, 1, 1)));
                 Assert.Equal("setup bytes", File.ReadAllText(Path.Combine(local, "Setup_1.2.0.0.exe")));
+                Assert.Equal(ENUM_CheckResult.Failed, Completed(checker, () => checker.CheckVersionAsynch("one.two")));
+                Assert.False(checker.IsBusy);
                 http.Stop();
             }
         }
