@@ -45,6 +45,13 @@ namespace BackEnd.Tests.TelneRel
                 }
                 Assert.True(manager.CloseConnection());
 
+                // A refused sign-in is told through the event.
+                InputMySql refused = new InputMySql { sHost = "127.0.0.1", iPort = db.Port, sDbName = "telnerel", sUname = "tester", sPword = "wrong" };
+                string error = null;
+                refused.OnSqlConnectionException += message => error = message;
+                Assert.False(refused.loadDataSource());
+                Assert.Contains("tester", error);
+
                 InputMySql input = new InputMySql { sHost = "127.0.0.1", iPort = db.Port, sDbName = "telnerel", sUname = "tester", sPword = "secret" };
                 Assert.True(input.loadDataSource());
                 DataTable schema = Assert.Single(input.dsTables.Tables.Cast<DataTable>());

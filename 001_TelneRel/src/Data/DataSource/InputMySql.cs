@@ -32,9 +32,10 @@ namespace TelneRel.Data.DataSource
             try
             {
                 _msManager = new MySqlManager();
-                // A connection failure is only reported through the event, and readTables then
-                // fails on an unopened manager.
-                _msManager.OpenConnection(_sHost, iPort, _sDbName, _sUname, _sPword);
+                // OpenConnection gives the failure's message instead of throwing; it is reported
+                // through the event, and readTables then finds no tables.
+                string sError = _msManager.OpenConnection(_sHost, iPort, _sDbName, _sUname, _sPword);
+                if (sError != "") OnConnectEvent(new Exception(sError));
             }
             catch (Exception eExcp)
             {

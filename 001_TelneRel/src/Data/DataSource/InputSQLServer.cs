@@ -32,7 +32,8 @@ namespace TelneRel.Data.DataSource
             {
                 _ssManager = new SqlServerManager();
 
-                _ssManager.OpenConnection(_sHost,1433,_sDbName,_sUname,_sPword);
+                string sError = _ssManager.OpenConnection(_sHost,1433,_sDbName,_sUname,_sPword);
+                if (sError != "") OnConnectEvent(new Exception(sError));
                 Console.WriteLine(_ssManager.IsConnected);
                 
             }

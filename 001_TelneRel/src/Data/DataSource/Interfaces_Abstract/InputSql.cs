@@ -61,8 +61,8 @@ namespace TelneRel.Data.DataSource.Interfaces_Abstract
         #region Commons
         public bool loadDataSource()
         {
-            // Connection errors are reported through the event instead of being thrown. The
-            // failure shows up later, when readTables uses the manager.
+            // Connection errors are reported through the event instead of being thrown; readTables
+            // then finds no tables and false is returned.
             connectToDb();
             try
             {
