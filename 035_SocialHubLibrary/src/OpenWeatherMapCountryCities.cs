@@ -56,8 +56,6 @@ namespace SocialHubLibrary
             // lookups with -1, null or empty lists instead of throwing.
             if (string.IsNullOrEmpty(parse)) return;
 
-            // A row that fails to convert throws out of the whole loop. Rows read before it are
-            // kept and the rest are dropped, so one bad row can cut the list short.
             try
             {
                 // Splits on line feed only. A carriage return left at the end of a line stays in
@@ -68,7 +66,12 @@ namespace SocialHubLibrary
                 // gives an empty collection.
                 for (int i = 1; i < lines.Length; i++)
                 {
-                    OpenWeatherMapCountryCity city = OpenWeatherMapCountryCity.Create(lines[i]);
+                    OpenWeatherMapCountryCity city = null;
+                    // A row whose id or coordinates do not convert is skipped, and the rows after
+                    // it are still read.
+                    try { city = OpenWeatherMapCountryCity.Create(lines[i]); }
+                    catch (FormatException) { continue; }
+                    catch (OverflowException) { continue; }
                     // Rows without exactly five tab-separated fields, including blank trailing
                     // lines, give null and are skipped.
                     if (city == null) continue;

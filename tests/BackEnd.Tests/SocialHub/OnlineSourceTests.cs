@@ -90,6 +90,10 @@ namespace BackEnd.Tests.SocialHub
                 Assert.Equal("Rome: +59°F (+54°F/+64°F), cielo sereno, 62%, 1016hPa", target.Sent[0].Body);
                 Assert.Equal("London: +47°F (+45°F/+49°F), pioggia leggera, 81%, 1009hPa", target.Sent[1].Body);
             }
+
+            // A city list row that does not convert is left out, and the rows after it are read.
+            SocialHubLibrary.OpenWeatherMapCountryCities cities = new SocialHubLibrary.OpenWeatherMapCountryCities("id\tnm\tlat\tlon\tcountryCode\n1\tNowhere\tnorth\t12.48\tIT\n3169070\tRome\t41.89\t12.48\tIT\n");
+            Assert.Equal("Rome", cities.Single().Name);
         }
     }
 }
