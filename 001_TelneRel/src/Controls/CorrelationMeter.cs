@@ -206,7 +206,7 @@ namespace TelneRel.Controls
                 min = value;
 
                 // Sizes are measured again because the scale labels show Minimum and the
-                // half-range.
+                // middle value.
                 CalcFontSize();
                 CalcObjects();
                 this.Invalidate();
@@ -431,9 +431,9 @@ namespace TelneRel.Controls
                 {
                     this.szFont = g.MeasureString("0", this.Font).ToSize();
                     this.szMin = g.MeasureString(min.ToString(), this.Font).ToSize();
-                    // Integer half of the range, e.g. (180 - 0) / 2 = 90. The same text is drawn
-                    // in the middle of the top scale.
-                    this.szMiddle = g.MeasureString(((max - min) / 2).ToString(), this.Font).ToSize();
+                    // The middle of the range in integers, e.g. 0 + (180 - 0) / 2 = 90. The same
+                    // text is drawn in the middle of the top scale.
+                    this.szMiddle = g.MeasureString((min + (max - min) / 2).ToString(), this.Font).ToSize();
                 }
             }
             catch
@@ -597,11 +597,11 @@ namespace TelneRel.Controls
 
                         using (SolidBrush brush = new SolidBrush(this._labelsColor))
                         {
-                            // The top scale runs backwards: Maximum at the left, the half-range in
-                            // the middle, Minimum at the right.
-                            g.DrawString(max.ToString(), this.Font, brush, 0, 0); //0
-                            g.DrawString(((max - min) / 2).ToString(), this.Font, brush, (float)((this.Width - 1 - szFont.Width) / 2), 0); //middle
-                            g.DrawString(min.ToString(), this.Font, brush, (this.Width - szFont.Width), 0); //max
+                            // The top scale runs with the track: Minimum at the left, the middle
+                            // value in the middle, Maximum at the right.
+                            g.DrawString(min.ToString(), this.Font, brush, 0, 0); //0
+                            g.DrawString((min + (max - min) / 2).ToString(), this.Font, brush, (float)((this.Width - 1 - szFont.Width) / 2), 0); //middle
+                            g.DrawString(max.ToString(), this.Font, brush, (this.Width - g.MeasureString(max.ToString(), this.Font).Width), 0); //max
                         }
                     }
 

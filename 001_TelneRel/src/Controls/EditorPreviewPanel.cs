@@ -1096,9 +1096,12 @@ namespace TelneRel.Controls
 		private void ResizeControls()
 		{
 			// With the default square size of 10 and a width of 95, iWidth is 10. A SquareSize of
-			// zero would divide by zero here.
-			iWidth = (Width / _squareSize) + 1;
-			iHeight = (Height / _squareSize) + 1;
+			// zero or less draws no checkerboard, as in OnPaint, and keeps the counts.
+			if(_squareSize > 0)
+			{
+				iWidth = (Width / _squareSize) + 1;
+				iHeight = (Height / _squareSize) + 1;
+			}
 			sSquare = new Size(_squareSize, _squareSize);
 
 			//External SafeArea

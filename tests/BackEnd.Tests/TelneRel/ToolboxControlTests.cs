@@ -60,6 +60,27 @@ namespace BackEnd.Tests.TelneRel
             Assert.Equal(new[] { 70, 100 }, new[] { changed.OldValue, changed.NewValue });
         }
 
+        /// <summary>How many columns between from and to hold green label ink in the meter's top scale.</summary>
+        private static int ScaleInk(CorrelationMeter meter, int from, int to)
+        {
+            using (Bitmap bitmap = new Bitmap(meter.Width, meter.Height))
+            {
+                meter.DrawToBitmap(bitmap, new Rectangle(Point.Empty, meter.Size));
+                return Enumerable.Range(from, to - from).Count(x => Enumerable.Range(0, 10).Select(y => bitmap.GetPixel(x, y)).Any(c => c.G > 200 && c.R < 100));
+            }
+        }
+
+        [Fact]
+        public void TheCorrelationScaleRunsFromMinimumToMaximumLikeItsTrack()
+        {
+            // "0" at the left and "1000" at the right, over a track that moves right as the value grows.
+            CorrelationMeter meter = new CorrelationMeter { Size = new Size(200, 40), Minimum = 0, Maximum = 1000, Value = 1000, LabelsColor = Color.Lime };
+            Assert.True(ScaleInk(meter, 0, 40) * 2 < ScaleInk(meter, 160, 200));
+            // The middle label is the value in the middle of the range: "0" between -1000 and 1000.
+            meter.Minimum = -1000;
+            Assert.True(ScaleInk(meter, 80, 120) * 2 < ScaleInk(meter, 160, 200));
+        }
+
         [Fact]
         public void TheRoutingMatrixReadsWritesAndTogglesConnections()
         {
@@ -111,6 +132,10 @@ namespace BackEnd.Tests.TelneRel
             editor.ExternalSafeAreaPercentage = -10;
             editor.SetToSafeArea(ContentAlignment.MiddleLeft);
             Assert.Equal(0, item.Left);
+
+            // A square size of zero turns the checkerboard off, and the areas are still laid out.
+            editor.SquareSize = 0;
+            editor.ExternalSafeAreaPercentage = 5;
 
             editor.RemoveSelectedControls();
             Assert.Empty(editor.Controls.OfType<EditorPictureBox>());
