@@ -1171,10 +1171,9 @@ public abstract class SNMP
 		// get all OID + TYPE info
 		GetAllOID(ref dict, sourceClass, sPrefixOID, sourceClass.GetType());
 		if ( dict == null ) return ret;
-		if ( !dict.ContainsKey(entry) ) return ret;
 
-		// loop
-		bool blMatched = false;
+		// loop ( an OID the class doesn't hold, as a subtree, starts at the first useful one )
+		bool blMatched = !dict.ContainsKey(entry);
 		foreach ( KeyValuePair<string, SNMP_TYPE> pair in dict )
 		{
 			if ( !blMatched && string.Compare(pair.Key, entry) != 0 ) continue;
@@ -1539,6 +1538,7 @@ public abstract class SNMP
 			{
 				errorCode = ErrorCode.NoSuchName;
 				errorIndex = (int)errorCode;
+				continue;
 			}
 
 			// set if
@@ -1579,7 +1579,8 @@ public abstract class SNMP
 	/// <returns></returns>
 	public static string GetDateAndTimeFromDateTime(DateTime dt, Encoding enc)
 	{
-		if ( enc == null ) enc = Encoding.Default;
+		// one character a byte, so the 11 bytes come back whatever the system's encoding
+		if ( enc == null ) enc = Encoding.GetEncoding(28591);
 
 		byte[] b = new byte[11];
 		// 2 byte
@@ -1629,7 +1630,8 @@ public abstract class SNMP
 	{
 		DateTime ret = DateTime.MinValue;
 		if ( string.IsNullOrEmpty(value) ) return ret;
-		if ( enc == null ) enc = Encoding.Default;
+		// one character a byte, so the 11 bytes come back whatever the system's encoding
+		if ( enc == null ) enc = Encoding.GetEncoding(28591);
 		byte[] arr = enc.GetBytes(value);
 		if ( arr == null || arr.Length != 11 ) return ret;
 		try

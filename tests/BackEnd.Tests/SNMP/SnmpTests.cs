@@ -82,7 +82,36 @@ namespace BackEnd.Tests.SNMP
                 // Unsigned numbers given as text are written in their type and read back.
                 foreach (KeyValuePair<SNMP_TYPE, string> number in new Dictionary<SNMP_TYPE, string> { { SNMP_TYPE.Counter32, "4000000000" }, { SNMP_TYPE.Gauge32, "750" }, { SNMP_TYPE.Counter64, "5000000000" } })
                     Assert.Equal(number.Value, global::SNMP.GetStringFromValue(number.Key, global::SNMP.GetValueFromString(number.Key, number.Value)));
+                // A date's eleven bytes, the year's 0xEA among them, come back as the date.
+                System.DateTime date = new System.DateTime(2026, 12, 17, 10, 30, 5, 300);
+                Assert.Equal(date, global::SNMP.GetDateTimeFromOctetString(global::SNMP.GetDateAndTimeFromDateTime(date)));
             }
+        }
+
+        /// <summary>An agent's values, found by their MIB attributes.</summary>
+        public class Agent
+        {
+            [MibOID("1.3.6.1.4.1.27295.7.1")] [MibType(SNMP_TYPE.OctetString)] public string Name { get; set; }
+            [MibOID("1.3.6.1.4.1.27295.7.2")] [MibType(SNMP_TYPE.Integer32)] public int Level { get; set; }
+        }
+
+        private static SNMP_PACKET Request(SNMP_TYPE type, string oid)
+        {
+            return new SNMP_PACKET { Type = type, Community = "public", Variables = new List<SNMP_VARIABLE> { new SNMP_VARIABLE(oid, SNMP_TYPE.Null, null) } };
+        }
+
+        [Fact]
+        public void AnAgentClassAnswersGetAndGetNextFromItsAttributes()
+        {
+            Agent agent = new Agent { Name = "desk", Level = 7 };
+            SNMP_PACKET reply = global::SNMP.GetPacket(global::SNMP.ReplyGet(Request(SNMP_TYPE.GetRequest, "1.3.6.1.4.1.27295.7.1.0"), agent));
+            Assert.Equal("desk", global::SNMP.GetStringFromValue(reply.Variables[0].Type, reply.Variables[0].Value));
+            // An OID the agent doesn't hold is noSuchName (2).
+            Assert.Equal(2, global::SNMP.GetPacket(global::SNMP.ReplyGet(Request(SNMP_TYPE.GetRequest, "1.3.6.1.4.1.27295.7.9.0"), agent)).ErrorStatus);
+
+            // GetNext goes from one value to the next, and from the subtree to its first value.
+            Assert.Equal("1.3.6.1.4.1.27295.7.2.0", global::SNMP.GetPacket(global::SNMP.GetResponse(Request(SNMP_TYPE.GetNextRequestPdu, "1.3.6.1.4.1.27295.7.1.0"), agent).ToBytes()).Variables.Single().CommandOID);
+            Assert.Equal("1.3.6.1.4.1.27295.7.1.0", global::SNMP.GetPacket(global::SNMP.GetResponse(Request(SNMP_TYPE.GetNextRequestPdu, "1.3.6.1.4.1.27295.7"), agent).ToBytes()).Variables.Single().CommandOID);
         }
 
         [Fact]
